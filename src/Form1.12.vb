@@ -1,0 +1,512 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports System.Data.OleDb
+
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Private Sub btnchek_Click(sender As System.Object, e As System.EventArgs) Handles btnchek.Click
+        If idprogramitemsseek.Text = "" Then
+            MsgBox("اختار النشاط")
+            cmbprogramitemsseek.Focus()
+            Exit Sub
+        End If
+        If idbranchseek.Text = "" Then
+            MsgBox("اختار الفرع")
+            cmbbranchseek.Focus()
+            Exit Sub
+        End If
+
+
+        Dim connExcel As OleDbConnection
+        Dim ok1 As Boolean = False
+        Dim tr As Integer = 0
+        Dim fnumperson As String = ""
+        Dim idperson As String = ""
+        Dim drawby As String = ""
+        Dim fbank As String = ""
+        Dim i%
+        Dim ds As DataSet
+        Dim adapter As OleDbDataAdapter
+        Dim openFile As New OpenFileDialog
+
+        Dim path As String
+        Dim gidgroupperson_cusumpplir As String = ""
+        Dim gidgroupperson As String = ""
+
+        Try
+            i = 1
+            seekdatarows(gmysqlkindperson & " where fkindperson='عميل' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+            If Not IsNothing(mseekrowdata) Then
+                If Not IsDBNull(mseekrowdata(1)) Then
+                    gidgroupperson_cusumpplir = mseekrowdata(1)
+                End If
+                mseekrowdata = Nothing
+            End If
+            seekdatarows(gmysqlgroupperson & " where idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text & " order by idgroupperson ", 2)
+            If Not IsNothing(mseekrowdata) Then
+                If Not IsDBNull(mseekrowdata(1)) Then
+                    gidgroupperson = mseekrowdata(1)
+                End If
+                mseekrowdata = Nothing
+            End If
+
+            If Giduser = "" Then
+                MsgBox("قم باضافة مستخدم جديد من الخيارات لهذا الفرع")
+                Return
+            End If
+            If gidgroupperson = "" Then
+                MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
+                Return
+            End If
+            If gidgroupperson_cusumpplir = "" Then
+                MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
+                Return
+            End If
+
+            With openFile
+                .Filter = "Excel files(*.xls)|*.xls|files(*.xlsx)|*.xlsx|All files (*.*)|*.*"
+                .FilterIndex = 1
+                .Title = "Import data from Excel file"
+            End With
+
+            If openFile.ShowDialog = Windows.Forms.DialogResult.OK Then
+
+                While True
+                    path = openFile.FileName
+                    If System.IO.Path.GetExtension(path).ToUpper = ".XLS" And tr = 0 Then
+                        connExcel = New System.Data.OleDb.OleDbConnection("provider=Microsoft.Jet.OLEDB.4.0;data source='" + path + "';Extended Properties='Excel 8.0; HDR=Yes; IMEX=1'")
+                    Else
+                        connExcel = New System.Data.OleDb.OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;data source='" + path + "';Extended Properties='Excel 12.0; HDR=Yes; IMEX=1'")
+                    End If
+
+                    adapter = New OleDbDataAdapter("select * from [Sheet1$] where 1=0 ", connExcel)
+                    adapter.TableMappings.Add("Table", "Test")
+                    Dim dtfirst As New DataTable()
+                    adapter.Fill(dtfirst)
+
+
+                    Dim ok2 As Boolean = True
+                    If LCase(dtfirst.Columns.Item(1).ColumnName) <> ("الورقة") Then
+                        ok2 = False
+                    End If
+                    If LCase(dtfirst.Columns.Item(2).ColumnName) <> ("رقم الورقة") Then
+                        ok2 = False
+                    End If
+
+                    If LCase(dtfirst.Columns.Item(4).ColumnName) <> ("رقم الحساب") Then
+                        ok2 = False
+                    End If
+                    If LCase(dtfirst.Columns.Item(8).ColumnName) <> ("الباقى") Then
+                        ok2 = False
+                    End If
+
+                    If LCase(dtfirst.Columns.Item(9).ColumnName) <> ("تاريخ الاستحقاق") Then
+                        ok2 = False
+                    End If
+                    If LCase(dtfirst.Columns.Item(10).ColumnName) <> ("الاسـم") Then
+                        ok2 = False
+                    End If
+
+
+                    If LCase(dtfirst.Columns.Item(11).ColumnName) <> ("مسحوب على") Then
+                        ok2 = False
+                    End If
+
+                    If LCase(dtfirst.Columns.Item(12).ColumnName) <> ("شرط الدفع") Then
+                        ok2 = False
+                    End If
+                    If LCase(dtfirst.Columns.Item(13).ColumnName) <> ("تاريخ التحويل") Then
+                        ok2 = False
+                    End If
+                    If LCase(dtfirst.Columns.Item(14).ColumnName) <> ("ملاحظات") Then
+                        ok2 = False
+                    End If
+
+                    If ok2 = False Then
+                        MsgBox("اعمدة جدول الاكسل غير مطابقة مع النماذج القياسى")
+                        Return
+                    End If
+
+                    Dim nomfile As String = ""
+                    nomfile = "chek" & Now.Date.Day.ToString & "_" & Month(Now) & "_" & Year(Now) & "_" & Now.ToString("hh:mm") & "_" & Now.ToString("tt") & ".txt"
+                    nomfile = nomfile.Replace(":", "_")
+                    Dim sw As New StreamWriter(Gcurdir & "\" & nomfile)
+
+                    sw.WriteLine("م" & vbTab & "الورقة" & vbTab & "رقم الورقة" & vbTab & "الفاتورة" & vbTab & "رقم الحساب" & vbTab & "اليومية" & vbTab & "القيمة" & vbTab & "المسدد" & vbTab & "الباقى" & vbTab & "تاريخ الاستحقاق" & vbTab & "الاسـم" & vbTab & "مسحوب على" & vbTab & "شرط الدفع" & vbTab & "تاريخ التحويل" & vbTab & "ملاحظات")
+
+                    Dim firstconnection As New SqlConnection(conectstr)
+                    firstconnection.Open()
+                    Dim sqlCommand As SqlCommand = firstconnection.CreateCommand
+
+                    sqlCommand.CommandTimeout = 300
+
+                    sqlCommand.Parameters.AddWithValue("@iduser", Giduser)
+
+                    sqlCommand.Parameters.AddWithValue("@dateentry", Now)
+
+
+                    Dim fdebit As Double = 0
+                    Dim fdate As String = ""
+                    Dim fname As String = ""
+                    Dim fcurpath As String = ""
+                    Dim fnocb As String = ""
+                    Dim fkind As String = ""
+                    Dim fno_bank As String = ""
+                    Dim fdatedue As String = ""
+                    Dim fvis As String = ""
+                    Dim fterm As String = ""
+                    Dim fdatedrav As String = ""
+                    Dim fno_pap As String = ""
+                    Dim fprcurrancy As String = ""
+
+
+                    adapter = New OleDbDataAdapter("select * from [Sheet1$]", connExcel)
+                    adapter.TableMappings.Add("Table", "Test")
+                    ds = New DataSet
+                    adapter.Fill(ds)
+
+                    Using connection As SqlConnection = New SqlConnection(conectstr)
+                        connection.Open()
+                        Dim sqlCommand1 As SqlCommand = connection.CreateCommand
+                        sqlCommand1.CommandTimeout = 300
+
+                        Dim transaction As SqlTransaction
+
+
+                        transaction = connection.BeginTransaction("SampleTransaction")
+
+                        ' Must assign both transaction object and connection
+                        ' to Command object for a pending local transaction
+                        Try
+                            sqlCommand1.Connection = connection
+                            sqlCommand1.Transaction = transaction
+
+
+                            Dim sqlQuery As String = ""
+                            Dim hprintfldscont As Integer = 1
+
+                            Dim idaccked As Long = 0
+                            For Each row As DataRow In ds.Tables(0).Rows
+                                fnumperson = ""
+                                Gidpersonnew = ""
+                                fdebit = 0
+                                fdate = ""
+                                fname = ""
+                                fcurpath = ""
+                                fnocb = ""
+                                fno_bank = ""
+                                fbank = ""
+                                drawby = ""
+                                idperson = ""
+                                fdatedue = ""
+                                fvis = ""
+                                fterm = ""
+                                fdatedrav = ""
+                                fkind = ""
+                                fno_pap = ""
+                                fprcurrancy = ""
+
+                                If Not IsDBNull(row(10)) Then
+                                    fnumperson = row(10).ToString
+                                End If
+
+                                If Not IsDBNull(row(5)) Then fdate = row(5).ToString
+                                If Not IsDBNull(row(14)) Then fname = row(14).ToString
+                                If Not IsDBNull(row(1)) Then fcurpath = row(1).ToString
+                                If Not IsDBNull(row(2)) Then fnocb = row(2).ToString
+                                If Not IsDBNull(row(4)) Then fno_bank = row(4).ToString
+                                If Not IsDBNull(row(9)) Then fdatedue = row(9).ToString
+                                If Not IsDBNull(row(11)) Then fvis = row(11).ToString
+                                If Not IsDBNull(row(12)) Then fterm = row(12).ToString
+                                If Not IsDBNull(row(13)) Then fdatedrav = row(13).ToString
+                                If Not IsDBNull(row(7)) Then fprcurrancy = row(7).ToString
+                                If Not IsDBNull(row(6)) Then fno_pap = row(6).ToString
+                                If Not IsDBNull(row(3)) Then fkind = row(3).ToString
+                                fkind = Trim(fkind)
+                                If fkind <> "" And fkind <> "0" Then
+                                    fname = Trim(fname) & " الفاتورة " & fkind
+
+                                End If
+                                fname = Mid(fname, 1, 50)
+                                If fprcurrancy <> "" Then
+                                    fterm = fno_pap & "-(" & fprcurrancy & ")"
+                                End If
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = Mid(fterm, 1, 50)
+
+                                fno_bank = Trim(fno_bank)
+                                fname = Trim(fname)
+                                fterm = Trim(fterm)
+                                fvis = Trim(fvis)
+                                fnocb = Trim(fnocb)
+                                fnumperson = Trim(fnumperson)
+
+
+                                If Not IsDBNull(row(8)) Then
+                                    Decimal.TryParse(row(8), fdebit)
+                                End If
+
+                                If fdebit < 0 Then
+                                    fdebit = Math.Abs(fdebit)
+                                End If
+                                If fvis = "" Then fvis = fnumperson
+
+
+                                If fnumperson <> "" And fdatedue <> "" And fdate <> "" And fdebit <> 0 Then
+                                    If hprintfldscont = 1 Then
+                                        sqlCommand1.Parameters.AddWithValue("@iduser", Giduser)
+                                        sqlCommand1.Parameters.AddWithValue("@dateentry", Now)
+                                        sqlCommand1.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                                        sqlCommand1.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+
+
+                                        If IsDate(fdate) = False Then
+                                            transaction.Rollback()
+                                            txtmsg.Text = ("التاريخ غير صحيح fdate")
+                                            Exit Sub
+                                        End If
+                                        If IsDate(fdatedue) = False Then
+                                            transaction.Rollback()
+                                            txtmsg.Text = ("التاريخ غير صحيح fdatedue")
+                                            Exit Sub
+                                        End If
+                                        Dim gdatetest As DateTime = Convert.ToDateTime(fdate)
+
+                                        sqlCommand1.Parameters.AddWithValue("@fdate", gdatetest)
+                                        sqlCommand1.Parameters.AddWithValue("@facckedcode", "")
+                                        sqlCommand1.Parameters.AddWithValue("@faccked", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
+                                        sqlCommand1.Parameters.AddWithValue("@facckedshort", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
+                                        sqlCommand1.Parameters.AddWithValue("@fld", "dbcr")
+                                        sqlCommand1.Parameters.AddWithValue("@autoked", TriState.True)
+                                        sqlCommand1.CommandText = "INSERT INTO accked (idbranch,idprogramitems,idaccked,facckedcode,fdate,faccked,facckedmanual,facckedshort,fld,autoked,iduser,dateentry) OUTPUT INSERTED.idaccked values (@idbranch,@idprogramitems,(SELECT IIF(NOT MAX(idaccked) IS NULL,MAX(idaccked)+1,1) FROM accked where idprogramitems=@idprogramitems AND idbranch=@idbranch),@facckedcode,@fdate,@faccked,@faccked,@facckedshort,@fld,@autoked,@iduser,@dateentry)"
+
+                                        Dim readerfast6 As SqlDataReader = sqlCommand1.ExecuteReader()
+
+
+                                        If readerfast6.HasRows = True Then
+                                            readerfast6.Read()
+                                            idaccked = (readerfast6("idaccked"))
+
+                                            sqlCommand1.Parameters.AddWithValue("@idaccked", idaccked)
+
+
+                                            readerfast6.Close()
+                                        Else
+                                            readerfast6.Close()
+
+                                            transaction.Rollback()
+                                            txtmsg.Text = ("لم يتم تسجيل قيد")
+                                            idaccked = ("")
+                                            Exit Sub
+                                        End If
+
+                                        sqlCommand1.Parameters.Add("@idpersonaccount", SqlDbType.Int)
+                                        sqlCommand1.Parameters.Add("@idkindcb", SqlDbType.Int)
+                                        sqlCommand1.Parameters.Add("@idperson", SqlDbType.BigInt)
+                                        sqlCommand1.Parameters.Add("@iddraw", SqlDbType.BigInt)
+
+                                        sqlCommand1.Parameters.Add("@famount", SqlDbType.Float)
+
+                                        sqlCommand1.Parameters.Add("@fnote", SqlDbType.VarChar)
+                                        sqlCommand1.Parameters.Add("@fterm", SqlDbType.VarChar)
+
+                                        sqlCommand1.Parameters.Add("@fnocb", SqlDbType.VarChar)
+
+                                        sqlCommand1.Parameters.Add("@fdatedue", SqlDbType.DateTime)
+                                        sqlCommand1.Parameters.AddWithValue("@idcurrancydue", idcurrancyseek.Text)
+                                        sqlCommand1.Parameters.AddWithValue("@fprcurrancydue", 1)
+                                        sqlCommand1.Parameters.Add("@idacckeddateinbank", SqlDbType.BigInt)
+                                        sqlCommand1.Parameters.Add("@idbank", SqlDbType.BigInt)
+                                        sqlCommand1.Parameters.Add("@fdateinbank", SqlDbType.DateTime)
+
+                                        If optdbcr1.Checked = True Then
+                                            sqlCommand1.Parameters.AddWithValue("@fdbcr", -1)
+                                        Else
+                                            sqlCommand1.Parameters.AddWithValue("@fdbcr", 1)
+                                        End If
+
+                                    End If 'End First
+
+                                    hprintfldscont = 2
+
+                                    If gidgroupperson <> "" Or gidgroupperson_cusumpplir <> "" Or Trim(fnumperson) <> "" Then
+                                        idperson = ""
+                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fnumperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+
+                                        If Not IsNothing(mseekrowdata) Then
+                                            If Not IsDBNull(mseekrowdata(1)) Then
+                                                idperson = mseekrowdata(1)
+                                                Gidpersonnew = mseekrowdata(1)
+
+                                            End If
+                                            mseekrowdata = Nothing
+                                        End If
+                                        If idperson = "" And Trim(fnumperson) <> "" Then
+                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidgroupperson_cusumpplir, "", Trim(fnumperson), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                        End If
+
+                                        idperson = Gidpersonnew
+                                    End If
+                                    If gidgroupperson <> "" Or gidgroupperson_cusumpplir <> "" Or Trim(fvis) <> "" Or Trim(fnumperson) <> Trim(fvis) Then
+                                        drawby = ""
+                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fvis.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+
+                                        If Not IsNothing(mseekrowdata) Then
+                                            If Not IsDBNull(mseekrowdata(1)) Then
+                                                drawby = mseekrowdata(1)
+                                                Gidpersonnew = mseekrowdata(1)
+                                            End If
+                                            mseekrowdata = Nothing
+                                        End If
+                                        If drawby = "" And Trim(fvis) <> "" Then
+                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidgroupperson_cusumpplir, "", Trim(fvis), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                        End If
+                                        drawby = Gidpersonnew
+                                    End If
+                                    If drawby = "" Then
+                                        drawby = idperson
+                                    End If
+                                    If Trim(fno_bank) <> "" And fdatedrav <> "" Then
+                                        fbank = ""
+                                        seekdatarows("Select fno_bank,idbank from bank  where fno_bank='" & Trim(fno_bank).Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+                                        If Not IsNothing(mseekrowdata) Then
+                                            If Not IsDBNull(mseekrowdata(1)) Then
+                                                If Not IsNothing(mseekrowdata(1)) Then
+                                                    fbank = mseekrowdata(1)
+                                                End If
+                                            End If
+                                            mseekrowdata = Nothing
+                                        End If
+                                        If fbank = "" Then
+                                            sqlQuery = "INSERT INTO  bank (idbank,idbranch,idprogramitems,fvisa,fno_bank,fvisbank,fbank    ,fbransh,fackind  ,fphone1,fphone2,fphone3,fphone4,fmail,fnotebank,faddres,iduser,dateentry,fvis) OUTPUT INSERTED.idbank values((SELECT IIF(NOT MAX(idbank) IS NULL,MAX(idbank)+1,1) FROM bank where idprogramitems=@idprogramitems AND idbranch=@idbranch)
+                                                                          ,@idbranch,@idprogramitems,0  ,@fno_bank ,0     ,@fno_bank,'القاهرة','جارى',''      ,''    ,''     ,''     ,''   ,''       ,''     ,@iduser,@dateentry,0) "
+
+                                            If Not sqlCommand.Parameters.Contains("@idbranch") Then
+                                                sqlCommand.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                                                sqlCommand.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+                                                sqlCommand.Parameters.Add("@fno_bank", SqlDbType.VarChar)
+                                            End If
+                                            sqlCommand.Parameters("@fno_bank").Value = Trim(fno_bank)
+
+                                            sqlCommand.CommandText = sqlQuery
+                                            Dim readerfast6 As SqlDataReader = sqlCommand.ExecuteReader()
+
+
+                                            If readerfast6.HasRows = True Then
+                                                readerfast6.Read()
+                                                fbank = readerfast6("idbank")
+
+                                            End If
+                                            readerfast6.Close()
+                                        End If
+                                    End If
+                                    sqlQuery = "INSERT INTO chek  (idno_cb,idcentercost,idbranch,idprogramitems,firstked,idaccked,idperson,idpersonaccount, iddraw,idpersonaccountdraw,fnocb, idkindcb, fdbcr,     famount,frat,famountrat, fdate,fdatedue, fterm,fnote,idcurrancydue,fprcurrancydue,iduser,dateentry,idacckeddateinbank,idbank,fdateinbank) OUTPUT INSERTED.idno_cb values ((SELECT IIF(NOT MAX(idno_cb) IS NULL,MAX(idno_cb)+1,1) FROM chek where idprogramitems=@idprogramitems AND idbranch=@idbranch)
+                                                                   ,Null        ,@idbranch,@idprogramitems,@firstked,@idaccked,@idperson,  @idpersonaccount, @iddraw,1,                 @fnocb, @idkindcb, @fdbcr,   @famount,0   ,0         , @fdate,@fdatedue, @fterm,@fnote,@idcurrancydue,@fprcurrancydue,@iduser,@dateentry,@idacckeddateinbank,@idbank,@fdateinbank)"
+                                    If optfirstked1.Checked = True Then
+                                        sqlQuery = sqlQuery.Replace("@firstked", "1")
+                                    Else
+                                        sqlQuery = sqlQuery.Replace("@firstked", "0")
+                                    End If
+
+
+                                    sqlCommand1.CommandText = sqlQuery
+
+                                    If IsNumeric(idperson) = False Or fno_bank <> "" And fbank = "" Then
+                                        sw.WriteLine(vbTab & fcurpath & vbTab & fnocb & vbTab & fkind & vbTab & fno_bank & vbTab & fdate & vbTab & fno_pap & vbTab & fprcurrancy & vbTab & fdebit & vbTab & fdatedue & vbTab & fnumperson & vbTab & fvis & vbTab & fterm & vbTab & fdatedrav & vbTab & fname)
+                                    Else
+
+                                        If optdbcr1.Checked = True Then
+                                            sqlCommand1.Parameters("@idpersonaccount").Value = 1
+                                        Else
+                                            sqlCommand1.Parameters("@idpersonaccount").Value = 5
+                                        End If
+
+                                        sqlCommand1.Parameters("@idperson").Value = idperson
+
+
+                                        sqlCommand1.Parameters("@iddraw").Value = drawby
+
+                                        sqlCommand1.Parameters("@famount").Value = fdebit
+
+                                        sqlCommand1.Parameters("@fnote").Value = fname
+
+                                        sqlCommand1.Parameters("@fterm").Value = fterm
+
+                                        sqlCommand1.Parameters("@fnocb").Value = fnocb
+
+
+                                        sqlCommand1.Parameters("@fdatedue").Value = Convert.ToDateTime(fdatedue)
+                                        If fbank <> "" And fdatedrav <> "" Then
+                                            sqlCommand1.Parameters("@idacckeddateinbank").Value = idaccked
+                                            sqlCommand1.Parameters("@idbank").Value = fbank
+                                            sqlCommand1.Parameters("@fdateinbank").Value = Convert.ToDateTime(fdatedrav)
+                                        Else
+                                            sqlCommand1.Parameters("@idacckeddateinbank").Value = DBNull.Value
+                                            sqlCommand1.Parameters("@idbank").Value = DBNull.Value
+                                            sqlCommand1.Parameters("@fdateinbank").Value = DBNull.Value
+                                        End If
+                                        Dim idkindcb As Integer
+                                        If fcurpath = "شيك" Then
+                                            idkindcb = 1
+                                        Else
+                                            idkindcb = 2
+                                        End If
+                                        sqlCommand1.Parameters("@idkindcb").Value = idkindcb
+
+                                        sqlCommand1.ExecuteNonQuery()
+                                    End If
+
+
+                                End If 'end if
+
+                            Next row
+
+                            transaction.Commit()
+                            MsgBox("تمت العملية بنجاح")
+                            sw.Close()
+                            If ok1 Then
+                                MsgBox("ملف الاوراق التى لم تسجل  " & nomfile)
+                                txtmsg.Text = "افتح الملف " & nomfile
+                            End If
+                        Catch ex As Exception
+                            Try
+                                ' Attempt to roll back the transaction.
+                                transaction.Rollback()
+                                savrerr("btnchek", ex.ToString)
+
+                                MsgBox(ex.Message & " " & ex.Source)
+
+
+                            Catch ex2 As Exception
+                                ' Handles any errors that may have occurred 
+                                '  on the server that would cause the rollback to fail, 
+                                '  such as a closed connection.
+                                If (InStr(ex.ToString, "Failure creating file")) > 0 And tr = 0 Then
+                                    tr = 1
+                                    Continue While
+                                End If
+                                savrerr("btnchek2", ex2.ToString)
+
+                                MsgBox(ex2.Message & " " & ex2.Source)
+                            End Try
+
+                        End Try
+                        Exit While
+                    End Using
+
+                End While
+                connExcel.Close()
+            End If
+        Catch ex As Exception
+            savrerr("btndbcr", ex.ToString)
+            MessageBox.Show(ex.ToString)
+        End Try
+    End Sub
+
+End Class

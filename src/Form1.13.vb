@@ -1,0 +1,420 @@
+Imports System.Data.SqlClient
+Imports System.Data.OleDb
+Imports System.IO
+
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+
+#Region " Vars Deecrlaration"
+
+#End Region
+
+#Region "   form controls         Friend WithEvents"
+#End Region
+
+#Region "DB  CR Amana"
+    Private Sub btndbdueamana_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btndbdueamana.Click
+        If idprogramitemsseek.Text = "" Then
+            MsgBox("اختار النشاط")
+            cmbprogramitemsseek.Focus()
+
+            Return
+        End If
+        If idbranchseek.Text = "" Then
+            MsgBox("اختار الفرع")
+            cmbbranchseek.Focus()
+
+            Return
+        End If
+        Dim errflag As Boolean = False
+
+
+        Dim md As Integer = 0
+        Dim mname As String = ""
+        Dim tmpid As String = ""
+
+        Dim openFileDialog1 As New OpenFileDialog()
+        Dim sg As String = ""
+        Dim sk As String = ""
+        Try
+            seekdatarows(gmysqlkindperson & " where fkindperson='عميل' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+            If Not IsNothing(mseekrowdata) Then
+                If Not IsDBNull(mseekrowdata(1)) Then
+                    sk = mseekrowdata(1)
+                End If
+                mseekrowdata = Nothing
+            End If
+            ' Ordering by idgroupperson keeps the chosen group the same from run to run when
+            ' several exist.
+            seekdatarows(gmysqlgroupperson & " where idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text & " order by idgroupperson ", 2)
+            If Not IsNothing(mseekrowdata) Then
+                If Not IsDBNull(mseekrowdata(1)) Then
+                    sg = mseekrowdata(1)
+                End If
+                mseekrowdata = Nothing
+            End If
+            ' These checks run before the file dialog, so nothing is read or written unless a
+            ' user, a group and a classification exist.
+            If Giduser = "" Then
+                MsgBox("قم باضافة مستخدم جديد من الخيارات لهذا الفرع")
+                Return
+            End If
+            If sg = "" Then
+                MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
+                Return
+            End If
+            If sk = "" Then
+                MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
+                Return
+            End If
+            With openFileDialog1
+                .Filter = "Excel files(*.xls)|*.xls|files(*.xlsx)|*.xlsx|All files (*.*)|*.*"
+                .FilterIndex = 1
+                .Title = "Import data from Excel file"
+            End With
+            If (openFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK) Then
+                Dim oleDbConn As OleDbConnection
+                ' The loop runs once and ends at Exit Do. It repeats only when the handler below
+                ' sets md to 1, which forces the ACE provider on the next pass.
+                Do While True
+                    Dim FileName As String = openFileDialog1.FileName
+                    ' Jet 4.0 reads only the older .xls format; .xlsx files, and any retry, use
+                    ' ACE 12.0. HDR=Yes takes the first sheet row as column names, and IMEX=1
+                    ' reads mixed-type columns as text.
+                    If (Path.GetExtension(FileName).ToUpper = ".XLS" And md = 0) Then
+                        oleDbConn = New OleDbConnection("provider=Microsoft.Jet.OLEDB.4.0;data source='" & FileName & "';Extended Properties='Excel 8.0; HDR=Yes; IMEX=1'")
+                    Else
+                        oleDbConn = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;data source='" & FileName & "';Extended Properties='Excel 12.0; HDR=Yes; IMEX=1'")
+                    End If
+
+                    ' The condition 1=0 returns no rows, only the column names, so the layout is
+                    ' checked before the data is read. The sheet must be named Sheet1.
+                    Dim oleDbCmd As OleDbDataAdapter = _
+                               New OleDbDataAdapter("select * from [Sheet1$] where 1=0 ", oleDbConn)
+                    oleDbCmd.TableMappings.Add("Table", "Test")
+                    Dim DataTable As DataTable = New DataTable()
+                    oleDbCmd.Fill(DataTable)
+
+                    Dim dattrue As Boolean = True
+                    ' Columns are read by position. Index 1 is the paper number, 6 the remaining
+                    ' amount, 7 the due date, 8 the name, 9 the term and 10 the notes. Indexes 2
+                    ' to 5 are read unchecked as invoice, journal date, value and paid. A sheet
+                    ' with fewer than 11 columns throws here, which the outer handler catches.
+                    If LCase(DataTable.Columns(1).ColumnName) <> "رقم الورقة" Then dattrue = False
+                    If LCase(DataTable.Columns(6).ColumnName) <> "الباقى" Then dattrue = False
+                    If LCase(DataTable.Columns(7).ColumnName) <> "تاريخ الاستحقاق" Then dattrue = False
+                    If LCase(DataTable.Columns(8).ColumnName) <> "الاسـم" Then dattrue = False
+                    If LCase(DataTable.Columns(9).ColumnName) <> "شرط الدفع" Then dattrue = False
+                    If LCase(DataTable.Columns(10).ColumnName) <> "ملاحظات" Then dattrue = False
+                    If dattrue = False Then
+                        MsgBox("اعمدة جدول الاكسل غير مطابقة مع النماذج القياسى")
+                        Return
+                    End If
+                    Dim nfilename As String = ""
+                    ' For example, day 5, month 3 at 02:07 PM gives
+                    ' dbcrdue5_3_<year>_02_07_PM.txt. Colons are replaced because Windows file
+                    ' names cannot contain them. Two runs in the same minute use the same name,
+                    ' and the later file replaces the earlier one.
+                    nfilename = "dbcrdue" & DateAndTime.Now.Date.Day.ToString & "_" & DateAndTime.Month(Now) & "_" & DateAndTime.Year(Now) & "_" & DateAndTime.Now.ToString("hh:mm") & "_" & DateAndTime.Now.ToString("tt") & ".txt"
+                    nfilename = nfilename.Replace(":", "_")
+                    Dim sr As New System.IO.StreamWriter(Gcurdir & "\" & nfilename)
+                    sr.WriteLine("م" & vbTab & "رقم الورقة" & vbTab & "الفاتورة" & vbTab & "اليومية" & vbTab & "القيمة" & vbTab & "المسدد" & vbTab & "الباقى" & vbTab & "تاريخ الاستحقاق" & vbTab & "الاسـم" & vbTab & "شرط الدفع" & vbTab & "ملاحظات")
+                    Dim sqlConn As New System.Data.SqlClient.SqlConnection(conectstr)
+                    sqlConn.Open()
+                    Dim command As SqlClient.SqlCommand = sqlConn.CreateCommand()
+                    command.CommandTimeout = 300
+                    command.Parameters.AddWithValue("@iduser", Giduser)
+                    command.Parameters.AddWithValue("@dateentry", Now)
+                    Dim numb As Double = 0
+                    Dim idpaperno As String = ""
+                    Dim fkied As String = ""
+                    Dim fdate As String = ""
+
+                    Dim fdatedue As String = ""
+                    Dim fterm As String = ""
+                    Dim fnamedoc As String = ""
+                    Dim ddamana As String = ""
+                    Dim fvaldoc As String = ""
+
+
+                    oleDbCmd = New OleDbDataAdapter("select * from [Sheet1$]", oleDbConn)
+
+                    oleDbCmd.TableMappings.Add("Table", "Test")
+
+                    Dim ds As New DataSet
+                    oleDbCmd.Fill(ds)
+                    ' All inserts go through mcommand on this transaction, so either the whole
+                    ' import is committed or none of it.
+                    Using connection As New SqlConnection(conectstr)
+                        connection.Open()
+                        Dim mcommand As SqlCommand = connection.CreateCommand()
+                        mcommand.CommandTimeout = 300
+                        Dim sqlTrans As SqlTransaction
+
+                        ' Start a local transaction.
+                        sqlTrans = connection.BeginTransaction("SampleTransaction")
+
+                        ' Must assign both transaction object and connection
+                        ' to Command object for a pending local transaction
+                        Try
+                            mcommand.Connection = connection
+                            mcommand.Transaction = sqlTrans
+                            Dim cmddec As String = ""
+                            Dim x As Integer = 1
+                            Dim idaccked As Long = 0
+                            For Each row As DataRow In ds.Tables(0).Rows
+                                ' Every field is reset so that values from an earlier row never
+                                ' carry into a row with empty cells.
+                                mname = ""
+                                Gidpersonnew = ""
+                                numb = 0
+                                idpaperno = ""
+                                fkied = ""
+                                fdate = ""
+                                tmpid = ""
+                                fdatedue = ""
+
+                                fterm = ""
+                                fnamedoc = ""
+                                ddamana = ""
+                                fvaldoc = ""
+
+                                If Not IsDBNull(row(8)) Then mname = row(8).ToString()
+                                If Not IsDBNull(row(3)) Then fdate = row(3).ToString()
+                                If Not IsDBNull(row(10)) Then fnamedoc = row(10).ToString()
+
+                                If Not IsDBNull(row(1)) Then idpaperno = row(1).ToString()
+
+                                If Not IsDBNull(row(7)) Then fdatedue = row(7).ToString()
+                                If Not IsDBNull(row(9)) Then fterm = row(9).ToString()
+                                If Not IsDBNull(row(5)) Then ddamana = row(5).ToString()
+                                If Not IsDBNull(row(4)) Then fvaldoc = row(4).ToString()
+                                If Not IsDBNull(row(2)) Then fkied = row(2).ToString()
+                                fkied = Trim(fkied)
+                                ' The invoice number is appended unless it is empty or "0"; for
+                                ' example, note "رصيد" with invoice 12 becomes "رصيد الفاتورة 12".
+                                ' The result is then cut to 50 characters.
+                                If fkied <> "" And fkied <> "0" Then fnamedoc = Trim(fnamedoc) & " الفاتورة " & fkied
+                                fnamedoc = Mid(fnamedoc, 1, 50)
+                                ' When the paid column has a value, the sheet's term is replaced
+                                ' by value-(paid); for example, 1000 and 400 give "1000-(400)".
+                                ' Spaces are then removed and the text is cut to 50 characters.
+                                If ddamana <> "" Then fterm = fvaldoc & "-(" & ddamana & ")"
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = fterm.Replace(" ", "")
+                                fterm = Mid(fterm, 1, 50)
+                                fnamedoc = Trim(fnamedoc)
+                                fterm = Trim(fterm)
+                                idpaperno = Trim(idpaperno)
+                                mname = Trim(mname)
+                                If Not IsDBNull(row(6)) Then
+                                    ' If the remaining value does not parse, numb stays 0. The row
+                                    ' then fails the check below and is neither posted nor written
+                                    ' to the text file.
+                                    System.Decimal.TryParse(row(6), numb)
+                                End If
+                                ' The sheet's sign is dropped. Direction comes only from the
+                                ' optdbcr1 choice, stored in @fdbcr.
+                                If numb < 0 Then numb = Math.Abs(numb)
+                                ' A row needs a name, a due date, a journal date and a nonzero
+                                ' amount. Rows failing this are skipped silently, without a line
+                                ' in the text file.
+                                If mname <> "" And fdatedue <> "" And fdate <> "" And numb <> 0 Then
+                                    ' Everything in this block runs only for the first row that
+                                    ' passes the check above. So the journal date, the entry
+                                    ' header and the shared parameters come from that row, and
+                                    ' every due line reuses them. If no row qualifies, no entry is
+                                    ' inserted, yet the commit and the success message still
+                                    ' happen.
+                                    If x = 1 Then
+
+
+                                        mcommand.Parameters.AddWithValue("@iduser", Giduser)
+                                        mcommand.Parameters.AddWithValue("@dateentry", Now)
+                                        mcommand.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                                        mcommand.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+                                        Dim ndate As Date
+                                        ' Only the first qualifying row's dates are checked here.
+                                        ' A bad due date on a later row makes ToDateTime throw
+                                        ' further down, which rolls back the whole import.
+                                        If Not IsDate(fdate) Then
+                                            sqlTrans.Rollback()
+                                            txtmsg.Text = "التاريخ غير صحيح fdate"
+                                            Return
+                                        End If
+                                        If Not IsDate(fdatedue) Then
+                                            sqlTrans.Rollback()
+                                            txtmsg.Text = "التاريخ غير صحيح fdatedue"
+                                            Return
+                                        End If
+                                        ndate = System.Convert.ToDateTime(fdate)
+
+                                        ' This @fdate is set once, so every due line gets the
+                                        ' journal date of the first qualifying row, not its own.
+                                        mcommand.Parameters.AddWithValue("@fdate", ndate)
+                                        mcommand.Parameters.AddWithValue("@facckedcode", "")
+                                        mcommand.Parameters.AddWithValue("@faccked", "قيد افتتاحى " & btndbdueamana.Text & " " & IIf(optamana1.Checked, optamana1.Text, optamana2.Text))
+                                        mcommand.Parameters.AddWithValue("@facckedshort", "قيد افتتاحى " & btndbdueamana.Text & " " & IIf(optamana1.Checked, optamana1.Text, optamana2.Text))
+
+                                        mcommand.Parameters.AddWithValue("@fld", "dbcr")
+                                        mcommand.Parameters.AddWithValue("@autoked", TriState.True)
+
+                                        ' The entry number is MAX+1 within the same branch and
+                                        ' activity, or 1 when none exist; for example, an existing
+                                        ' maximum of 41 gives 42. OUTPUT returns the new number so
+                                        ' the due lines can refer to it.
+                                        mcommand.CommandText = "INSERT INTO accked (idbranch,idprogramitems,idaccked,facckedcode,fdate,faccked,facckedmanual,facckedshort,fld,autoked,iduser,dateentry) OUTPUT INSERTED.idaccked values (@idbranch,@idprogramitems,(SELECT IIF(NOT MAX(idaccked) IS NULL,MAX(idaccked)+1,1) FROM accked where idprogramitems=@idprogramitems AND idbranch=@idbranch),@facckedcode,@fdate,@faccked,@faccked,@facckedshort,@fld,@autoked,@iduser,@dateentry)"
+                                        Dim readerd As SqlDataReader
+                                        readerd = mcommand.ExecuteReader
+                                        If readerd.HasRows Then
+                                            readerd.Read()
+                                            idaccked = readerd.Item("idaccked")
+                                            ' Added once, so every due line of this import points
+                                            ' to the same journal entry.
+                                            mcommand.Parameters.AddWithValue("@idaccked", idaccked)
+                                            readerd.Close()
+                                        Else
+                                            readerd.Close()
+                                            sqlTrans.Rollback()
+                                            txtmsg.Text = "لم يتم تسجيل قيد"
+                                            idaccked = ""
+                                            Return
+                                        End If
+                                        ' These parameters are created once with their types; each
+                                        ' row below only sets their values.
+                                        mcommand.Parameters.Add("@idpersonaccount", SqlDbType.Int)
+
+
+                                        mcommand.Parameters.Add("@idperson", SqlDbType.BigInt)
+                                        mcommand.Parameters.Add("@famount", SqlDbType.Float)
+                                        mcommand.Parameters.Add("@fnote", SqlDbType.VarChar)
+                                        mcommand.Parameters.Add("@fterm", SqlDbType.VarChar)
+                                        mcommand.Parameters.Add("@fnocb", SqlDbType.VarChar)
+                                        mcommand.Parameters.Add("@fdatedue", SqlDbType.DateTime)
+                                        mcommand.Parameters.AddWithValue("@idcurrancydue", idcurrancyseek.Text)
+                                        mcommand.Parameters.AddWithValue("@fprcurrancydue", 1)
+                                        ' The sign of @fdbcr and the value of @idpersonaccount are
+                                        ' both chosen from optdbcr1. They must stay paired when
+                                        ' either is changed.
+                                        If optdbcr1.Checked Then
+                                            mcommand.Parameters.AddWithValue("@fdbcr", -1)
+                                        Else
+                                            mcommand.Parameters.AddWithValue("@fdbcr", 1)
+                                        End If
+
+
+                                    End If
+                                    x = 2
+                                    ' sg and sk were already required to be non-empty before the
+                                    ' file was opened, so this block always runs.
+                                    If sg <> "" Or sk <> "" Or Trim(mname) <> "" Then
+
+                                        tmpid = ""
+                                        ' Single quotes in the name are doubled so the name can
+                                        ' sit inside the SQL literal. The match is exact, within
+                                        ' the chosen branch and activity.
+                                        seekdatarows("Select fperson,idperson from person  where fperson='" & mname.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+                                        If Not IsNothing(mseekrowdata) Then
+                                            If Not IsDBNull(mseekrowdata(1)) Then
+                                                tmpid = mseekrowdata(1)
+                                                Gidpersonnew = mseekrowdata(1)
+                                            End If
+                                            mseekrowdata = Nothing
+                                        End If
+                                        ' An unknown name creates a new person in group sg with
+                                        ' classification sk. A non-numeric result sends the row to
+                                        ' the text file instead of posting it.
+                                        If tmpid = "" And Trim(mname) <> "" Then
+
+                                            Gidpersonnew = addeditperson(txtmsg, Me, sg, "", "", "", "", "", "", "", "", sk, "", Trim(mname), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                        End If
+                                        tmpid = Gidpersonnew
+                                    End If
+                                    ' The due number is MAX+1 per branch and activity, computed
+                                    ' inside the same transaction as the entry.
+                                    cmddec = "INSERT INTO dbcrdue (iddue,idcentercost, idbranch,idprogramitems,  firstked, idaccked, idperson, idpersonaccount, fdate, fdatedue,  famountdue, frat, famountrat, fdbcr, idcurrancydue, fprcurrancydue,iduser,dateentry)  OUTPUT INSERTED.iddue values ((SELECT IIF(NOT MAX(iddue) IS NULL,MAX(iddue)+1,1) FROM dbcrdue where idprogramitems=@idprogramitems AND idbranch=@idbranch)
+                                                                   ,Null        ,@idbranch,@idprogramitems,  @firstked ,@idaccked,@idperson,@idpersonaccount,@fdate,@fdatedue, @famount,  0  ,0         ,@fdbcr,@idcurrancydue,@fprcurrancydue,@iduser,@dateentry)"
+
+                                    ' cmddec is rebuilt for every row, so the @firstked
+                                    ' placeholder is always present when it is replaced by the
+                                    ' literal 1 or 0.
+                                    If optfirstked1.Checked Then
+                                        cmddec = cmddec.Replace("@firstked", "1")
+                                    Else
+                                        cmddec = cmddec.Replace("@firstked", "0")
+                                    End If
+
+                                    mcommand.CommandText = cmddec
+
+                                    ' Rows without a numeric person id are logged in the same
+                                    ' column order as the header line. The amount logged is the
+                                    ' absolute value.
+                                    If Not IsNumeric(tmpid) Then
+                                        sr.WriteLine(vbTab & idpaperno & vbTab & fkied & vbTab & fdate & vbTab & fvaldoc & vbTab & ddamana & vbTab & numb & vbTab & fdatedue & vbTab & mname & vbTab & fterm & vbTab & fnamedoc)
+                                    Else
+
+                                        If optdbcr1.Checked Then
+                                            mcommand.Parameters("@idpersonaccount").Value = 1
+                                        Else
+                                            mcommand.Parameters("@idpersonaccount").Value = 5
+                                        End If
+                                        mcommand.Parameters("@idperson").Value = tmpid
+                                        mcommand.Parameters("@famount").Value = numb
+                                        mcommand.Parameters("@fnote").Value = fnamedoc
+                                        mcommand.Parameters("@fterm").Value = fterm
+                                        mcommand.Parameters("@fnocb").Value = idpaperno
+                                        mcommand.Parameters("@fdatedue").Value = System.Convert.ToDateTime(fdatedue)
+                                        mcommand.ExecuteNonQuery()
+                                    End If
+                                End If
+                            Next
+                            ' Attempt to commit the transaction.
+                            sqlTrans.Commit()
+
+                            MsgBox("تمت العملية بنجاح")
+
+                            sr.Close()
+                            If errflag = True Then
+                                MsgBox("ملف الايصالات التى لم تسجل  " & nfilename)
+                                txtmsg.Text = "افتح الملف " & nfilename
+                            End If
+                        Catch ex As Exception
+                            Try
+                                ' Attempt to roll back the transaction.
+                                sqlTrans.Rollback()
+                                savrerr("btndbcrdue", ex.ToString())
+                                MsgBox(ex.Message & " " & ex.Source)
+
+                            Catch ex1 As Exception
+                                ' Handles any errors that may have occurred on the
+                                ' server that would cause the rollback to fail, such as
+                                ' a closed connection.
+
+                                If InStr(ex.ToString(), "Failure creating file") > 0 And md = 0 Then
+                                    md = 1
+                                    GoTo nextmd
+                                End If
+                                savrerr("btndbcrdue2", ex1.ToString())
+                                MsgBox(ex1.Message & " " & ex1.Source)
+                            End Try
+                        End Try
+                    End Using
+                    Exit Do
+nextmd:
+                Loop
+                ' This closes only the connection from the last pass of the loop.
+                oleDbConn.Close()
+
+            End If
+        Catch ex As Exception
+            savrerr("btndbcr", ex.ToString())
+            MessageBox.Show(ex.ToString())
+        End Try
+
+    End Sub
+#End Region
+End Class
