@@ -369,6 +369,27 @@ Partial Public Class Form1
 
         End If
     End Sub
+    Private Sub btncreate_Click(sender As Object, e As EventArgs) Handles btncreate.Click
+        ' Runs the batches of structure.sql (beside the exe, separated by lines GO) one by one on
+        ' the chosen database. A batch whose table is already there fails and is skipped.
+        On Error Resume Next
+        Dim lconn1 As New SqlConnection(conectstr)
+        lconn1.Open()
+        Dim command As SqlCommand
+        command = lconn1.CreateCommand()
+        command.CommandTimeout = 300
+        command.Connection = lconn1
+        command.CommandText = "USE [" & cmbdata.Text.Replace("]", "]]") & "]"
+        command.ExecuteNonQuery()
+        For Each mbatch As String In Regex.Split(File.ReadAllText(Path.Combine(Application.StartupPath, "structure.sql")), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+            If Trim(mbatch) <> "" Then
+                command.CommandText = mbatch
+                command.ExecuteNonQuery()
+            End If
+        Next
+        lconn1.Close()
+        MsgBox("تمت العملية " & btncreate.Text)
+    End Sub
     Private Sub lblprogramitemsseek_Click(sender As Object, e As EventArgs) Handles lblprogramitemsseek.Click
     End Sub
 

@@ -237,6 +237,13 @@ where  programitems.fvis=1 "
     End Sub
 
 
+    Private Sub btnserverok_Click(sender As System.Object, e As System.EventArgs) Handles btnserverok.Click
+        btnrun.Visible = True
+        btncreate.Visible = True
+        btncert.Visible = True
+        btnment.Visible = True
+    End Sub
+
     ''' <summary>
     ''' This reruns the same server check that runs at load, after the server name has been edited.
     ''' </summary>
