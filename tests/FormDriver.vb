@@ -23,6 +23,26 @@ Public Class FormDriver
         Directory.CreateDirectory(Path.Combine(Folder, "c:", "logs"))
     End Sub
 
+    ''' <summary>Makes the example databases in Folder: al2026.mdf and datachang.mdf, each the
+    ''' structure with the rows of tests/data/customer.sql or datachang.sql.</summary>
+    Public Sub MakeExample(Optional withDatachang As Boolean = True)
+        Dim structureFile = Path.Combine(SqlServerStandIn.RepoRoot, "src", "structure.sql")
+        SqlServerStandIn.Script(Path.Combine(Folder, "al2026.mdf"), structureFile, "customer.sql")
+        If withDatachang Then SqlServerStandIn.Script(Path.Combine(Folder, "datachang.mdf"), structureFile, "datachang.sql")
+    End Sub
+
+    ''' <summary>The name the program gives the database of Folder's al2026.mdf.</summary>
+    Public ReadOnly Property DatabaseName As String
+        Get
+            Return Path.Combine(Folder, "al2026").Substring(1)
+        End Get
+    End Property
+
+    ''' <summary>Rows of a query on the database of the started program.</summary>
+    Public Function Rows(sqlText As String) As List(Of Object())
+        Return SqlServerStandIn.Query(Form.Gserverinstantpass, DatabaseName, sqlText)
+    End Function
+
     ''' <summary>Shows a new Form1 started in Folder; its Load runs before this returns.</summary>
     Public Sub Start()
         Environment.CurrentDirectory = Folder
@@ -30,6 +50,11 @@ Public Class FormDriver
         Form = New Form1()
         Form.Show()
         Application.DoEvents()
+    End Sub
+
+    ''' <summary>A key typed into a control: its KeyPress event, as the keyboard raises it.</summary>
+    Public Sub Press(c As Control, key As Char)
+        c.GetType().GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {New KeyPressEventArgs(key)})
     End Sub
 
     Public Function LogFiles(tag As String) As String()
