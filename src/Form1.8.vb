@@ -381,7 +381,7 @@ Partial Public Class Form1
         command.Connection = lconn1
         command.CommandText = "USE [" & cmbdata.Text.Replace("]", "]]") & "]"
         command.ExecuteNonQuery()
-        For Each mbatch As String In Regex.Split(File.ReadAllText(Path.Combine(Application.StartupPath, "structure.sql")), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+        For Each mbatch As String In Regex.Split(File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(Form1).Assembly.Location), "structure.sql")), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
             If Trim(mbatch) <> "" Then
                 command.CommandText = mbatch
                 command.ExecuteNonQuery()

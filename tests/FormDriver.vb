@@ -1,7 +1,6 @@
 Imports System.Reflection
 Imports WindowsApplication1
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Starts Form1 as the program does, from a lowercase start folder of the test's own (with the

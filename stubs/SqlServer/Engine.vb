@@ -19,6 +19,9 @@ Partial Public Class Engine
     Private ReadOnly db As SqliteConnection
     Private ReadOnly gate As New Object()
     Public SaPassword As String
+    ''' <summary>Where each failed statement is written with its error, when set.</summary>
+    Public ErrorLog As String
+    Private ReadOnly Trace As Boolean = Environment.GetEnvironmentVariable("SQLSERVER_STANDIN_TRACE") = "1"
     Private ReadOnly schemas As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly tableCache As New Dictionary(Of String, HashSet(Of String))
 
@@ -148,14 +151,15 @@ Partial Public Class Engine
             r.ErrorMessage = ex.Message
             Return r
         End If
-        Dim m = If(TypeOf ex Is SqliteException, CType(ex, SqliteException).Message.Replace("SQLite Error " & CType(ex, SqliteException).SqliteErrorCode & ": ", "").Trim("'"c, " "c), ex.Message)
+        Dim m = ex.Message
+        If TypeOf ex Is SqliteException Then m = Text.RegularExpressions.Regex.Replace(m, "^SQLite Error \d+: '(.*)'\.?$", "$1", Text.RegularExpressions.RegexOptions.Singleline)
         Dim name = Text.RegularExpressions.Regex.Replace(m.Substring(m.IndexOf(":"c) + 1).Trim(), "^db\d+\.|^main\.", "")
         If m.StartsWith("no such table") Then
             r.ErrorNumber = 208 : r.ErrorMessage = "Invalid object name '" & name & "'."
         ElseIf m.StartsWith("no such column") Then
             r.ErrorNumber = 207 : r.ErrorMessage = "Invalid column name '" & name & "'."
         ElseIf m.Contains("already exists") Then
-            r.ErrorNumber = 2714 : r.ErrorMessage = "There is already an object named '" & m.Split(" "c)(1) & "' in the database."
+            r.ErrorNumber = 2714 : r.ErrorMessage = "There is already an object named '" & m.Split(" "c)(1).Trim("["c, "]"c) & "' in the database."
         ElseIf m.StartsWith("duplicate column name") Then
             r.ErrorNumber = 2705 : r.ErrorMessage = "Column names in each table must be unique. Column name '" & name & "' is specified more than once."
         ElseIf m.StartsWith("UNIQUE constraint failed") Then
@@ -183,9 +187,11 @@ Partial Public Class Engine
                 Return RunNode(If(v = 1, n.ThenNode, n.ElseNode), ps, session, results)
             End If
             results.Add(RunStatement(n.Tokens, ps, session))
+            If Trace AndAlso ErrorLog IsNot Nothing Then File.AppendAllText(ErrorLog, "ok " & results.Last().RowCount & ": " & Sql.Join(n.Tokens) & Environment.NewLine)
             Return True
         Catch ex As Exception
             results.Add(ErrorResult(ex))
+            If ErrorLog IsNot Nothing Then File.AppendAllText(ErrorLog, DateTime.Now.ToString("s") & " " & results.Last().ErrorMessage & Environment.NewLine & Sql.Join(If(n.Tokens, n.Condition)) & Environment.NewLine)
             Return False
         End Try
     End Function
@@ -326,12 +332,7 @@ Partial Public Class Engine
 
     Private Sub SaveProcedure(toks As List(Of Token), session As Session)
         Dim schema = SchemaOf(session.Database)
-        Dim i = 2
-        Dim name = ""
-        While i < toks.Count AndAlso (toks(i).IsName OrElse toks(i).Text = ".")
-            If toks(i).IsName Then name = toks(i).Name
-            i += 1
-        End While
+        Dim name = TableName(toks, 2)
         Run("CREATE TABLE IF NOT EXISTS " & schema & ".sys_procedures (name TEXT PRIMARY KEY COLLATE NOCASE, definition TEXT)")
         tableCache.Remove(schema)
         Dim exists = Scalar("SELECT 1 FROM " & schema & ".sys_procedures WHERE name = @n", New Dictionary(Of String, Object) From {{"@n", name}}) IsNot Nothing
@@ -376,11 +377,13 @@ Partial Public Class Engine
         Return r
     End Function
 
+    ''' <summary>The last part of a dotted name starting at i; i ends after it.</summary>
     Private Shared Function TableName(toks As List(Of Token), ByRef i As Integer) As String
         Dim name = ""
-        While i < toks.Count AndAlso (toks(i).IsName OrElse toks(i).Text = ".")
-            If toks(i).IsName Then name = toks(i).Name
+        While i < toks.Count AndAlso toks(i).IsName
+            name = toks(i).Name
             i += 1
+            If i + 1 < toks.Count AndAlso toks(i).Text = "." Then i += 1 Else Exit While
         End While
         Return name
     End Function

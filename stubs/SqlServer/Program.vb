@@ -1,7 +1,8 @@
 ' Stand-in for SQL Server (the program's ".\SQLAPPSRV" instance), for running and testing the
 ' program where SQL Server is not to be had. Server mode:
 '   SqlServer --port 14330 --master <folder> --sa-password <first sa password> [--instance SQLAPPSRV]
-' keeps its master in <folder> and each attached database as the SQLite file at its .mdf path.
+' keeps its master in <folder> (with errors.log: each failed statement and its error) and each
+' attached database as the SQLite file at its .mdf path.
 ' Script mode, like sqlcmd -i:
 '   SqlServer --script <file.sql> [--script <file2.sql>] --database <file.mdf>
 ' runs the GO-separated batches of each file against that database file (made when missing).
@@ -35,7 +36,8 @@ Module Program
         End If
         Dim master = opt("--master", "master")
         Directory.CreateDirectory(master)
-        Dim server As New TdsServer(New Engine(Path.Combine(master, "master.db"), opt("--sa-password", "")), CInt(opt("--port", "14330")), opt("--instance", "SQLAPPSRV"))
+        Dim engine0 As New Engine(Path.Combine(master, "master.db"), opt("--sa-password", "")) With {.ErrorLog = Path.Combine(master, "errors.log")}
+        Dim server As New TdsServer(engine0, CInt(opt("--port", "14330")), opt("--instance", "SQLAPPSRV"))
         server.Run()
         Return 0
     End Function

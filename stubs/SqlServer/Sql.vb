@@ -198,7 +198,7 @@ Public Module Sql
         If t.Is("SET") Then
             Return pos + 1 < tokens.Count AndAlso tokens(pos + 1).Is(SetOptions) AndAlso Not first.Is("ALTER")
         End If
-        If t.Is("DELETE", "UPDATE", "INSERT") AndAlso prev.Is("ON", "FOR", "AFTER", "INSTEAD") Then Return False
+        If t.Is("DELETE", "UPDATE", "INSERT") AndAlso prev.Is("ON", "FOR", "AFTER", "INSTEAD") AndAlso first.Is("CREATE", "ALTER") Then Return False
         If t.Is("ROLLBACK") AndAlso prev.Is("WITH") Then Return False
         If t.Is("ELSE", "END") AndAlso stmt.Any(Function(x) x.Is("CASE")) AndAlso CaseOpen(stmt) Then Return False
         Return True

@@ -14,6 +14,7 @@ Partial Public Class Engine
         If t(0).Is("INSERT") Then t = InsertOutput(t)
         If t(0).Is("UPDATE") Then t = UpdateFrom(t)
         If t(0).Is("DELETE") Then t = DeleteFrom(t)
+        t = CompoundParens(t)
         t = TopToLimit(t)
         t = ConvertCalls(t)
         t = Concatenation(t)
@@ -50,12 +51,24 @@ Partial Public Class Engine
         Dim schema = SchemaOf(session.Database)
         If schema = "main" Then Return r
         Dim tbls = Tables(schema)
+        ' A table of the session's database is named with its schema where a table stands: after
+        ' FROM, JOIN, INTO, UPDATE, TABLE, DELETE, or a comma of a FROM list.
         Dim q As New List(Of Token)
+        Dim fromList As New Stack(Of Boolean)
+        fromList.Push(False)
         For i = 0 To r.Count - 1
             Dim t = r(i)
             Dim prev = If(i > 0, r(i - 1), O(""))
             Dim nextTok = If(i + 1 < r.Count, r(i + 1), O(""))
-            If t.IsName AndAlso tbls.Contains(t.Name) AndAlso prev.Text <> "." AndAlso Not prev.Is("AS") AndAlso (nextTok.Text <> "(" OrElse prev.Is("INTO")) Then
+            If t.Text = "(" Then fromList.Push(False)
+            If t.Text = ")" AndAlso fromList.Count > 1 Then fromList.Pop()
+            If t.Is("FROM") Then
+                fromList.Pop() : fromList.Push(True)
+            ElseIf t.Is("WHERE", "GROUP", "ORDER", "HAVING", "UNION", "EXCEPT", "INTERSECT", "ON", "SET", "JOIN", "VALUES", "SELECT", "OUTPUT") Then
+                fromList.Pop() : fromList.Push(False)
+            End If
+            Dim tablePlace = prev.Is("FROM", "JOIN", "INTO", "UPDATE", "TABLE", "DELETE") OrElse (prev.Text = "," AndAlso fromList.Peek())
+            If t.IsName AndAlso tablePlace AndAlso nextTok.Text <> "." AndAlso tbls.Contains(t.Name) Then
                 q.Add(W(schema))
                 q.Add(O("."))
             End If
@@ -66,6 +79,16 @@ Partial Public Class Engine
 
     ''' <summary>INSERT ... OUTPUT INSERTED.c [AS n] VALUES|SELECT ... becomes ... RETURNING c [AS n].</summary>
     Private Shared Function InsertOutput(t As List(Of Token)) As List(Of Token)
+        ' The column list names its columns without their table.
+        Dim open = t.FindIndex(Function(x) x.Text = "(")
+        If open > 0 AndAlso Not t.Take(open).Any(Function(x) x.Is("SELECT", "VALUES")) Then
+            Dim close = Sql.CloseOf(t, open)
+            Dim cols = t.GetRange(open, close - open + 1)
+            For k = cols.Count - 2 To 1 Step -1
+                If cols(k).Text = "." Then cols.RemoveRange(k - 1, 2)
+            Next
+            t = t.Take(open).Concat(cols).Concat(t.Skip(close + 1)).ToList()
+        End If
         Dim o = Sql.FindTop(t, 0, "OUTPUT")
         If o < 0 Then Return t
         Dim e = Sql.FindTop(t, o, "VALUES", "SELECT")
@@ -81,7 +104,9 @@ Partial Public Class Engine
 
     ''' <summary>Finds the FROM item that is the target (by name or aliasName): its table tokens and
     ''' the name that stands for it in the FROM.</summary>
-    Private Shared Function FindTarget(sources As List(Of Token), target As String, ByRef table As List(Of Token), ByRef aliasName As String) As Boolean
+    Private Shared Function FindTarget(sources As List(Of Token), targetTokens As List(Of Token), ByRef table As List(Of Token), ByRef aliasName As String) As Boolean
+        Dim target = targetTokens.Last().Name
+        Dim targetSchema = If(targetTokens.Count > 2, targetTokens(0).Name, "")
         Dim d = 0
         For i = 0 To sources.Count - 1
             Dim s = sources(i)
@@ -93,7 +118,8 @@ Partial Public Class Engine
             Dim j = i + 1
             If j < sources.Count AndAlso sources(j).Is("AS") Then j += 1
             Dim aliasTok = If(j < sources.Count AndAlso sources(j).IsName AndAlso Not sources(j).Is("JOIN", "LEFT", "RIGHT", "INNER", "OUTER", "CROSS", "FULL", "ON", "WHERE", "GROUP", "ORDER"), sources(j).Name, Nothing)
-            If String.Equals(s.Name, target, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(aliasTok, target, StringComparison.OrdinalIgnoreCase) Then
+            Dim sameSchema = String.Equals(If(startI < i, sources(startI).Name, ""), targetSchema, StringComparison.OrdinalIgnoreCase)
+            If (sameSchema AndAlso String.Equals(s.Name, target, StringComparison.OrdinalIgnoreCase)) OrElse String.Equals(aliasTok, target, StringComparison.OrdinalIgnoreCase) Then
                 If startI > 0 AndAlso sources(startI - 1).Is("AS") Then Continue For
                 table = sources.GetRange(startI, i - startI + 1)
                 aliasName = If(aliasTok, s.Name)
@@ -132,7 +158,7 @@ Partial Public Class Engine
         Dim sources = t.GetRange(fromI + 1, If(whereI >= 0, whereI, t.Count) - fromI - 1)
         Dim cond = If(whereI >= 0, t.Skip(whereI + 1).ToList(), New List(Of Token) From {New Token(TokenKind.Num, "1")})
         Dim table As List(Of Token) = Nothing, aliasName As String = Nothing
-        If Not FindTarget(sources, target.Last().Name, table, aliasName) Then
+        If Not FindTarget(sources, target, table, aliasName) Then
             ' The target is not among the sources: SQLite's own UPDATE ... FROM does it.
             Return t
         End If
@@ -170,7 +196,7 @@ Partial Public Class Engine
         Dim sources = t.GetRange(fromI + 1, If(whereI >= 0, whereI, t.Count) - fromI - 1)
         Dim cond = If(whereI >= 0, t.Skip(whereI + 1).ToList(), New List(Of Token) From {New Token(TokenKind.Num, "1")})
         Dim table As List(Of Token) = Nothing, aliasName As String = Nothing
-        If Not FindTarget(sources, t(fromI - 1).Name, table, aliasName) Then Return t
+        If Not FindTarget(sources, t.GetRange(i, fromI - i), table, aliasName) Then Return t
         Dim r As New List(Of Token) From {W("DELETE"), W("FROM")}
         r.AddRange(table)
         r.AddRange({W("WHERE"), W("rowid"), W("IN"), O("("), W("SELECT"), W("[" & aliasName & "]"), O("."), W("rowid"), W("FROM")})
@@ -179,6 +205,32 @@ Partial Public Class Engine
         r.AddRange(cond)
         r.Add(O(")"))
         Return r
+    End Function
+
+    ''' <summary>A parenthesized SELECT that is a member of UNION/EXCEPT/INTERSECT becomes
+    ''' SELECT * FROM (...), and doubled parentheses around a query lose one pair.</summary>
+    Private Shared Function CompoundParens(t As List(Of Token)) As List(Of Token)
+        Dim changed = True
+        While changed
+            changed = False
+            For p = 1 To t.Count - 2
+                If t(p).Text <> "(" OrElse Not (t(p + 1).Is("SELECT") OrElse t(p + 1).Text = "(") Then Continue For
+                Dim c = Sql.CloseOf(t, p)
+                Dim nextTok = If(c + 1 < t.Count, t(c + 1), O(""))
+                If Not t(p - 1).Is("FROM") AndAlso (t(p - 1).Is("UNION", "ALL", "EXCEPT", "INTERSECT") OrElse nextTok.Is("UNION", "EXCEPT", "INTERSECT")) Then
+                    t.InsertRange(p, {W("SELECT"), O("*"), W("FROM")})
+                    changed = True
+                    Exit For
+                End If
+                If t(p + 1).Text = "(" AndAlso Sql.CloseOf(t, p + 1) = c - 1 Then
+                    t.RemoveAt(c)
+                    t.RemoveAt(p)
+                    changed = True
+                    Exit For
+                End If
+            Next
+        End While
+        Return t
     End Function
 
     ''' <summary>SELECT [DISTINCT] TOP n ... becomes SELECT ... LIMIT n at the end of that SELECT.</summary>
