@@ -419,6 +419,7 @@ Partial Public Class Form1
 
                                     If IsNumeric(idperson) = False Or fno_bank <> "" And fbank = "" Then
                                         sw.WriteLine(vbTab & fcurpath & vbTab & fnocb & vbTab & fkind & vbTab & fno_bank & vbTab & fdate & vbTab & fno_pap & vbTab & fprcurrancy & vbTab & fdebit & vbTab & fdatedue & vbTab & fnumperson & vbTab & fvis & vbTab & fterm & vbTab & fdatedrav & vbTab & fname)
+                                        ok1 = True
                                     Else
 
                                         If optdbcr1.Checked = True Then

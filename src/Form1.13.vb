@@ -355,6 +355,7 @@ Partial Public Class Form1
                                     ' absolute value.
                                     If Not IsNumeric(tmpid) Then
                                         sr.WriteLine(vbTab & idpaperno & vbTab & fkied & vbTab & fdate & vbTab & fvaldoc & vbTab & ddamana & vbTab & numb & vbTab & fdatedue & vbTab & mname & vbTab & fterm & vbTab & fnamedoc)
+                                        errflag = True
                                     Else
 
                                         If optdbcr1.Checked Then

@@ -65,8 +65,8 @@ Public Class FormDriver
             If f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
                 f.Close()
-            ElseIf f.Text = "Open" AndAlso f.GetType().Name = "DialogForm" Then
-                Dim box = AllControls(f).OfType(Of ComboBox)().First(Function(c) c.Visible)
+            ElseIf f.GetType().Name = "DialogForm" Then
+                Dim box = AllControls(f).OfType(Of ComboBox)().Where(Function(c) c.Visible AndAlso c.GetType() Is GetType(ComboBox)).OrderBy(Function(c) c.Top).First()
                 box.Text = If(FilesToOpen.Count > 0, FilesToOpen.Dequeue(), "")
                 AllControls(f).OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
             End If

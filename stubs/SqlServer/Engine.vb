@@ -485,7 +485,8 @@ Partial Public Class Engine
                 res.Columns = New List(Of String)
                 Dim decl As New List(Of String)
                 For i = 0 To r.FieldCount - 1
-                    res.Columns.Add(r.GetName(i))
+                    ' A column without a name (an expression) has an empty name, as on SQL Server.
+                    res.Columns.Add(If(Text.RegularExpressions.Regex.IsMatch(r.GetName(i), "^[\w@#$]{1,128}$"), r.GetName(i), ""))
                     Dim d = ""
                     Try
                         d = r.GetDataTypeName(i)
