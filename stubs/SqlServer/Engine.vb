@@ -192,7 +192,8 @@ Partial Public Class Engine
         Catch ex As Exception
             results.Add(ErrorResult(ex))
             If ErrorLog IsNot Nothing Then File.AppendAllText(ErrorLog, DateTime.Now.ToString("s") & " " & results.Last().ErrorMessage & Environment.NewLine & Sql.Join(If(n.Tokens, n.Condition)) & Environment.NewLine)
-            Return False
+            ' As on SQL Server, a failed statement ends only itself; a missing database ends the batch.
+            Return results.Last().ErrorNumber <> 911
         End Try
     End Function
 

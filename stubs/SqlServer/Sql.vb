@@ -200,6 +200,8 @@ Public Module Sql
         End If
         If t.Is("DELETE", "UPDATE", "INSERT") AndAlso prev.Is("ON", "FOR", "AFTER", "INSTEAD") AndAlso first.Is("CREATE", "ALTER") Then Return False
         If t.Is("ROLLBACK") AndAlso prev.Is("WITH") Then Return False
+        ' ALTER TABLE t DROP ... / ALTER COLUMN ...: the action belongs to the ALTER TABLE.
+        If t.Is("DROP", "ALTER") AndAlso first.Is("ALTER") AndAlso stmt.Count > 1 AndAlso stmt(1).Is("TABLE") AndAlso Not stmt.Skip(2).Any(Function(x) x.Is("DROP", "ADD", "ALTER")) Then Return False
         If t.Is("ELSE", "END") AndAlso stmt.Any(Function(x) x.Is("CASE")) AndAlso CaseOpen(stmt) Then Return False
         Return True
     End Function

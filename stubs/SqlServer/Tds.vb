@@ -214,8 +214,9 @@ Public Class TdsServer
         For Each res In results
             If res.ErrorMessage IsNot Nothing Then
                 w.ErrorToken(res.ErrorNumber, 1, 16, res.ErrorMessage)
+                w.Done(3, 0, If(inProc, &HFF, &HFD))
                 failed = True
-                Exit For
+                Continue For
             End If
             If res.Columns IsNot Nothing Then w.Table(res)
             w.Done(If(res.RowCount >= 0, &H11, 1), res.RowCount, If(inProc, &HFF, &HFD))
