@@ -140,4 +140,173 @@ Partial Public Class Form1
             MessageBox.Show(ex.ToString)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Imports items from Sheet1, whose columns are those of enum_defsanf in that order. For each
+    ''' row with a name the kind, name, colour, size and farz are found or added ("*" for an absent
+    ''' colour, size or farz, as btngard looks them up), the companies are persons of the supplier
+    ''' kind, insertintomain_det_units stores the item with its units, prices and the G settings of
+    ''' the row, and savecodes stores its codes.
+    ''' </summary>
+    Private Sub btnimportfromexcel_Click(sender As Object, e As EventArgs) Handles btnimportfromexcel.Click
+        If idprogramitemsseek.Text = "" Then
+            MsgBox("اختار النشاط")
+            cmbprogramitemsseek.Focus()
+            Exit Sub
+        End If
+        If idbranchseek.Text = "" Then
+            MsgBox("اختار الفرع")
+            cmbbranchseek.Focus()
+            Exit Sub
+        End If
+        Dim trycount As Integer = 0
+        Dim type_personmore As String = ""
+        seekdatarows(gmysqlkindperson & " where fkindperson='مورد' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then type_personmore = mseekrowdata(1)
+        mseekrowdata = Nothing
+        Dim idgr As String = ""
+        seekdatarows(gmysqlgroupperson & " where idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text & " order by idgroupperson ", 2)
+        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then idgr = mseekrowdata(1)
+        mseekrowdata = Nothing
+        If Giduser = "" Then
+            MsgBox("قم باضافة مستخدم جديد من الخيارات لهذا الفرع")
+            Exit Sub
+        End If
+        If idgr = "" Then
+            MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
+            Exit Sub
+        End If
+        If type_personmore = "" Then
+            MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
+            Exit Sub
+        End If
+        Dim OpenFileDialog1 As New OpenFileDialog()
+        With OpenFileDialog1
+            .Filter = "Excel files(*.xls)|*.xls|files(*.xlsx)|*.xlsx|All files (*.*)|*.*"
+            .FilterIndex = 1
+            .Title = "Import data from Excel file"
+        End With
+        Try
+            If OpenFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                Dim filepath1 As String = OpenFileDialog1.FileName
+                While True
+                    Dim ocn As OleDbConnection
+                    If Path.GetExtension(filepath1).ToUpper = ".XLS" And trycount = 0 Then
+                        ocn = New OleDbConnection("provider=Microsoft.Jet.OLEDB.4.0;data source='" & filepath1 & "';Extended Properties='Excel 8.0; HDR=Yes; IMEX=1'")
+                    Else
+                        ocn = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;data source='" & filepath1 & "';Extended Properties='Excel 12.0; HDR=Yes; IMEX=1'")
+                    End If
+                    Dim oda As New OleDbDataAdapter("select * from [Sheet1$] where 1=0 ", ocn)
+                    oda.TableMappings.Add("Table", "Test")
+                    Dim dsxcel As New DataTable()
+                    Try
+                        oda.Fill(dsxcel)
+                    Catch ex As Exception
+                        ' An .xls file that Jet cannot open is read once more through ACE.
+                        If InStr(ex.ToString, "Failure creating file") > 0 And trycount = 0 Then
+                            trycount = 1
+                            Continue While
+                        End If
+                        Throw
+                    End Try
+                    ' The columns are checked by position against the names of enum_defsanf.
+                    Dim ff1 As Boolean = True
+                    For Each mname As String In [Enum].GetNames(GetType(enum_defsanf))
+                        If mname = "fcount" Then Continue For
+                        Dim mcol As Integer = [Enum].Parse(GetType(enum_defsanf), mname)
+                        If dsxcel.Columns.Count <= mcol OrElse LCase(dsxcel.Columns(mcol).ColumnName) <> LCase(mname) Then ff1 = False
+                    Next
+                    If ff1 = False Then
+                        MsgBox("اعمدة جدول الاكسل غير مطابقة مع النماذج القياسى")
+                        Exit Sub
+                    End If
+                    oda = New OleDbDataAdapter("select * from [Sheet1$]", ocn)
+                    oda.TableMappings.Add("Table", "Test")
+                    Dim ds As New DataSet()
+                    oda.Fill(ds)
+                    For Each r As DataRow In ds.Tables(0).Rows
+                        Dim mcell = Function(mcol As enum_defsanf) If(IsDBNull(r(mcol)), "", Trim(r(mcol).ToString))
+                        Dim mnum = Function(mcol As enum_defsanf) Val(mcell(mcol))
+                        Dim mflag = Function(mcol As enum_defsanf) mcell(mcol) = "1" Or LCase(mcell(mcol)) = "true"
+                        If mcell(enum_defsanf.name) = "" Then Continue For
+                        ' The settings and prices of this row only.
+                        Gfmodel = mcell(enum_defsanf.nomodel)
+                        Gtaxp = mnum(enum_defsanf.taxprcent)
+                        Gfqunit1_max = mnum(enum_defsanf.qu_max)
+                        Gfqunit1_min = mnum(enum_defsanf.qu_min)
+                        Galarm_s = mflag(enum_defsanf.alarm)
+                        Gftxtalarm_s = mcell(enum_defsanf.txtalarm)
+                        Gpdis_w = mnum(enum_defsanf.vaw)
+                        Gefect_w = mcell(enum_defsanf.efectw)
+                        Gpdis_s1 = mnum(enum_defsanf.vas)
+                        Gefect_s = mcell(enum_defsanf.efects)
+                        Gfnote = mcell(enum_defsanf.REMm)
+                        Gexpdate = mflag(enum_defsanf.da_expopt)
+                        mpr_r1un1 = mnum(enum_defsanf.pr_run1)
+                        mpr_r2un1 = mnum(enum_defsanf.pr_r2un1)
+                        mpr_r3un1 = mnum(enum_defsanf.pr_r3un1)
+                        mpr_r4un1 = mnum(enum_defsanf.pr_r4un1)
+                        mpr_r5un1 = mnum(enum_defsanf.pr_r5un1)
+                        mpr_marketun1 = mnum(enum_defsanf.pr_s)
+                        mpr_r1un2 = mnum(enum_defsanf.pr_run2)
+                        mpr_r2un2 = mnum(enum_defsanf.pr_r2un2)
+                        mpr_r3un2 = mnum(enum_defsanf.pr_r3un2)
+                        mpr_r4un2 = mnum(enum_defsanf.pr_r4un2)
+                        mpr_r5un2 = mnum(enum_defsanf.pr_r5un2)
+                        mpr_marketun2 = mnum(enum_defsanf.pr_s2)
+                        mpr_r1un3 = mnum(enum_defsanf.pr_run3)
+                        ' The companies are persons of the supplier kind, added when missing.
+                        Dim mcompanies(2) As String
+                        Dim mcompanycols() As enum_defsanf = {enum_defsanf.company, enum_defsanf.company2, enum_defsanf.company3}
+                        For i As Integer = 0 To 2
+                            mcompanies(i) = ""
+                            Dim mcompany As String = mcell(mcompanycols(i))
+                            If mcompany = "" Then Continue For
+                            Dim lblperson As New Label
+                            seekid("person", "fperson", mcompany, "", "", lblperson, "idperson", " and idprogramitems=" & idprogramitemsseek.Text & " and idbranch=" & idbranchseek.Text)
+                            mcompanies(i) = lblperson.Text
+                            If mcompanies(i) = "" Then
+                                mcompanies(i) = addeditperson(txtmsg, Me, idgr, "", "", "", "", "", "", "", "", type_personmore, "", mcompany, "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "-", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                            End If
+                        Next
+                        Gidpersonnew = mcompanies(0)
+                        Gidpersonnew2 = mcompanies(1)
+                        Gidpersonnew3 = mcompanies(2)
+                        ' "لا", blank or "0" means the attribute is absent and is stored as "*".
+                        Dim mparts() As String = {mcell(enum_defsanf.color), mcell(enum_defsanf.size), mcell(enum_defsanf.farz)}
+                        For i As Integer = 0 To 2
+                            If mparts(i) = "لا" Or mparts(i) = "" Or mparts(i) = "0" Then mparts(i) = "*"
+                        Next
+                        Dim idkind As String = "", idname As String = "", idcolor As String = "", idsize As String = "", idfarz As String = ""
+                        savenew("kind", "fkind", mcell(enum_defsanf.kind), "idprogramitems", idprogramitemsseek.Text, "", "", True, "", "", "idkind", idkind)
+                        If idkind <> "" Then savenew("main", "fname", mcell(enum_defsanf.name), "idkind", idkind, "", "", True, "", "", "idname", idname)
+                        If idname <> "" Then savenew("maincolor", "fcolor", mparts(0), "idname", idname, "", "", True, "", "", "idcolor", idcolor)
+                        If idcolor <> "" Then savenew("mainsize", "fsize", mparts(1), "idcolor", idcolor, "", "", True, "", "", "idsize", idsize)
+                        If idsize <> "" Then savenew("mainfarz", "ffarz", mparts(2), "idsize", idsize, "", "", True, "", "", "idfarz", idfarz)
+                        Dim moreunit As Integer = 1
+                        If mcell(enum_defsanf.un2) <> "" Then moreunit = 2
+                        If mcell(enum_defsanf.un3) <> "" Then moreunit = 3
+                        Dim iddet As String = ""
+                        insertintomain_det_units(idfarz, iddet, 1, moreunit, idbranchseek.Text, mcell(enum_defsanf.un1), 1, mcell(enum_defsanf.un2), mnum(enum_defsanf.qu2),
+                                                 mcell(enum_defsanf.un3), mnum(enum_defsanf.qu3), idprogramitemsseek.Text, mcell(enum_defsanf.code), "", "", "")
+                        If iddet = "" Then
+                            MsgBox("لم يسجل " & mcell(enum_defsanf.name))
+                            Continue For
+                        End If
+                        Dim mcodes() As enum_defsanf = {enum_defsanf.code, enum_defsanf.code2, enum_defsanf.codeun2, enum_defsanf.codeun3}
+                        Dim mcodeunits() As String = {"1", "1", "2", "3"}
+                        For i As Integer = 0 To 3
+                            If mcell(mcodes(i)) <> "" Then savecodes(iddet, mcodeunits(i), i + 1, mcell(mcodes(i)))
+                        Next
+                    Next
+                    ocn.Close()
+                    MsgBox("تمت العملية بنجاح")
+                    Exit While
+                End While
+            End If
+        Catch ex As Exception
+            savrerr("btnimportfromexcel", ex.ToString)
+            MessageBox.Show(ex.ToString)
+        End Try
+    End Sub
 End Class

@@ -156,6 +156,8 @@ Partial Public Class Engine
         Dim name = Text.RegularExpressions.Regex.Replace(m.Substring(m.IndexOf(":"c) + 1).Trim(), "^db\d+\.|^main\.", "")
         If m.StartsWith("no such table") Then
             r.ErrorNumber = 208 : r.ErrorMessage = "Invalid object name '" & name & "'."
+        ElseIf m.StartsWith("ambiguous column name") Then
+            r.ErrorNumber = 209 : r.ErrorMessage = "Ambiguous column name '" & name & "'."
         ElseIf m.StartsWith("no such column") Then
             r.ErrorNumber = 207 : r.ErrorMessage = "Invalid column name '" & name & "'."
         ElseIf m.Contains("already exists") Then

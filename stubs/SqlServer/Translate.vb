@@ -217,7 +217,7 @@ Partial Public Class Engine
                 If t(p).Text <> "(" OrElse Not (t(p + 1).Is("SELECT") OrElse t(p + 1).Text = "(") Then Continue For
                 Dim c = Sql.CloseOf(t, p)
                 Dim nextTok = If(c + 1 < t.Count, t(c + 1), O(""))
-                If Not t(p - 1).Is("FROM") AndAlso (t(p - 1).Is("UNION", "ALL", "EXCEPT", "INTERSECT") OrElse nextTok.Is("UNION", "EXCEPT", "INTERSECT")) Then
+                If t(p - 1).Is("UNION", "ALL", "EXCEPT", "INTERSECT") OrElse (t(p - 1).Text = "(" AndAlso nextTok.Is("UNION", "EXCEPT", "INTERSECT")) Then
                     t.InsertRange(p, {W("SELECT"), O("*"), W("FROM")})
                     changed = True
                     Exit For
