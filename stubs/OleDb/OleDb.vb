@@ -63,8 +63,9 @@ Namespace Global.System.Data.OleDb
             Dim count = If(rows.Count > 0, rows.Max(Function(r) r.Length), 0)
             If Regex.IsMatch(selectText, "where\s+1\s*=\s*0", RegexOptions.IgnoreCase) Then data.Clear()
             For c = 0 To count - 1
+                Dim col = c
                 Dim name = If(c < header.Length AndAlso Not IsEmpty(header(c)), Convert.ToString(header(c), CultureInfo.InvariantCulture), "F" & (c + 1))
-                Dim values = data.Select(Function(r) If(c < r.Length, r(c), Nothing)).Where(Function(v) Not IsEmpty(v)).ToList()
+                Dim values = data.Select(Function(r) If(col < r.Length, r(col), Nothing)).Where(Function(v) Not IsEmpty(v)).ToList()
                 Dim type = GetType(String)
                 If values.Count > 0 AndAlso values.All(Function(v) TypeOf v Is Double) Then type = GetType(Double)
                 If values.Count > 0 AndAlso values.All(Function(v) TypeOf v Is DateTime) Then type = GetType(DateTime)
