@@ -51,9 +51,40 @@ Public Class FormDriver
         Application.DoEvents()
     End Sub
 
-    ''' <summary>A key typed into a control: its KeyPress event, as the keyboard raises it.</summary>
-    Public Sub Press(c As Control, key As Char)
-        c.GetType().GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {New KeyPressEventArgs(key)})
+    ''' <summary>A Form1 started on the example database (al2026.mdf only, with the rows of the
+    ''' named files of tests/data), its automatic update off and the maintenance password typed,
+    ''' so that the import and maintenance buttons show.</summary>
+    Public Shared Function Maintained(name As String, ParamArray scripts As String()) As FormDriver
+        Dim d As New FormDriver(name)
+        d.MakeExample(False)
+        If scripts.Length > 0 Then SqlServerStandIn.Script(Path.Combine(d.Folder, "al2026.mdf"), scripts)
+        d.Start()
+        d.Form.chkautoupdate.Checked = False
+        d.Form.txtalah.Text = "alah"
+        d.Messages.Clear()
+        Return d
+    End Function
+
+    ''' <summary>An import button clicked with a sheet of tests/data/sheets for its file dialog.</summary>
+    Public Sub Import(button As Button, sheetName As String)
+        Messages.Clear()
+        FilesToOpen.Enqueue(Path.Combine(SqlServerStandIn.RepoRoot, "tests", "data", "sheets", sheetName))
+        button.PerformClick()
+    End Sub
+
+    ''' <summary>The rows of a query, each as its values joined by "|" (dates as yyyy-MM-dd).</summary>
+    Public Function Table(sqlText As String) As String()
+        Return Rows(sqlText).Select(Function(r) String.Join("|", r.Select(Function(v) If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), Convert.ToString(v))))).ToArray()
+    End Function
+
+    Public Function Count(sqlText As String) As Long
+        Return CLng(Rows(sqlText)(0)(0))
+    End Function
+
+    ''' <summary>A control's event as Windows Forms raises it, through its protected On... method
+    ''' (for example "OnClick", or "OnKeyPress" with its KeyPressEventArgs).</summary>
+    Public Sub Raise(c As Control, handler As String, Optional args As EventArgs = Nothing)
+        c.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {If(args, EventArgs.Empty)})
     End Sub
 
     Public Function LogFiles(tag As String) As String()

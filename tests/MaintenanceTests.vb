@@ -1,66 +1,49 @@
-Imports System.Reflection
-
 ''' <summary>The maintenance buttons, run from the window on the example database with the rows
 ''' of tests/data/items.sql and maintenance.sql.</summary>
 Public Class MaintenanceTests
-    Private Shared Function Started(name As String) As FormDriver
-        Dim d As New FormDriver(name)
-        d.MakeExample(False)
-        SqlServerStandIn.Script(Path.Combine(d.Folder, "al2026.mdf"), "items.sql", "maintenance.sql")
-        d.Start()
-        d.Form.chkautoupdate.Checked = False
-        d.Form.txtalah.Text = "alah"
-        d.Messages.Clear()
-        Return d
-    End Function
-
-    Private Shared Function Rows(d As FormDriver, sqlText As String) As String()
-        Return d.Rows(sqlText).Select(Function(r) String.Join("|", r.Select(Function(v) If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), Convert.ToString(v))))).ToArray()
-    End Function
-
     <Fact>
     Public Sub Btnupdatemaindetbranch_registers_the_items_once()
-        Using srv As New SqlServerStandIn("<db-password>"), d = Started("maindetbranch")
+        Using srv As New SqlServerStandIn("<db-password>"), d = FormDriver.Maintained("maindetbranch", "items.sql", "maintenance.sql")
             d.Form.btnupdatemaindetbranch.PerformClick()
             d.Form.btnupdatemaindetbranch.PerformClick()
             Assert.Equal(2, d.Messages.Count)
-            Assert.Equal({"1|1|1"}, Rows(d, "select idprogramitems, idbranch, iddet from maindetbranch"))
+            Assert.Equal({"1|1|1"}, d.Table("select idprogramitems, idbranch, iddet from maindetbranch"))
         End Using
     End Sub
 
     <Fact>
     Public Sub Btnmainitemtomanfforms_turns_an_assembly_into_a_manufacturing_form()
-        Using srv As New SqlServerStandIn("<db-password>"), d = Started("manfforms")
+        Using srv As New SqlServerStandIn("<db-password>"), d = FormDriver.Maintained("manfforms", "items.sql", "maintenance.sql")
             d.Form.btnmainitemtomanfforms.PerformClick()
             Assert.Equal({"ok"}, d.Messages)
             Dim today = Date.Today.ToString("yyyy-MM-dd")
-            Assert.Equal({"1|قلم|" & today}, Rows(d, "select idno_s, fnote, fdate from invo_manfforms"))
-            Assert.Equal({"1|1|5|8"}, Rows(d, "select idmanfforms, iddet, fquntity, fpr_c from manfforms"))
-            Assert.Equal({"1|1|عامة"}, Rows(d, "select idcoststeps, idcoststepsname, fcoststeps from coststepsmanfforms"))
-            Assert.Equal({"1|2|5|" & today, "1|3|10|" & today}, Rows(d, "select idcoststeps, fquntity, fpr_s, fdate from costitemsmanfforms order by fquntity"))
+            Assert.Equal({"1|قلم|" & today}, d.Table("select idno_s, fnote, fdate from invo_manfforms"))
+            Assert.Equal({"1|1|5|8"}, d.Table("select idmanfforms, iddet, fquntity, fpr_c from manfforms"))
+            Assert.Equal({"1|1|عامة"}, d.Table("select idcoststeps, idcoststepsname, fcoststeps from coststepsmanfforms"))
+            Assert.Equal({"1|2|5|" & today, "1|3|10|" & today}, d.Table("select idcoststeps, fquntity, fpr_s, fdate from costitemsmanfforms order by fquntity"))
         End Using
     End Sub
 
     <Fact>
     Public Sub Button1_marks_the_rows_of_deleted_assets_deleted()
-        Using srv As New SqlServerStandIn("<db-password>"), d = Started("osol")
+        Using srv As New SqlServerStandIn("<db-password>"), d = FormDriver.Maintained("osol", "items.sql", "maintenance.sql")
             d.Form.Button1.PerformClick()
             Assert.Equal({"ok"}, d.Messages)
-            Assert.Equal({"1|True|7|2026-02-01", "2|False||"}, Rows(d, "select idosol, deleted, iduserdeleted, datedeleted from osolcurdep order by idosol"))
-            Assert.Equal({"True|7"}, Rows(d, "select deleted, iduserdeleted from osololdrenew"))
-            Assert.Equal({"True|7"}, Rows(d, "select deleted, iduserdeleted from osolsadr"))
+            Assert.Equal({"1|True|7|2026-02-01", "2|False||"}, d.Table("select idosol, deleted, iduserdeleted, datedeleted from osolcurdep order by idosol"))
+            Assert.Equal({"True|7"}, d.Table("select deleted, iduserdeleted from osololdrenew"))
+            Assert.Equal({"True|7"}, d.Table("select deleted, iduserdeleted from osolsadr"))
         End Using
     End Sub
 
     <Fact>
     Public Sub Btnspical_migrates_expiry_dates_and_btnupprocmohsen_replaces_the_procedure()
-        Using srv As New SqlServerStandIn("<db-password>"), d = Started("special")
+        Using srv As New SqlServerStandIn("<db-password>"), d = FormDriver.Maintained("special", "items.sql", "maintenance.sql")
             d.Form.btnserverok.PerformClick()
-            d.Form.lblprogramitemsseek.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(d.Form.lblprogramitemsseek, {EventArgs.Empty})
+            d.Raise(d.Form.lblprogramitemsseek, "OnDoubleClick")
             Assert.True(d.Form.btnspical.Visible)
             d.Form.btnspical.PerformClick()
             Assert.Equal({"ok"}, d.Messages)
-            Assert.Equal({"1|2026-05-01|7"}, Rows(d, "select idexpdate, fexpdate, countexp from expdate"))
+            Assert.Equal({"1|2026-05-01|7"}, d.Table("select idexpdate, fexpdate, countexp from expdate"))
             Assert.Throws(Of System.Data.SqlClient.SqlException)(Function() d.Rows("select iddet from expdate"))
             d.Form.btnupprocmohsen.PerformClick()
             Assert.Equal({"ok", "ok"}, d.Messages)
@@ -70,11 +53,11 @@ Public Class MaintenanceTests
 
     <Fact>
     Public Sub Btncert_makes_the_certificate_and_encrypts_the_database()
-        Using srv As New SqlServerStandIn("<db-password>"), d = Started("cert")
+        Using srv As New SqlServerStandIn("<db-password>"), d = FormDriver.Maintained("cert", "items.sql", "maintenance.sql")
             d.Form.btnserverok.PerformClick()
             d.Form.btncert.PerformClick()
             Assert.Equal({"CREATE  MASTER KEY+CERTIFICATE", "CREATE DATABASE ENCRYPTION"}, d.Messages)
-            Assert.Equal({"TDE_Certificate|1"}, Rows(d, "select encryption_certificate, encryption_on from master.dbo.srv_databases where name='" & d.DatabaseName & "'"))
+            Assert.Equal({"TDE_Certificate|1"}, d.Table("select encryption_certificate, encryption_on from master.dbo.srv_databases where name='" & d.DatabaseName & "'"))
         End Using
     End Sub
 End Class

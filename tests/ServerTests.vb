@@ -58,7 +58,7 @@ Public Class ServerTests
             Assert.Equal(1, SqlServerStandIn.Query("own password", "master", "select 1").Count)
             d.Form.btnserverok.PerformClick()
             Assert.True(d.Form.btnrun.Visible)
-            d.Press(d.Form.txtserver, "x"c)
+            d.Raise(d.Form.txtserver, "OnKeyPress", New KeyPressEventArgs("x"c))
             Assert.False(d.Form.btnserverok.Visible)
             Assert.False(d.Form.btnrun.Visible)
             d.Form.txtserver.Text = "."

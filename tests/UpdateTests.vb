@@ -5,10 +5,6 @@ Imports System.Text.RegularExpressions
 Public Class UpdateTests
     Private Shared ReadOnly StructureTables As String() = Regex.Matches(File.ReadAllText(Path.Combine(SqlServerStandIn.RepoRoot, "src", "structure.sql")), "CREATE TABLE \[dbo\]\.\[(\w+)\]").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
 
-    Private Shared Function Count(d As FormDriver, sqlText As String) As Long
-        Return CLng(d.Rows(sqlText)(0)(0))
-    End Function
-
     <Fact>
     Public Sub Btncreate_makes_every_table_of_an_empty_database_and_a_second_run_changes_nothing()
         Using srv As New SqlServerStandIn("<db-password>"), d As New FormDriver("create")
@@ -20,7 +16,7 @@ Public Class UpdateTests
             d.Form.btncreate.PerformClick()
             Assert.Equal({"تمت العملية تعديل الهيكل"}, d.Messages)
             For Each t In StructureTables
-                Assert.Equal(0L, Count(d, "select count(*) from " & t))
+                Assert.Equal(0L, d.Count("select count(*) from " & t))
             Next
             d.Form.btncreate.PerformClick()
             Assert.Equal({"تمت العملية تعديل الهيكل", "تمت العملية تعديل الهيكل"}, d.Messages)
@@ -37,14 +33,14 @@ Public Class UpdateTests
             Assert.Equal({"تمت العملية تعديل الهيكل", "تمت العملية تحديث بيانات السجلات"}, d.Messages)
             Assert.True(d.Form.btngard.Visible)
             Assert.False(d.Form.btncert.Visible)
-            Assert.Equal(915L, Count(d, "select numupdatedversion from program"))
-            Assert.Equal(2L, Count(d, "select count(*) from langmsg"))
-            Assert.Equal(2L, Count(d, "select count(*) from secmnu where iduser=1"))
-            Assert.Equal(1L, Count(d, "select count(*) from secbit where iduser=1"))
-            Dim before = StructureTables.Select(Function(t) Count(d, "select count(*) from " & t)).ToList()
+            Assert.Equal(915L, d.Count("select numupdatedversion from program"))
+            Assert.Equal(2L, d.Count("select count(*) from langmsg"))
+            Assert.Equal(2L, d.Count("select count(*) from secmnu where iduser=1"))
+            Assert.Equal(1L, d.Count("select count(*) from secbit where iduser=1"))
+            Dim before = StructureTables.Select(Function(t) d.Count("select count(*) from " & t)).ToList()
             d.Form.txtalah.Text = ""
             d.Form.txtalah.Text = "alah"
-            Assert.Equal(StructureTables.Zip(before, Function(t, n) t & n), StructureTables.Select(Function(t) t & Count(d, "select count(*) from " & t)))
+            Assert.Equal(StructureTables.Zip(before, Function(t, n) t & n), StructureTables.Select(Function(t) t & d.Count("select count(*) from " & t)))
         End Using
     End Sub
 
@@ -58,8 +54,8 @@ Public Class UpdateTests
             d.Form.chkautoupdate.Checked = True
             d.Form.txtalah.Text = "alah"
             Assert.Equal({"Current version 999 is newer than the version to be updated 915", "Update not complete"}, d.Messages)
-            Assert.Equal(0L, Count(d, "select count(*) from langmsg"))
-            Assert.Equal(999L, Count(d, "select numupdatedversion from program"))
+            Assert.Equal(0L, d.Count("select count(*) from langmsg"))
+            Assert.Equal(999L, d.Count("select numupdatedversion from program"))
         End Using
     End Sub
 
@@ -71,7 +67,7 @@ Public Class UpdateTests
             d.Form.btnserverok.PerformClick()
             d.Form.btnrun.PerformClick()
             Assert.Equal({"file datachang.mdf not found"}, d.Messages)
-            Assert.Equal(0L, Count(d, "select count(*) from langmsg"))
+            Assert.Equal(0L, d.Count("select count(*) from langmsg"))
         End Using
     End Sub
 
@@ -91,7 +87,7 @@ Public Class UpdateTests
             Assert.Equal({12L}, d.Rows("select idcol from grdcols order by idcol").Select(Function(r) CLng(r(0))))
             File.WriteAllText(Path.Combine(d.Folder, "high.sql"), "SET IDENTITY_INSERT grdcols ON" & vbLf & "INSERT INTO grdcols (idcol, idgrd, colname) VALUES (13193, 191, N'last'), (13194, 191, N'high')")
             SqlServerStandIn.Script(Path.Combine(d.Folder, "al2026.mdf"), Path.Combine(d.Folder, "high.sql"))
-            d.Form.lblprogramitemsseek.GetType().GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.Form.lblprogramitemsseek, {EventArgs.Empty})
+            d.Raise(d.Form.lblprogramitemsseek, "OnDoubleClick")
             d.Messages.Clear()
             d.Form.btngrdcols.PerformClick()
             Assert.Equal({"ok"}, d.Messages)
