@@ -21,7 +21,6 @@ Partial Public Class Engine
     Public SaPassword As String
     ''' <summary>Where each failed statement is written with its error, when set.</summary>
     Public ErrorLog As String
-    Private ReadOnly Trace As Boolean = Environment.GetEnvironmentVariable("SQLSERVER_STANDIN_TRACE") = "1"
     Private ReadOnly schemas As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly tableCache As New Dictionary(Of String, HashSet(Of String))
 
@@ -189,7 +188,6 @@ Partial Public Class Engine
                 Return RunNode(If(v = 1, n.ThenNode, n.ElseNode), ps, session, results)
             End If
             results.Add(RunStatement(n.Tokens, ps, session))
-            If Trace AndAlso ErrorLog IsNot Nothing Then File.AppendAllText(ErrorLog, "ok " & results.Last().RowCount & ": " & Sql.Join(n.Tokens) & Environment.NewLine)
             Return True
         Catch ex As Exception
             results.Add(ErrorResult(ex))
