@@ -16,7 +16,7 @@ Partial Public Class Form1
   ''' conectstr. Clicking it more than once stores the same definition again and changes no data.
   ''' </summary>
   Private Sub btnupprocmohsen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnupprocmohsen.Click
-            Dim con As New SqlConnection(conectstr)
+            Using con As New SqlConnection(conectstr)
             ' The connection must be open before CreateCommand's command is executed. The command
             ' takes this connection, so the ALTER runs under the rights of the login in conectstr.
             con.Open()
@@ -564,6 +564,7 @@ End
 ' This message means only that the new procedure definition was stored. No cost has been
 ' recalculated at this point.
 MsgBox("ok")
+            End Using
 
 
         End Sub

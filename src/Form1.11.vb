@@ -16,7 +16,7 @@ Partial Public Class Form1
         End If
         ' The connection is opened only after both ids are checked, so a missing choice never
         ' reaches the database.
-        Dim conn As New SqlConnection(conectstr)
+        Using conn As New SqlConnection(conectstr)
         conn.Open()
         Dim cmd As SqlCommand = conn.CreateCommand
         cmd.CommandTimeout = 300
@@ -48,6 +48,7 @@ where osol.idbranch=@idbranch and osol.idprogramitems=@idprogramitems AND osol.d
         cmd.CommandText = strsql
         cmd.ExecuteNonQuery()
         MsgBox("ok")
+        End Using
 
     End Sub
     ''' <summary>
@@ -89,6 +90,8 @@ union all SELECT 'shiftdays',* FROM sys.objects WHERE object_id = OBJECT_ID(N'[d
             consqlcolf.Dispose()
             conn.Close()
         Catch ex As Exception
+            consqlcolf.Close()
+            conn.Close()
             MsgBox(ex.Message & " " & ex.Source)
 
         End Try
@@ -131,7 +134,7 @@ SET IDENTITY_INSERT dbo.expdate off"
     Sub cer1()
         Try
 
-            Dim conn As SqlConnection = New SqlConnection(conectstr)
+            Using conn As SqlConnection = New SqlConnection(conectstr)
             conn.Open()
             Dim cmd As SqlCommand = conn.CreateCommand
             cmd.CommandTimeout = 300
@@ -146,6 +149,7 @@ CREATE CERTIFICATE TDE_Certificate WITH SUBJECT='Certificate for TDE';"
             cmd.CommandText = strsql
             cmd.ExecuteNonQuery()
             MsgBox("CREATE  MASTER KEY+CERTIFICATE")
+            End Using
 
 
         Catch ex As Exception
@@ -156,7 +160,7 @@ CREATE CERTIFICATE TDE_Certificate WITH SUBJECT='Certificate for TDE';"
     Sub cer2()
         Try
 
-            Dim conn As SqlConnection = New SqlConnection(conectstr)
+            Using conn As SqlConnection = New SqlConnection(conectstr)
             conn.Open()
             Dim cmd As SqlCommand = conn.CreateCommand
             cmd.CommandTimeout = 300
@@ -171,6 +175,7 @@ ALTER DATABASE [@cmbdata] SET ENCRYPTION ON;"
             cmd.CommandText = strsql
             cmd.ExecuteNonQuery()
             MsgBox("CREATE DATABASE ENCRYPTION")
+            End Using
 
 
         Catch ex As Exception

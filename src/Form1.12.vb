@@ -83,7 +83,12 @@ Partial Public Class Form1
                     adapter = New OleDbDataAdapter("select * from [Sheet1$] where 1=0 ", connExcel)
                     adapter.TableMappings.Add("Table", "Test")
                     Dim dtfirst As New DataTable()
-                    adapter.Fill(dtfirst)
+                    Try
+                        adapter.Fill(dtfirst)
+                    Catch ex As Exception When InStr(ex.ToString, "Failure creating file") > 0 And tr = 0
+                        tr = 1
+                        Continue While
+                    End Try
 
 
                     Dim ok2 As Boolean = True
@@ -131,11 +136,11 @@ Partial Public Class Form1
                     Dim nomfile As String = ""
                     nomfile = "chek" & Now.Date.Day.ToString & "_" & Month(Now) & "_" & Year(Now) & "_" & Now.ToString("hh:mm") & "_" & Now.ToString("tt") & ".txt"
                     nomfile = nomfile.Replace(":", "_")
-                    Dim sw As New StreamWriter(Gcurdir & "\" & nomfile)
+                    Using sw As New StreamWriter(Gcurdir & "\" & nomfile)
 
                     sw.WriteLine("م" & vbTab & "الورقة" & vbTab & "رقم الورقة" & vbTab & "الفاتورة" & vbTab & "رقم الحساب" & vbTab & "اليومية" & vbTab & "القيمة" & vbTab & "المسدد" & vbTab & "الباقى" & vbTab & "تاريخ الاستحقاق" & vbTab & "الاسـم" & vbTab & "مسحوب على" & vbTab & "شرط الدفع" & vbTab & "تاريخ التحويل" & vbTab & "ملاحظات")
 
-                    Dim firstconnection As New SqlConnection(conectstr)
+                    Using firstconnection As New SqlConnection(conectstr)
                     firstconnection.Open()
                     Dim sqlCommand As SqlCommand = firstconnection.CreateCommand
 
@@ -302,7 +307,7 @@ Partial Public Class Form1
 
                                             transaction.Rollback()
                                             txtmsg.Text = ("لم يتم تسجيل قيد")
-                                            idaccked = ("")
+                                            idaccked = 0
                                             Exit Sub
                                         End If
 
@@ -499,6 +504,8 @@ Partial Public Class Form1
 
                         End Try
                         Exit While
+                    End Using
+                    End Using
                     End Using
 
                 End While

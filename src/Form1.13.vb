@@ -93,7 +93,12 @@ Partial Public Class Form1
                                New OleDbDataAdapter("select * from [Sheet1$] where 1=0 ", oleDbConn)
                     oleDbCmd.TableMappings.Add("Table", "Test")
                     Dim DataTable As DataTable = New DataTable()
-                    oleDbCmd.Fill(DataTable)
+                    Try
+                        oleDbCmd.Fill(DataTable)
+                    Catch ex As Exception When InStr(ex.ToString(), "Failure creating file") > 0 And md = 0
+                        md = 1
+                        Continue Do
+                    End Try
 
                     Dim dattrue As Boolean = True
                     ' Columns are read by position. Index 1 is the paper number, 6 the remaining
@@ -117,7 +122,7 @@ Partial Public Class Form1
                     ' and the later file replaces the earlier one.
                     nfilename = "dbcrdue" & DateAndTime.Now.Date.Day.ToString & "_" & DateAndTime.Month(Now) & "_" & DateAndTime.Year(Now) & "_" & DateAndTime.Now.ToString("hh:mm") & "_" & DateAndTime.Now.ToString("tt") & ".txt"
                     nfilename = nfilename.Replace(":", "_")
-                    Dim sr As New System.IO.StreamWriter(Gcurdir & "\" & nfilename)
+                    Using sr As New System.IO.StreamWriter(Gcurdir & "\" & nfilename)
                     sr.WriteLine("م" & vbTab & "رقم الورقة" & vbTab & "الفاتورة" & vbTab & "اليومية" & vbTab & "القيمة" & vbTab & "المسدد" & vbTab & "الباقى" & vbTab & "تاريخ الاستحقاق" & vbTab & "الاسـم" & vbTab & "شرط الدفع" & vbTab & "ملاحظات")
                     Dim sqlConn As New System.Data.SqlClient.SqlConnection(conectstr)
                     sqlConn.Open()
@@ -125,6 +130,7 @@ Partial Public Class Form1
                     command.CommandTimeout = 300
                     command.Parameters.AddWithValue("@iduser", Giduser)
                     command.Parameters.AddWithValue("@dateentry", Now)
+                    sqlConn.Close()
                     Dim numb As Double = 0
                     Dim idpaperno As String = ""
                     Dim fkied As String = ""
@@ -281,7 +287,7 @@ Partial Public Class Form1
                                             readerd.Close()
                                             sqlTrans.Rollback()
                                             txtmsg.Text = "لم يتم تسجيل قيد"
-                                            idaccked = ""
+                                            idaccked = 0
                                             Return
                                         End If
                                         ' These parameters are created once with their types; each
@@ -336,8 +342,8 @@ Partial Public Class Form1
                                     End If
                                     ' The due number is MAX+1 per branch and activity, computed
                                     ' inside the same transaction as the entry.
-                                    cmddec = "INSERT INTO dbcrdue (iddue,idcentercost, idbranch,idprogramitems,  firstked, idaccked, idperson, idpersonaccount, fdate, fdatedue,  famountdue, frat, famountrat, fdbcr, idcurrancydue, fprcurrancydue,iduser,dateentry)  OUTPUT INSERTED.iddue values ((SELECT IIF(NOT MAX(iddue) IS NULL,MAX(iddue)+1,1) FROM dbcrdue where idprogramitems=@idprogramitems AND idbranch=@idbranch)
-                                                                   ,Null        ,@idbranch,@idprogramitems,  @firstked ,@idaccked,@idperson,@idpersonaccount,@fdate,@fdatedue, @famount,  0  ,0         ,@fdbcr,@idcurrancydue,@fprcurrancydue,@iduser,@dateentry)"
+                                    cmddec = "INSERT INTO dbcrdue (iddue,idcentercost, idbranch,idprogramitems,  firstked, idaccked, idperson, idpersonaccount, fdate, fdatedue,  famountdue, frat, famountrat, fdbcr, idcurrancydue, fprcurrancydue,iduser,dateentry,fnote,fterm,fnocb)  OUTPUT INSERTED.iddue values ((SELECT IIF(NOT MAX(iddue) IS NULL,MAX(iddue)+1,1) FROM dbcrdue where idprogramitems=@idprogramitems AND idbranch=@idbranch)
+                                                                   ,Null        ,@idbranch,@idprogramitems,  @firstked ,@idaccked,@idperson,@idpersonaccount,@fdate,@fdatedue, @famount,  0  ,0         ,@fdbcr,@idcurrancydue,@fprcurrancydue,@iduser,@dateentry,@fnote,@fterm,@fnocb)"
 
                                     ' cmddec is rebuilt for every row, so the @firstked
                                     ' placeholder is always present when it is replaced by the
@@ -403,6 +409,7 @@ Partial Public Class Form1
                                 MsgBox(ex1.Message & " " & ex1.Source)
                             End Try
                         End Try
+                    End Using
                     End Using
                     Exit Do
 nextmd:

@@ -16,7 +16,7 @@ Partial Public Class Form1
     Public Sub manfforms()
 
         Dim searchsql As String = ""
-        Dim mainSqlConn As New SqlConnection(conectstr)
+        Using mainSqlConn As New SqlConnection(conectstr)
         Dim mSql_command As New SqlCommand
         mSql_command.Connection = mainSqlConn
         mSql_command.CommandTimeout = 120
@@ -90,8 +90,8 @@ group by main.fname,mainitem.iddet "
                         searchsql = searchsql.Replace("@idbranch", idbranchseek.Text)
                         searchsql = searchsql.Replace("@idprogramitems", idprogramitemsseek.Text)
                         searchsql = searchsql.Replace("@iduser", Giduser)
-                        searchsql = searchsql.Replace("@dateentry", Today)
-                        searchsql = searchsql.Replace("@fdate", Today)
+                        searchsql = searchsql.Replace("@dateentry", Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
+                        searchsql = searchsql.Replace("@fdate", Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
 
                         searchsql = searchsql.Replace("@idcurrancyinvo", idcurrancyseek.Text)
                         searchsql = searchsql.Replace("@idcurrancy", idcurrancyseek.Text)
@@ -113,7 +113,7 @@ group by main.fname,mainitem.iddet "
                         searchsql = searchsql.Replace("@idprogramitems", idprogramitemsseek.Text)
                         searchsql = searchsql.Replace("@idstor", idstorseek.Text)
                         searchsql = searchsql.Replace("@iduser", Giduser)
-                        searchsql = searchsql.Replace("@dateentry", Today)
+                        searchsql = searchsql.Replace("@dateentry", Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
 
                         searchsql = searchsql.Replace("@iddet", reader("iddet"))
                         searchsql = searchsql.Replace("@fquntity", reader("fsumquntity"))
@@ -136,7 +136,7 @@ group by main.fname,mainitem.iddet "
                         searchsql = searchsql.Replace("@idprogramitems", idprogramitemsseek.Text)
                         searchsql = searchsql.Replace("@iduser", Giduser)
                         searchsql = searchsql.Replace("@idcoststepsname", idcoststepsname)
-                        searchsql = searchsql.Replace("@dateentry", Today)
+                        searchsql = searchsql.Replace("@dateentry", Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
 
 
                         mSql_command.CommandText = searchsql
@@ -153,7 +153,7 @@ group by main.fname,mainitem.iddet "
 	  from mainitem where idprogramitems=@idprogramitems AND idbranch=@idbranch and iddet=@iddet
 "
                         searchsql = searchsql.Replace("@idno_s", idno_s)
-                        searchsql = searchsql.Replace("@fdate", Today)
+                        searchsql = searchsql.Replace("@fdate", Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
                         searchsql = searchsql.Replace("@iddet", reader("iddet"))
                         searchsql = searchsql.Replace("@idcoststeps", idcoststeps)
                         searchsql = searchsql.Replace("@idbranch", idbranchseek.Text)
@@ -180,6 +180,7 @@ group by main.fname,mainitem.iddet "
             End Try
 
         End Using
+        End Using
     End Sub
     Private Sub btnmainitemtomanfforms_Click(sender As Object, e As EventArgs) Handles btnmainitemtomanfforms.Click
         If idprogramitemsseek.Text = "" Then
@@ -204,7 +205,7 @@ group by main.fname,mainitem.iddet "
         Try
 
 
-            Dim mconet As New SqlConnection(conectstr)
+            Using mconet As New SqlConnection(conectstr)
             mconet.Open()
             Dim mSql_command As SqlCommand = mconet.CreateCommand
             mSql_command.CommandTimeout = 300
@@ -234,6 +235,7 @@ group by main.fname,mainitem.iddet "
 "" & vbCrLf &
 ""
             mSql_command.ExecuteNonQuery()
+            End Using
 
         Catch ex As Exception
             MsgBox(ex.ToString)

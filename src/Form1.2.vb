@@ -165,7 +165,7 @@ Partial Public Class Form1
                     ' An attached datachang is detached first, so that attaching the file from
                     ' Gcurdir does not fail on a duplicate database name.
                     If (File.Exists(Gcurdir & "\datachang.mdf")) = True Then
-                        Dim cn2 As New SqlConnection("server=" & txtserver.Text & "\" & Gserverinstant & ";User ID=sa;Password=" & Gserverinstantpass & ";Connect Timeout=120")
+                        Using cn2 As New SqlConnection("server=" & txtserver.Text & "\" & Gserverinstant & ";User ID=sa;Password=" & Gserverinstantpass & ";Connect Timeout=120")
                         Dim cmd As SqlCommand
                         cn2.Open()
 
@@ -188,6 +188,7 @@ Partial Public Class Form1
                         ' This is set only when the helper file exists. Otherwise
                         ' conectstrfrom keeps its earlier value.
                         conectstrfrom = "server=" & txtserver.Text & "\" & Gserverinstant & ";database=datachang;User ID=sa;Password=" & Gserverinstantpass & ";Connect Timeout=120"
+                        End Using
 
                     End If
 

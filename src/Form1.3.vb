@@ -1533,6 +1533,7 @@ Partial Public Class Form1
                 readerfrom.Close()
                 '***********************************************************
                 cnn4.Close()
+                cnn5.Close()
 
                 ' This new connection opens in the database named in the connection string.
                 ' Statements sent through cmd5ass do not follow the USE switch on cnn, while the
@@ -1803,6 +1804,7 @@ Partial Public Class Form1
                 ' The message includes the button's caption, so the user sees which run has
                 ' finished.
                 MsgBox("تمت العملية " & btnrun.Text)
+                cnn5ass.Close()
 
 
 
@@ -1812,6 +1814,10 @@ Partial Public Class Form1
                 savrerr(Me.Name, ex.ToString)
                 MsgBox(ex.Message & " " & ex.Source)
 
+            Finally
+                cnn.Close()
+                cnn2.Close()
+                cnnfrom.Close()
             End Try
         End If
 

@@ -7,7 +7,7 @@ Partial Public Class Form1
         mseekrowdata = Nothing
         ReDim Preserve mseekrowdata(numcol)
         Try
-            If IsNothing(Connseekdatarows) Then
+            If IsNothing(cmdseekdatarows) Then
                 Connseekdatarows = New SqlConnection(conectstr)
                 Connseekdatarows.Open()
                 cmdseekdatarows = Connseekdatarows.CreateCommand
@@ -36,9 +36,10 @@ Partial Public Class Form1
         If Trim(flddata) = "" Then
             Exit Sub
         End If
+        Try
         Dim mitemp As Integer = 1
         Do
-            If IsNothing(Connsavenew) Then
+            If IsNothing(cmdsavenew) Then
                 Connsavenew = New SqlConnection(conectstr)
                 Connsavenew.Open()
                 cmdsavenew = Connsavenew.CreateCommand
@@ -143,7 +144,6 @@ Partial Public Class Form1
             End If
 
         Loop
-        Try
         Catch ex As Exception
             MsgBox(ex.ToString)
             savrerr("savenew", ex.ToString)
@@ -152,6 +152,7 @@ Partial Public Class Form1
     Public Sub seekid(ByVal ttab As String, ByVal fld As String, ByVal flddata As String, ByVal fldid As String, ByVal fldiddata As String, ByVal seeklblid As Label, ByVal seekfldid As String, ByVal xtracond As String)
         seeklblid.Text = ""
         Dim sq1 As New SqlConnection(conectstr)
+        Try
         Dim xtra As String
         If fldiddata <> "" And ttab <> "person" And ttab <> "stor" Then
             xtra = " where " & fld & "=@flddata And " & fldid & "=@fldiddata "
@@ -180,8 +181,8 @@ Partial Public Class Form1
         sq1.Close()
         sq1.Dispose()
 
-        Try
         Catch ex As Exception
+            sq1.Close()
             MsgBox(ex.ToString)
             savrerr("myfunction", ex.ToString)
         End Try
@@ -211,7 +212,7 @@ Partial Public Class Form1
 
             Qfldid = "Select " & mfldseek & " from " & mtab & xstr
 
-            If IsNothing(Conngetid) Then
+            If IsNothing(cmdgetid) Then
                 Conngetid = New SqlConnection(conectstr)
                 Conngetid.Open()
                 cmdgetid = Conngetid.CreateCommand
@@ -249,7 +250,7 @@ Partial Public Class Form1
             If midfarz = "" Then
                 Exit Sub
             End If
-            If IsNothing(Conninsertintomain) Then
+            If IsNothing(cmdinsertintomain) Then
                 Conninsertintomain = New SqlConnection(conectstr)
                 Conninsertintomain.Open()
                 cmdinsertintomain = Conninsertintomain.CreateCommand
@@ -262,6 +263,7 @@ Partial Public Class Form1
 
             cmdinsertintomain.Parameters("@idfarz").Value = midfarz
             If Me.chkenteriddet.Checked Then
+                If Not cmdinsertintomain.Parameters.Contains("@minputiddet") Then cmdinsertintomain.Parameters.Add("@minputiddet", SqlDbType.VarChar)
                 cmdinsertintomain.Parameters("@minputiddet").Value = minputiddet
                 cmdinsertintomain.CommandText = "
 SET IDENTITY_INSERT dbo.maindet off
@@ -299,7 +301,7 @@ SET IDENTITY_INSERT dbo.maindet off
                          Gshowpotherdis_s, Gshowpr_sd_w, Gshowpdis_w, Gshowpotherdis_w, Gshowtaxp, False,
                          idbranch, mtemp, idprogramitems)
 
-            If IsNothing(Conninsertintomain2) Then
+            If IsNothing(cmdinsertintomain2) Then
                 Conninsertintomain2 = New SqlConnection(conectstr)
                 Conninsertintomain2.Open()
                 cmdinsertintomain2 = Conninsertintomain2.CreateCommand

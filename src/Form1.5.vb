@@ -4,7 +4,7 @@ Partial Public Class Form1
 
     Public Sub updatemaindet(ByVal mupdate As String, ByVal idfarz As String, ByVal idcompany1 As String, ByVal idcompany2 As String, ByVal idcompany3 As String, ByVal idstorin As String, ByVal idstorout As String, ByVal fmodel As String, ByVal fnumdim As String, ByVal fnum As String, ByVal fdep As String, ByVal fwid As String, ByVal fhig As String, ByVal fdarb As String, ByVal fprnum As String, ByVal fratpr_r1 As String, ByVal fratpr_r2 As String, ByVal fratpr_r3 As String, ByVal fratpr_r4 As String, ByVal fratpr_r5 As String, ByVal frat_gomhor As String, ByVal frat_mandob As String, ByVal fqunit1_max As String, ByVal fqunit1_min As String, ByVal fpr_byqu_s As Boolean, ByVal fservice As Boolean, ByVal fchkrased As Boolean, ByVal ftaxp As String, ByVal fexpdate As Boolean, ByVal fpr_spolicy As Integer, ByVal fpr_rpolicy As Integer, ByVal fcalcpr_rfromfirst As Boolean, ByVal fqu_tow As Boolean, ByVal fser As Boolean, ByVal fvis As Boolean, ByVal falarm_s As Boolean, ByVal ftxtalarm_s As String, ByVal falarm_w As Boolean, ByVal ftxtalarm_w As String, ByVal fpdis_w As String, ByVal fprcent_w As String, ByVal fefect_w As String, ByVal fpdis_s1 As String, ByVal fpdis_s2 As String, ByVal fpdis_s3 As String, ByVal fpdis_s4 As String, ByVal fpdis_s5 As String, ByVal fprcent_s As String, ByVal fefect_s As String, ByVal fpotherdis_w As String, ByVal fpotherdis_s As String, ByVal fnote As String, ByVal fshowpr_sd_s As Boolean, ByVal fshowpdis_s As Boolean, ByVal fshowpotherdis_s As Boolean, ByVal fshowpr_sd_w As Boolean, ByVal fshowpdis_w As Boolean, ByVal fshowpotherdis_w As Boolean, ByVal fshowtaxp As Boolean, ByVal fbounsforqu_s As Boolean, ByVal idbranch As String, ByVal iddet As String, ByVal idprogramitems As String)
         Try
-            If IsNothing(Connupdatemaindet) Then
+            If IsNothing(cmdupdatemaindet) Then
                 Connupdatemaindet = New SqlClient.SqlConnection(conectstr)
                 Connupdatemaindet.Open()
                 cmdupdatemaindet = Connupdatemaindet.CreateCommand
@@ -171,7 +171,7 @@ Partial Public Class Form1
         mcodetype = ""
         mcodeunit = ""
         Try
-            If IsNothing(ConnGetcodes) Then
+            If IsNothing(cmdGetcodes) Then
                 ConnGetcodes = New SqlClient.SqlConnection(conectstr)
                 ConnGetcodes.Open()
                 cmdGetcodes = ConnGetcodes.CreateCommand
@@ -224,7 +224,7 @@ Partial Public Class Form1
             End If
         Next
 
-        If IsNothing(Connsavecodes) Then
+        If IsNothing(cmdsavecodes) Then
             Connsavecodes = New SqlClient.SqlConnection(conectstr)
             Connsavecodes.Open()
             cmdsavecodes = Connsavecodes.CreateCommand
@@ -244,16 +244,16 @@ Partial Public Class Form1
         cmdsavecodes.CommandText = msql
         Try
             cmdsavecodes.ExecuteNonQuery()
+            savecodes = True
         Catch er As Exception
             savrerr("savecodes", er.ToString)
             MsgBox(er.Message & " " & er.Source)
         End Try
-        savecodes = True
     End Function
 
     Public Sub Combofill2(sql As String, cb As ComboBox, autoselectfirst As Integer, mflds As Integer)
         Try
-            Dim cn As New SqlClient.SqlConnection(conectstr)
+            Using cn As New SqlClient.SqlConnection(conectstr)
 
             cb.DataSource = Nothing
             cb.ValueMember = Nothing
@@ -305,6 +305,7 @@ Partial Public Class Form1
                 End If
             End If
             Read.Close()
+            End Using
         Catch er As Exception
             MsgBox(er.ToString)
             savrerr("combofill", er.ToString)

@@ -78,14 +78,15 @@ Partial Public Class Form1
                     ' When Val(codeperson) is 0, @fcodeperson is NULL. Under default ANSI_NULLS,
                     ' "fcodeperson=NULL" matches no row, so the check lets the save through. The
                     ' check is limited to the same kind of person, program item and branch.
-                    cmd.CommandText = "select fcodeperson,fperson from person where idkindperson=@idkindperson and fcodeperson=@fcodeperson and idprogramitems=@idprogramitems and idbranch=@idbranch "
+                    cmd.CommandText = "select fcodeperson,fperson,idperson from person where idkindperson=@idkindperson and fcodeperson=@fcodeperson and idprogramitems=@idprogramitems and idbranch=@idbranch "
                     Dim dr As SqlDataReader = cmd.ExecuteReader
                     If dr.HasRows Then
                         dr.Read()
-                        ' The same code held by a record with the same name is accepted, so
-                        ' re-saving an existing person passes. A different name stops the save,
-                        ' shows who holds the code, and returns an empty text.
-                        If person <> dr("fperson") Then
+                        ' The same code held by a record with the same name, or by the person
+                        ' being edited, is accepted, so re-saving or renaming an existing person
+                        ' passes. Another name stops the save, shows who holds the code, and
+                        ' returns an empty text.
+                        If person <> dr("fperson") And dr("idperson").ToString <> idperson Then
                             txtmsg.Text = "محجوز لـ  " & dr("fperson")
                             dr.Close()
                             Return ""

@@ -100,7 +100,12 @@ Partial Public Class Form1
                 Dim oleDbAdapter = New OleDbDataAdapter("select * from [Sheet1$] where 1=0 ", oleDbConn)
                 oleDbAdapter.TableMappings.Add("Table", "Test")
                 Dim testDataTable As New DataTable
-                oleDbAdapter.Fill(testDataTable)
+                Try
+                    oleDbAdapter.Fill(testDataTable)
+                Catch ex As Exception When InStr(ex.ToString(), "Failure creating file") > 0 And errtry = 0
+                    errtry = 1
+                    Continue While
+                End Try
                 Dim fldcolumn As Boolean = True
                 ' Headers are checked by position, not case-sensitive, for the first eight columns
                 ' only. Columns 8, 9, 14, 26 and 39, which are read later, are not checked.
@@ -123,7 +128,7 @@ Partial Public Class Form1
                 oleDbAdapter.Fill(dataSet)
                 ' This second connection is outside the transaction. It serves only the item
                 ' lookups.
-                Dim sqlconnectexit As New SqlClient.SqlConnection(conectstr)
+                Using sqlconnectexit As New SqlClient.SqlConnection(conectstr)
                 sqlconnectexit.Open()
                 Dim SQLcmd2 As SqlCommand = sqlconnectexit.CreateCommand
                 SQLcmd2.CommandTimeout = 300
@@ -344,7 +349,7 @@ Partial Public Class Form1
                             ' When lblshowstor is visible, the store comes from column 0, looked
                             ' up by name or added. oldstor skips the lookup while consecutive rows
                             ' name the same store. A blank column 0 falls back to the store chosen
-                            ' on the form.
+                            ' on the form, and the next row naming a store looks it up again.
                             If lblshowstor.Visible = True And IsDBNull(row(0)) = False Then
                                 If oldstor <> row(0) Then
                                     Dim lblyy3 As New Label
@@ -359,6 +364,7 @@ Partial Public Class Form1
                                 End If
                             Else
                                 txtstor = idstorseek.Text
+                                oldstor = ""
                             End If
                             ' A missing or non-numeric price is stored as 0.
                             If txt_fpr_s = "" Then txt_fpr_s = "0"
@@ -423,6 +429,7 @@ Partial Public Class Form1
                             txtmsg.Text = "افتح الملف " & filename2
                         End If
                     Catch ex As Exception
+                        sw9.Close()
                         Try
                             ' If the rollback itself throws, the retry below happens only on the
                             ' first attempt and only when the original exception contains "Failure
@@ -443,6 +450,7 @@ Partial Public Class Form1
 ' Early failures jump here, which leaves the Using block so its connection is closed, and then
 ' exit the loop.
 ngard:
+                End Using
                 End Using
                 Exit While
 oo:

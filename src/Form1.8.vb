@@ -91,7 +91,12 @@ Partial Public Class Form1
                 Dim oda As New System.Data.OleDb.OleDbDataAdapter("select * from [Sheet1$] where 1=0 ", ocn)
                 oda.TableMappings.Add("Table", "Test")
                 Dim dsxcel As DataTable = New DataTable()
-                oda.Fill(dsxcel)
+                Try
+                    oda.Fill(dsxcel)
+                Catch ex As Exception When InStr(ex.ToString, "Failure creating file") > 0 And trycount = 0
+                    trycount = 1
+                    GoTo 1010
+                End Try
                 Dim ff1 As Boolean = True
                 ' Columns are checked by position and compared case-insensitively. The loop reads
                 ' them by the same positions: 1 is the amount, 2 the person name, 3 the date and 4
@@ -198,7 +203,7 @@ Partial Public Class Form1
                                     reader1.Close()
                                     transaction.Rollback()
                                     txtmsg.Text = "لم يتم تسجيل قيد"
-                                    idaccked = ""
+                                    idaccked = 0
                                     Exit Sub
                                 End If
                                 ' These parameters are typed now and given values per row, before
@@ -351,6 +356,7 @@ Partial Public Class Form1
                     If (mdbversion > mcurrantversion) Then
                         MsgBox("Current version " & mdbversion & " is newer than the version to be updated " & mcurrantversion)
                         MsgBox("Update not complete")
+                        lconn1.Close()
                         Exit Sub
                     End If
                 End If
@@ -366,6 +372,7 @@ Partial Public Class Form1
                 command.ExecuteNonQuery()
 
             End If
+            lconn1.Close()
 
         End If
     End Sub
@@ -408,7 +415,7 @@ Partial Public Class Form1
         Try
             ' This connects to the named instance as sa, so it works even when the work database
             ' is absent.
-            Dim lconn1 As New SqlConnection("server=" & txtserver.Text & "\" + Gserverinstant & ";User ID=sa;Password=" + Gserverinstantpass + ";Connect Timeout=120")
+            Using lconn1 As New SqlConnection("server=" & txtserver.Text & "\" + Gserverinstant & ";User ID=sa;Password=" + Gserverinstantpass + ";Connect Timeout=120")
             lconn1.Open()
             Dim command As SqlCommand
 
@@ -435,6 +442,7 @@ End
 "
             command.CommandText = mstr
             command.ExecuteNonQuery()
+            End Using
         Catch ex As Exception
             ' A failure is only shown, and the form still closes.
             MsgBox(ex.Message & " " & ex.Source)
@@ -452,6 +460,7 @@ End
         ' even if the delete fails.
         command.CommandText = "DELETE FROM dbo.grdcols WHERE idcol>13193"
         command.ExecuteNonQuery()
+        lconn1.Close()
         MsgBox("ok")
 
     End Sub

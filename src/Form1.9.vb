@@ -28,16 +28,6 @@ ALTER TABLE dbo.expdate DROP COLUMN iddet
         cmd.CommandText = str
         cmd.ExecuteNonQuery()
 
-        ' Unique on fexpdate, so this fails while two expdate rows share the same date.
-        str = "USE [" + cmbdata.Text.Replace("]", "]]") + "];
-CREATE UNIQUE NONCLUSTERED INDEX [NonClusteredIndex-20200415-002249] ON [dbo].[expdate]
-(
-	[fexpdate] ASC
-)WITH (PAD_INDEX = OFF, STATISTICS_NORECOMPUTE = OFF, SORT_IN_TEMPDB = OFF, IGNORE_DUP_KEY = OFF, DROP_EXISTING = OFF, ONLINE = OFF, ALLOW_ROW_LOCKS = ON, ALLOW_PAGE_LOCKS = ON)
-"
-        cmd.CommandText = str
-        cmd.ExecuteNonQuery()
-
         ' The column is added in its own batch because the UPDATE below could not compile against
         ' a column that does not exist yet. Existing rows get NULL here, not 0, since the DEFAULT
         ' lacks WITH VALUES.
@@ -69,40 +59,42 @@ CREATE UNIQUE NONCLUSTERED INDEX [NonClusteredIndex-20200415-002249] ON [dbo].[e
         cmd.CommandText = str
         cmd.ExecuteNonQuery()
 
-        str = "USE [" + cmbdata.Text.Replace("]", "]]") + "];UPDATE dbo.ward	Set dbo.ward.idexpdate =xexpdate.idexpdate
+        ' Every movement row of a date moves to the one expdate row kept for that date, the one with
+        ' the largest countexp; the delete below then removes the others.
+        str = "USE [" + cmbdata.Text.Replace("]", "]]") + "];UPDATE dbo.ward	Set dbo.ward.idexpdate =xexpdate.idkept
         FROM
-            (SELECT idexpdate,fexpdate,MAX(countexp) AS idcountexp  FROM dbo.expdate GROUP BY fexpdate,idexpdate)xexpdate
+            (SELECT idexpdate,(SELECT TOP 1 k.idexpdate FROM dbo.expdate k WHERE k.fexpdate=dbo.expdate.fexpdate ORDER BY k.countexp DESC,k.idexpdate) AS idkept FROM dbo.expdate)xexpdate
         INNER JOIN dbo.ward ON     dbo.ward.idexpdate = xexpdate.idexpdate
         
-        UPDATE dbo.sadr	SET dbo.sadr.idexpdate =xexpdate.idexpdate
+        UPDATE dbo.sadr	SET dbo.sadr.idexpdate =xexpdate.idkept
         FROM
-            (SELECT idexpdate,fexpdate,MAX(countexp) AS idcountexp  FROM dbo.expdate GROUP BY fexpdate,idexpdate)xexpdate
+            (SELECT idexpdate,(SELECT TOP 1 k.idexpdate FROM dbo.expdate k WHERE k.fexpdate=dbo.expdate.fexpdate ORDER BY k.countexp DESC,k.idexpdate) AS idkept FROM dbo.expdate)xexpdate
         INNER JOIN dbo.sadr ON     dbo.sadr.idexpdate = xexpdate.idexpdate
         
         
-        UPDATE dbo.gard	SET dbo.gard.idexpdate =xexpdate.idexpdate
+        UPDATE dbo.gard	SET dbo.gard.idexpdate =xexpdate.idkept
         FROM
-            (SELECT idexpdate,fexpdate,MAX(countexp) AS idcountexp  FROM dbo.expdate GROUP BY fexpdate,idexpdate)xexpdate
+            (SELECT idexpdate,(SELECT TOP 1 k.idexpdate FROM dbo.expdate k WHERE k.fexpdate=dbo.expdate.fexpdate ORDER BY k.countexp DESC,k.idexpdate) AS idkept FROM dbo.expdate)xexpdate
         INNER JOIN dbo.gard ON     dbo.gard.idexpdate = xexpdate.idexpdate
         
-        UPDATE dbo.return_s	SET dbo.return_s.idexpdate =xexpdate.idexpdate
+        UPDATE dbo.return_s	SET dbo.return_s.idexpdate =xexpdate.idkept
         FROM
-            (SELECT idexpdate,fexpdate,MAX(countexp) AS idcountexp  FROM dbo.expdate GROUP BY fexpdate,idexpdate)xexpdate
+            (SELECT idexpdate,(SELECT TOP 1 k.idexpdate FROM dbo.expdate k WHERE k.fexpdate=dbo.expdate.fexpdate ORDER BY k.countexp DESC,k.idexpdate) AS idkept FROM dbo.expdate)xexpdate
         INNER JOIN dbo.return_s ON     dbo.return_s.idexpdate = xexpdate.idexpdate
         
-        UPDATE dbo.return_w	SET dbo.return_w.idexpdate =xexpdate.idexpdate
+        UPDATE dbo.return_w	SET dbo.return_w.idexpdate =xexpdate.idkept
         FROM
-            (SELECT idexpdate,fexpdate,MAX(countexp) AS idcountexp  FROM dbo.expdate GROUP BY fexpdate,idexpdate)xexpdate
+            (SELECT idexpdate,(SELECT TOP 1 k.idexpdate FROM dbo.expdate k WHERE k.fexpdate=dbo.expdate.fexpdate ORDER BY k.countexp DESC,k.idexpdate) AS idkept FROM dbo.expdate)xexpdate
         INNER JOIN dbo.return_w ON     dbo.return_w.idexpdate = xexpdate.idexpdate
         
-        UPDATE dbo.sarf_s	SET dbo.sarf_s.idexpdate =xexpdate.idexpdate
+        UPDATE dbo.sarf_s	SET dbo.sarf_s.idexpdate =xexpdate.idkept
         FROM
-            (SELECT idexpdate,fexpdate,MAX(countexp) AS idcountexp  FROM dbo.expdate GROUP BY fexpdate,idexpdate)xexpdate
+            (SELECT idexpdate,(SELECT TOP 1 k.idexpdate FROM dbo.expdate k WHERE k.fexpdate=dbo.expdate.fexpdate ORDER BY k.countexp DESC,k.idexpdate) AS idkept FROM dbo.expdate)xexpdate
         INNER JOIN dbo.sarf_s ON     dbo.sarf_s.idexpdate = xexpdate.idexpdate
         
-        UPDATE dbo.sarf_w	SET dbo.sarf_w.idexpdate =xexpdate.idexpdate
+        UPDATE dbo.sarf_w	SET dbo.sarf_w.idexpdate =xexpdate.idkept
         FROM
-            (SELECT idexpdate,fexpdate,MAX(countexp) AS idcountexp  FROM dbo.expdate GROUP BY fexpdate,idexpdate)xexpdate
+            (SELECT idexpdate,(SELECT TOP 1 k.idexpdate FROM dbo.expdate k WHERE k.fexpdate=dbo.expdate.fexpdate ORDER BY k.countexp DESC,k.idexpdate) AS idkept FROM dbo.expdate)xexpdate
         INNER JOIN dbo.sarf_w ON     dbo.sarf_w.idexpdate = xexpdate.idexpdate
         "
 
@@ -135,6 +127,18 @@ CREATE UNIQUE NONCLUSTERED INDEX [NonClusteredIndex-20200415-002249] ON [dbo].[e
 
         cmd.CommandText = str
         cmd.ExecuteNonQuery()
+
+        ' Unique on fexpdate, so it is made once the rows of one date are merged.
+        str = "USE [" + cmbdata.Text.Replace("]", "]]") + "];
+CREATE UNIQUE NONCLUSTERED INDEX [NonClusteredIndex-20200415-002249] ON [dbo].[expdate]
+(
+	[fexpdate] ASC
+)WITH (PAD_INDEX = OFF, STATISTICS_NORECOMPUTE = OFF, SORT_IN_TEMPDB = OFF, IGNORE_DUP_KEY = OFF, DROP_EXISTING = OFF, ONLINE = OFF, ALLOW_ROW_LOCKS = ON, ALLOW_PAGE_LOCKS = ON)
+"
+        cmd.CommandText = str
+        cmd.ExecuteNonQuery()
+
+        cnx.Close()
         MsgBox("ok")
     End Sub
     Private Sub txtmsg_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtmsg.TextChanged
@@ -151,7 +155,7 @@ CREATE UNIQUE NONCLUSTERED INDEX [NonClusteredIndex-20200415-002249] ON [dbo].[e
             MsgBox("اختار الفرع")
             cmbbranchseek.Focus()
         Else
-            Dim sqlConnection1 As New SqlConnection(conectstr)
+            Using sqlConnection1 As New SqlConnection(conectstr)
 
             sqlConnection1.Open()
             Dim cmdtamyiz As SqlCommand = sqlConnection1.CreateCommand
@@ -169,7 +173,7 @@ left join mainsize on mainsize.idsize=mainfarz.idsize
 left join maincolor on maincolor.idcolor=mainsize.idcolor
 left join main on main.idname=maincolor.idname
 Left join kind on kind.idkind=main.idkind 
-where kind.idprogramitems=@idprogramitems and CAST(@idprogramitems AS VARCHAR(100))+CAST(@idbranch AS VARCHAR(100))+CAST(iddet AS VARCHAR(100))  NOT IN (SELECT CAST(idprogramitems AS VARCHAR(100))+CAST(idbranch AS VARCHAR(100))+CAST(iddet AS VARCHAR(100)) FROM maindetbranch)"
+where kind.idprogramitems=@idprogramitems and CAST(@idprogramitems AS VARCHAR(100))+'-'+CAST(@idbranch AS VARCHAR(100))+'-'+CAST(iddet AS VARCHAR(100))  NOT IN (SELECT CAST(idprogramitems AS VARCHAR(100))+'-'+CAST(idbranch AS VARCHAR(100))+'-'+CAST(iddet AS VARCHAR(100)) FROM maindetbranch)"
             ' Values are passed as label text and converted by SQL Server.
             cmdtamyiz.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
             cmdtamyiz.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
@@ -177,6 +181,7 @@ where kind.idprogramitems=@idprogramitems and CAST(@idprogramitems AS VARCHAR(10
             cmdtamyiz.CommandText = str
             cmdtamyiz.ExecuteNonQuery()
             MsgBox("تمت " + btnupdatemaindetbranch.Text)
+            End Using
         End If
     End Sub
 

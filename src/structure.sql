@@ -220,7 +220,10 @@ CREATE TABLE [dbo].[dbcrdue](
 	[idcurrancydue] [bigint] NULL,
 	[idperson] [bigint] NULL,
 	[idpersonaccount] [bigint] NULL,
-	[iduser] [bigint] NULL)
+	[iduser] [bigint] NULL,
+	[fnote] [nvarchar](max) NULL,
+	[fterm] [nvarchar](200) NULL,
+	[fnocb] [nvarchar](200) NULL)
 GO
 CREATE TABLE [dbo].[chek](
 	[idprogramitems] [bigint] NULL,

@@ -35,14 +35,15 @@ Public Class ImportTests
             Dim file = d.Form.txtmsg.Text.Replace("افتح الملف ", "")
             Assert.Contains("مسطرة", IO.File.ReadAllText(Path.Combine(d.Folder, file)))
             Assert.Equal(1L, d.Count("select count(*) from invo_gard"))
-            Assert.Equal({"1|2|5|60|12", "2|1|7|5|12"}, d.Rows("select idstor, idunit, fquntity, fpr_s, fbkgun2 from gard order by idgard").Select(Function(r) String.Join("|", r)))
+            ' A row with no store goes to the form's store; the next row naming مخزن فرعى goes there again.
+            Assert.Equal({"1|2|5|60|12", "2|1|7|5|12", "2|1|4|5|12", "1|1|6|5|12", "2|1|8|5|12"}, d.Rows("select idstor, idunit, fquntity, fpr_s, fbkgun2 from gard order by idgard").Select(Function(r) String.Join("|", r)))
             Assert.Equal("مخزن فرعى", CStr(d.Rows("select fstor from stor where idstor=2")(0)(0)))
             Assert.Equal("مورد الجرد", CStr(d.Rows("select fperson from person p join kindperson k on k.idkindperson=p.idkindperson where fkindperson='مورد'")(0)(0)))
             ' A click on lblshowstor hides it: every row then goes to the store chosen on the form.
             d.Raise(d.Form.lblshowstor, "OnClick")
             Assert.False(d.Form.lblshowstor.Visible)
             d.Import(d.Form.btngard, "gard.xlsx")
-            Assert.Equal({1L, 1L}, d.Rows("select idstor from gard where idno_s=2").Select(Function(r) CLng(r(0))))
+            Assert.Equal({1L, 1L, 1L, 1L, 1L}, d.Rows("select idstor from gard where idno_s=2").Select(Function(r) CLng(r(0))))
         End Using
     End Sub
 
@@ -65,6 +66,7 @@ Public Class ImportTests
             d.Import(d.Form.btndbdueamana, "dbcrdue.xlsx")
             Assert.Equal({"تمت العملية بنجاح"}, d.Messages)
             Assert.Equal({"800|-1|1", "300|-1|1"}, d.Rows("select famountdue, fdbcr, idpersonaccount from dbcrdue order by iddue").Select(Function(r) String.Join("|", r)))
+            Assert.Equal({"501|800-(0)|امانة الفاتورة 7", "502|400-(100)|"}, d.Table("select fnocb, fterm, fnote from dbcrdue order by iddue"))
             Assert.Equal(2L, d.Count("select count(*) from person"))
         End Using
     End Sub

@@ -22,6 +22,8 @@ Public Class ItemImportTests
     Public Sub Btnimportfromexcel_adds_nothing_twice_and_refuses_other_headers()
         Using srv As New SqlServerStandIn("<db-password>"), d = FormDriver.Maintained("itemsagain")
             d.Import(d.Form.btnimportfromexcel, "items.xls")
+            ' The item code taken as the id from the second import on.
+            d.Form.chkenteriddet.Checked = True
             d.Import(d.Form.btnimportfromexcel, "items.xls")
             Assert.Equal({"تمت العملية بنجاح"}, d.Messages)
             Assert.Equal({"2|3|3|3|3|3|5|5|1"}, d.Table("select (select count(*) from kind), (select count(*) from main), (select count(*) from maincolor), (select count(*) from mainsize), (select count(*) from mainfarz), (select count(*) from maindet), (select count(*) from mainunits), (select count(*) from extracode), (select count(*) from person)"))

@@ -4,17 +4,24 @@ Public Class MaintenanceTests
     <Fact>
     Public Sub Btnupdatemaindetbranch_registers_the_items_once()
         Using srv As New SqlServerStandIn("<db-password>"), d = FormDriver.Maintained("maindetbranch", "items.sql", "maintenance.sql")
+            ' Item 11, and item 1 already registered for branch 11: their ids joined read as those of item 11 in branch 1.
+            File.WriteAllText(Path.Combine(d.Folder, "branch11.sql"), "SET IDENTITY_INSERT maindet ON" & vbLf & "INSERT INTO maindet (iddet, idfarz) VALUES (11, 1)" & vbLf & "INSERT INTO maindetbranch (idprogramitems, idbranch, iddet) VALUES (1, 11, 1)")
+            SqlServerStandIn.Script(Path.Combine(d.Folder, "al2026.mdf"), Path.Combine(d.Folder, "branch11.sql"))
             d.Form.btnupdatemaindetbranch.PerformClick()
             d.Form.btnupdatemaindetbranch.PerformClick()
             Assert.Equal(2, d.Messages.Count)
-            Assert.Equal({"1|1|1"}, d.Table("select idprogramitems, idbranch, iddet from maindetbranch"))
+            Assert.Equal({"1|1|1", "1|1|11", "1|11|1"}, d.Table("select idprogramitems, idbranch, iddet from maindetbranch order by idbranch, iddet"))
         End Using
     End Sub
 
     <Fact>
     Public Sub Btnmainitemtomanfforms_turns_an_assembly_into_a_manufacturing_form()
         Using srv As New SqlServerStandIn("<db-password>"), d = FormDriver.Maintained("manfforms", "items.sql", "maintenance.sql")
+            ' A machine whose dates read month/day still sends today as day/month/year.
+            Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
             d.Form.btnmainitemtomanfforms.PerformClick()
+            Threading.Thread.CurrentThread.CurrentCulture = culture
             Assert.Equal({"ok"}, d.Messages)
             Dim today = Date.Today.ToString("yyyy-MM-dd")
             Assert.Equal({"1|قلم|" & today}, d.Table("select idno_s, fnote, fdate from invo_manfforms"))
@@ -43,7 +50,10 @@ Public Class MaintenanceTests
             Assert.True(d.Form.btnspical.Visible)
             d.Form.btnspical.PerformClick()
             Assert.Equal({"ok"}, d.Messages)
+            ' The two rows of 2026-05-01 are merged into the one with more stock, and the date is then unique.
             Assert.Equal({"1|2026-05-01|7"}, d.Table("select idexpdate, fexpdate, countexp from expdate"))
+            Assert.Equal({1L, 1L}, d.Rows("select idexpdate from ward").Select(Function(r) CLng(r(0))))
+            Assert.Throws(Of System.Data.SqlClient.SqlException)(Function() d.Rows("insert into expdate (fexpdate) values ('2026-05-01')"))
             Assert.Throws(Of System.Data.SqlClient.SqlException)(Function() d.Rows("select iddet from expdate"))
             d.Form.btnupprocmohsen.PerformClick()
             Assert.Equal({"ok", "ok"}, d.Messages)
