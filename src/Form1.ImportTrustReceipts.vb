@@ -5,13 +5,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-#Region " Vars Deecrlaration"
-
-#End Region
-
-#Region "   form controls         Friend WithEvents"
-#End Region
-
 #Region "DB  CR Amana"
     Private Sub btndbdueamana_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btndbdueamana.Click
         If idprogramitemsseek.Text = "" Then

@@ -252,7 +252,4 @@ group by main.fname,mainitem.iddet "
             MyBase.Dispose(disposing)
         End Try
     End Sub
-
-#Region " Windows Form Designer generated code "
-#End Region
 End Class

@@ -2,9 +2,6 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
 
-#Region "PART 19 OF FORM1.vb SHOULD CONTAIN ENUMERATIONS"
-
-
 ''' <summary>
 ''' Fixed column positions. fcount is the last index (same value as codeun3), not the column count
 ''' of 83.
@@ -209,8 +206,5 @@ Enum enum_person
     ftaxnofile
     finsuranceno
 End Enum
-
-#End Region
-
 
 End Class
