@@ -99,14 +99,13 @@ Partial Public Class Form1
                 End Try
                 Dim ff1 As Boolean = True
                 ' Columns are checked by position and compared case-insensitively. The loop reads
-                ' them by the same positions: 1 is the amount, 2 the person name, 3 the date and 4
-                ' the note. A sheet with fewer than five columns throws here and reaches the outer
-                ' Catch.
-                If LCase(dsxcel.Columns(0).ColumnName) <> "autono" Then ff1 = False
-                If LCase(dsxcel.Columns(1).ColumnName) <> "kst" Then ff1 = False
-                If LCase(dsxcel.Columns(2).ColumnName) <> "to" Then ff1 = False
-                If LCase(dsxcel.Columns(3).ColumnName) <> "da_s" Then ff1 = False
-                If LCase(dsxcel.Columns(4).ColumnName) <> "kind" Then ff1 = False
+                ' them by the same positions, those of enum_dbcr. A sheet with fewer than five
+                ' columns throws here and reaches the outer Catch.
+                If LCase(dsxcel.Columns(enum_dbcr.autono).ColumnName) <> "autono" Then ff1 = False
+                If LCase(dsxcel.Columns(enum_dbcr.famount).ColumnName) <> "kst" Then ff1 = False
+                If LCase(dsxcel.Columns(enum_dbcr.fperson).ColumnName) <> "to" Then ff1 = False
+                If LCase(dsxcel.Columns(enum_dbcr.fdate).ColumnName) <> "da_s" Then ff1 = False
+                If LCase(dsxcel.Columns(enum_dbcr.fnote).ColumnName) <> "kind" Then ff1 = False
                 If ff1 = False Then
                     MsgBox("اعمدة جدول الاكسل غير مطابقة مع النماذج القياسى")
                     Exit Sub
@@ -139,19 +138,19 @@ Partial Public Class Form1
                             ftype1 = "1"
                             fdate1 = ""
                             fnote1 = ""
-                            If Not IsDBNull(r(2)) Then
-                                mcheckperson = r(2).ToString
+                            If Not IsDBNull(r(enum_dbcr.fperson)) Then
+                                mcheckperson = r(enum_dbcr.fperson).ToString
                             End If
-                            If Not IsDBNull(r(3)) Then
-                                fdate1 = r(3).ToString
+                            If Not IsDBNull(r(enum_dbcr.fdate)) Then
+                                fdate1 = r(enum_dbcr.fdate).ToString
                             End If
-                            If Not IsDBNull(r(4)) Then
-                                fnote1 = r(4).ToString
+                            If Not IsDBNull(r(enum_dbcr.fnote)) Then
+                                fnote1 = r(enum_dbcr.fnote).ToString
                             End If
-                            If Not IsDBNull(r(1)) Then
+                            If Not IsDBNull(r(enum_dbcr.famount)) Then
                                 ' An amount that does not parse leaves i1 at 0, so the row is
                                 ' skipped below.
-                                Decimal.TryParse(r(1), i1)
+                                Decimal.TryParse(r(enum_dbcr.famount), i1)
                             End If
                             ' A negative amount becomes a credit line stored as its absolute
                             ' value. For example, -250 is stored as famount 250, fdbcr -1 and

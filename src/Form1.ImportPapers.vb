@@ -92,39 +92,39 @@ Partial Public Class Form1
 
 
                     Dim ok2 As Boolean = True
-                    If LCase(dtfirst.Columns.Item(1).ColumnName) <> ("الورقة") Then
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fkindcb).ColumnName) <> ("الورقة") Then
                         ok2 = False
                     End If
-                    If LCase(dtfirst.Columns.Item(2).ColumnName) <> ("رقم الورقة") Then
-                        ok2 = False
-                    End If
-
-                    If LCase(dtfirst.Columns.Item(4).ColumnName) <> ("رقم الحساب") Then
-                        ok2 = False
-                    End If
-                    If LCase(dtfirst.Columns.Item(8).ColumnName) <> ("الباقى") Then
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fnocb).ColumnName) <> ("رقم الورقة") Then
                         ok2 = False
                     End If
 
-                    If LCase(dtfirst.Columns.Item(9).ColumnName) <> ("تاريخ الاستحقاق") Then
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fno_bank).ColumnName) <> ("رقم الحساب") Then
                         ok2 = False
                     End If
-                    If LCase(dtfirst.Columns.Item(10).ColumnName) <> ("الاسـم") Then
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.famountnet).ColumnName) <> ("الباقى") Then
+                        ok2 = False
+                    End If
+
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fdatedue).ColumnName) <> ("تاريخ الاستحقاق") Then
+                        ok2 = False
+                    End If
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fperson).ColumnName) <> ("الاسـم") Then
                         ok2 = False
                     End If
 
 
-                    If LCase(dtfirst.Columns.Item(11).ColumnName) <> ("مسحوب على") Then
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fdraw).ColumnName) <> ("مسحوب على") Then
                         ok2 = False
                     End If
 
-                    If LCase(dtfirst.Columns.Item(12).ColumnName) <> ("شرط الدفع") Then
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fterm).ColumnName) <> ("شرط الدفع") Then
                         ok2 = False
                     End If
-                    If LCase(dtfirst.Columns.Item(13).ColumnName) <> ("تاريخ التحويل") Then
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fdateinbank).ColumnName) <> ("تاريخ التحويل") Then
                         ok2 = False
                     End If
-                    If LCase(dtfirst.Columns.Item(14).ColumnName) <> ("ملاحظات") Then
+                    If LCase(dtfirst.Columns.Item(enum_grdchek.fnote).ColumnName) <> ("ملاحظات") Then
                         ok2 = False
                     End If
 
@@ -212,22 +212,22 @@ Partial Public Class Form1
                                 fno_pap = ""
                                 fprcurrancy = ""
 
-                                If Not IsDBNull(row(10)) Then
-                                    fnumperson = row(10).ToString
+                                If Not IsDBNull(row(enum_grdchek.fperson)) Then
+                                    fnumperson = row(enum_grdchek.fperson).ToString
                                 End If
 
-                                If Not IsDBNull(row(5)) Then fdate = row(5).ToString
-                                If Not IsDBNull(row(14)) Then fname = row(14).ToString
-                                If Not IsDBNull(row(1)) Then fcurpath = row(1).ToString
-                                If Not IsDBNull(row(2)) Then fnocb = row(2).ToString
-                                If Not IsDBNull(row(4)) Then fno_bank = row(4).ToString
-                                If Not IsDBNull(row(9)) Then fdatedue = row(9).ToString
-                                If Not IsDBNull(row(11)) Then fvis = row(11).ToString
-                                If Not IsDBNull(row(12)) Then fterm = row(12).ToString
-                                If Not IsDBNull(row(13)) Then fdatedrav = row(13).ToString
-                                If Not IsDBNull(row(7)) Then fprcurrancy = row(7).ToString
-                                If Not IsDBNull(row(6)) Then fno_pap = row(6).ToString
-                                If Not IsDBNull(row(3)) Then fkind = row(3).ToString
+                                If Not IsDBNull(row(enum_grdchek.fdate)) Then fdate = row(enum_grdchek.fdate).ToString
+                                If Not IsDBNull(row(enum_grdchek.fnote)) Then fname = row(enum_grdchek.fnote).ToString
+                                If Not IsDBNull(row(enum_grdchek.fkindcb)) Then fcurpath = row(enum_grdchek.fkindcb).ToString
+                                If Not IsDBNull(row(enum_grdchek.fnocb)) Then fnocb = row(enum_grdchek.fnocb).ToString
+                                If Not IsDBNull(row(enum_grdchek.fno_bank)) Then fno_bank = row(enum_grdchek.fno_bank).ToString
+                                If Not IsDBNull(row(enum_grdchek.fdatedue)) Then fdatedue = row(enum_grdchek.fdatedue).ToString
+                                If Not IsDBNull(row(enum_grdchek.fdraw)) Then fvis = row(enum_grdchek.fdraw).ToString
+                                If Not IsDBNull(row(enum_grdchek.fterm)) Then fterm = row(enum_grdchek.fterm).ToString
+                                If Not IsDBNull(row(enum_grdchek.fdateinbank)) Then fdatedrav = row(enum_grdchek.fdateinbank).ToString
+                                If Not IsDBNull(row(enum_grdchek.famountsdad)) Then fprcurrancy = row(enum_grdchek.famountsdad).ToString
+                                If Not IsDBNull(row(enum_grdchek.famountdue)) Then fno_pap = row(enum_grdchek.famountdue).ToString
+                                If Not IsDBNull(row(enum_grdchek.idno_s)) Then fkind = row(enum_grdchek.idno_s).ToString
                                 fkind = Trim(fkind)
                                 If fkind <> "" And fkind <> "0" Then
                                     fname = Trim(fname) & " الفاتورة " & fkind
@@ -253,8 +253,8 @@ Partial Public Class Form1
                                 fnumperson = Trim(fnumperson)
 
 
-                                If Not IsDBNull(row(8)) Then
-                                    Decimal.TryParse(row(8), fdebit)
+                                If Not IsDBNull(row(enum_grdchek.famountnet)) Then
+                                    Decimal.TryParse(row(enum_grdchek.famountnet), fdebit)
                                 End If
 
                                 If fdebit < 0 Then

@@ -108,15 +108,16 @@ Partial Public Class Form1
                 End Try
                 Dim fldcolumn As Boolean = True
                 ' Headers are checked by position, not case-sensitive, for the first eight columns
-                ' only. Columns 8, 9, 14, 26 and 39, which are read later, are not checked.
-                If LCase(testDataTable.Columns(0).ColumnName) <> "stor" Then fldcolumn = False
-                If LCase(testDataTable.Columns(1).ColumnName) <> "name" Then fldcolumn = False
-                If LCase(testDataTable.Columns(2).ColumnName) <> "color" Then fldcolumn = False
-                If LCase(testDataTable.Columns(3).ColumnName) <> "farz" Then fldcolumn = False
-                If LCase(testDataTable.Columns(4).ColumnName) <> "kind" Then fldcolumn = False
-                If LCase(testDataTable.Columns(5).ColumnName) <> "unit" Then fldcolumn = False
-                If LCase(testDataTable.Columns(6).ColumnName) <> "qu_s" Then fldcolumn = False
-                If LCase(testDataTable.Columns(7).ColumnName) <> "pr_s" Then fldcolumn = False
+                ' only. Columns da_exp, da_expcode, too, da_s and size, which are read later, are not
+                ' checked.
+                If LCase(testDataTable.Columns(enum_gard.stor).ColumnName) <> "stor" Then fldcolumn = False
+                If LCase(testDataTable.Columns(enum_gard.name).ColumnName) <> "name" Then fldcolumn = False
+                If LCase(testDataTable.Columns(enum_gard.color).ColumnName) <> "color" Then fldcolumn = False
+                If LCase(testDataTable.Columns(enum_gard.farz).ColumnName) <> "farz" Then fldcolumn = False
+                If LCase(testDataTable.Columns(enum_gard.kind).ColumnName) <> "kind" Then fldcolumn = False
+                If LCase(testDataTable.Columns(enum_gard.unit).ColumnName) <> "unit" Then fldcolumn = False
+                If LCase(testDataTable.Columns(enum_gard.qu_s).ColumnName) <> "qu_s" Then fldcolumn = False
+                If LCase(testDataTable.Columns(enum_gard.pr_s).ColumnName) <> "pr_s" Then fldcolumn = False
 
                 If fldcolumn = False Then
                     MsgBox("اعمدة جدول الاكسل غير مطابقة مع النماذج القياسى")
@@ -175,11 +176,11 @@ Partial Public Class Form1
                         Dim oldstor As String = ""
                         Dim txtstor As String = ""
                         For Each row As DataRow In dataSet.Tables(0).Rows
-                            ' Only the first data row supplies the entry date (column 26) and the
-                            ' person (column 14), and these apply to every line. An invalid date
+                            ' Only the first data row supplies the entry date (da_s) and the
+                            ' person (too), and these apply to every line. An invalid date
                             ' rolls everything back and skips to ngard.
                             If rowcount = 1 Then
-                                If IsDBNull(row(26)) = False Then txtexp_date = row(26).ToString
+                                If IsDBNull(row(enum_gard.da_s)) = False Then txtexp_date = row(enum_gard.da_s).ToString
                                 If IsDate(txtexp_date) = False Then
                                     sw9.Close()
                                     command.Transaction.Rollback()
@@ -189,7 +190,7 @@ Partial Public Class Form1
                                 End If
                                 Dim txtdateime2 As DateTime = Convert.ToDateTime(txtexp_date)
                                 command.Parameters.AddWithValue("@fdate", txtdateime2)
-                                If IsDBNull(row(14)) = False Then txtexperson = Trim(row(14).ToString)
+                                If IsDBNull(row(enum_gard.too)) = False Then txtexperson = Trim(row(enum_gard.too).ToString)
                                 ' A blank person defaults to "جرد", so the check below is always
                                 ' true and a person id is always looked up or created.
                                 If txtexperson = "" Then txtexperson = "جرد"
@@ -289,11 +290,11 @@ Partial Public Class Form1
                             txtcolor = "*"
                             txtsize = "*"
                             txtfarz = "*"
-                            If IsDBNull(row(4)) = False Then txtkind = Trim(row(4).ToString)
-                            If IsDBNull(row(1)) = False Then txtname = Trim(row(1).ToString)
-                            If IsDBNull(row(2)) = False Then txtcolor = Trim(row(2).ToString)
-                            If IsDBNull(row(39)) = False Then txtsize = Trim(row(39).ToString)
-                            If IsDBNull(row(3)) = False Then txtfarz = Trim(row(3).ToString)
+                            If IsDBNull(row(enum_gard.kind)) = False Then txtkind = Trim(row(enum_gard.kind).ToString)
+                            If IsDBNull(row(enum_gard.name)) = False Then txtname = Trim(row(enum_gard.name).ToString)
+                            If IsDBNull(row(enum_gard.color)) = False Then txtcolor = Trim(row(enum_gard.color).ToString)
+                            If IsDBNull(row(enum_gard.size)) = False Then txtsize = Trim(row(enum_gard.size).ToString)
+                            If IsDBNull(row(enum_gard.farz)) = False Then txtfarz = Trim(row(enum_gard.farz).ToString)
                             ' "لا", blank or "0" means the attribute is absent and is stored as
                             ' "*". The lookup compares "*" literally with "=".
                             If Trim(txtcolor) = "لا" Or Trim(txtcolor) = "" Or Trim(txtcolor) = "0" Then txtcolor = "*"
@@ -306,7 +307,7 @@ Partial Public Class Form1
                             txtunit = ""
                             ' The unit text is compared with the unit names in funit to decide
                             ' whether unit 2 or 3 was counted.
-                            If IsDBNull(row(5)) = False Then txtunit = row(5)
+                            If IsDBNull(row(enum_gard.unit)) = False Then txtunit = row(enum_gard.unit)
                             SQLcmd2.Parameters.Clear()
                             SQLcmd2.Parameters.AddWithValue("@fkind", txtkind)
                             SQLcmd2.Parameters.AddWithValue("@fname", txtname)
@@ -344,23 +345,23 @@ Partial Public Class Form1
                             Dim txt_fpr_s As String = ""
                             ' A blank, non-numeric or zero quantity leaves txt_fquntity empty.
                             ' That row is then skipped and is not written to the text file either.
-                            If IsDBNull(row(6)) = False Then If IsNumeric(row(6)) Then If Val(row(6)) <> 0 Then txt_fquntity = row(6)
-                            If IsDBNull(row(7)) = False Then If IsNumeric(row(7)) Then txt_fpr_s = row(7)
-                            ' When lblshowstor is visible, the store comes from column 0, looked
+                            If IsDBNull(row(enum_gard.qu_s)) = False Then If IsNumeric(row(enum_gard.qu_s)) Then If Val(row(enum_gard.qu_s)) <> 0 Then txt_fquntity = row(enum_gard.qu_s)
+                            If IsDBNull(row(enum_gard.pr_s)) = False Then If IsNumeric(row(enum_gard.pr_s)) Then txt_fpr_s = row(enum_gard.pr_s)
+                            ' When lblshowstor is visible, the store comes from column stor, looked
                             ' up by name or added. oldstor skips the lookup while consecutive rows
-                            ' name the same store. A blank column 0 falls back to the store chosen
+                            ' name the same store. A blank stor falls back to the store chosen
                             ' on the form, and the next row naming a store looks it up again.
-                            If lblshowstor.Visible = True And IsDBNull(row(0)) = False Then
-                                If oldstor <> row(0) Then
+                            If lblshowstor.Visible = True And IsDBNull(row(enum_gard.stor)) = False Then
+                                If oldstor <> row(enum_gard.stor) Then
                                     Dim lblyy3 As New Label
                                     lblyy3.Text = ""
-                                    seekid("stor", "fstor", row(0).ToString, "", "", lblyy3, "idstor", " and idprogramitems=" & idprogramitemsseek.Text & " and idbranch=" & idbranchseek.Text)
+                                    seekid("stor", "fstor", row(enum_gard.stor).ToString, "", "", lblyy3, "idstor", " and idprogramitems=" & idprogramitemsseek.Text & " and idbranch=" & idbranchseek.Text)
                                     If lblyy3.Text <> "" Then
                                         txtstor = lblyy3.Text
                                     Else
-                                        savenew("stor", "fstor", row(0), "idbranch", idbranchseek.Text, "idprogramitems", idprogramitemsseek.Text, True, "", "", "idstor", txtstor)
+                                        savenew("stor", "fstor", row(enum_gard.stor), "idbranch", idbranchseek.Text, "idprogramitems", idprogramitemsseek.Text, True, "", "", "idstor", txtstor)
                                     End If
-                                    oldstor = row(0)
+                                    oldstor = row(enum_gard.stor)
                                 End If
                             Else
                                 txtstor = idstorseek.Text
@@ -375,13 +376,13 @@ Partial Public Class Form1
                                     If chkenterexdate.Checked = True Then '------------------------------------------------
                                         txt_day = ""
                                         txt_month = ""
-                                        If IsDBNull(row(8)) = False Then
-                                            ' Only a real date in column 8 is kept, formatted
+                                        If IsDBNull(row(enum_gard.da_exp)) = False Then
+                                            ' Only a real date in da_exp is kept, formatted
                                             ' yyyy/MM/dd. Any other value leaves txt_day blank,
                                             ' and the blank is still passed to savenew.
-                                            If IsDate(row(8)) Then txt_day = Format(row(8), "yyyy/MM/dd")
+                                            If IsDate(row(enum_gard.da_exp)) Then txt_day = Format(row(enum_gard.da_exp), "yyyy/MM/dd")
                                         End If
-                                        If IsDBNull(row(9)) = False Then txt_month = row(9).ToString
+                                        If IsDBNull(row(enum_gard.da_expcode)) = False Then txt_month = row(enum_gard.da_expcode).ToString
                                         ' 1900/01/01 is stored as no expiry date.
                                         If txt_day = "1900/01/01" Then
                                             command.Parameters("@idexpdate").Value = DBNull.Value
@@ -401,7 +402,7 @@ Partial Public Class Form1
                                     ' The quantity is taken from the cell itself, not from
                                     ' txt_fquntity. The check above already ensured it is numeric
                                     ' and not zero.
-                                    command.Parameters("@fquntity").Value = row(6)
+                                    command.Parameters("@fquntity").Value = row(enum_gard.qu_s)
                                     command.Parameters("@fpr_s").Value = txt_fpr_s
                                     command.Parameters("@idstor").Value = txtstor
                                     command.Parameters("@iddet").Value = olddet

@@ -94,16 +94,16 @@ Partial Public Class Form1
                     End Try
 
                     Dim dattrue As Boolean = True
-                    ' Columns are read by position. Index 1 is the paper number, 6 the remaining
-                    ' amount, 7 the due date, 8 the name, 9 the term and 10 the notes. Indexes 2
-                    ' to 5 are read unchecked as invoice, journal date, value and paid. A sheet
-                    ' with fewer than 11 columns throws here, which the outer handler catches.
-                    If LCase(DataTable.Columns(1).ColumnName) <> "رقم الورقة" Then dattrue = False
-                    If LCase(DataTable.Columns(6).ColumnName) <> "الباقى" Then dattrue = False
-                    If LCase(DataTable.Columns(7).ColumnName) <> "تاريخ الاستحقاق" Then dattrue = False
-                    If LCase(DataTable.Columns(8).ColumnName) <> "الاسـم" Then dattrue = False
-                    If LCase(DataTable.Columns(9).ColumnName) <> "شرط الدفع" Then dattrue = False
-                    If LCase(DataTable.Columns(10).ColumnName) <> "ملاحظات" Then dattrue = False
+                    ' Columns are read by their enum_grddbcrdue positions. idno_s, fdate,
+                    ' famountdue and famountsdad (invoice, journal date, value and paid) are read
+                    ' unchecked. A sheet with fewer than 11 columns throws here, which the outer
+                    ' handler catches.
+                    If LCase(DataTable.Columns(enum_grddbcrdue.fnocb).ColumnName) <> "رقم الورقة" Then dattrue = False
+                    If LCase(DataTable.Columns(enum_grddbcrdue.famountnet).ColumnName) <> "الباقى" Then dattrue = False
+                    If LCase(DataTable.Columns(enum_grddbcrdue.fdatedue).ColumnName) <> "تاريخ الاستحقاق" Then dattrue = False
+                    If LCase(DataTable.Columns(enum_grddbcrdue.fperson).ColumnName) <> "الاسـم" Then dattrue = False
+                    If LCase(DataTable.Columns(enum_grddbcrdue.fterm).ColumnName) <> "شرط الدفع" Then dattrue = False
+                    If LCase(DataTable.Columns(enum_grddbcrdue.fnote).ColumnName) <> "ملاحظات" Then dattrue = False
                     If dattrue = False Then
                         MsgBox("اعمدة جدول الاكسل غير مطابقة مع النماذج القياسى")
                         Return
@@ -178,17 +178,17 @@ Partial Public Class Form1
                                 ddamana = ""
                                 fvaldoc = ""
 
-                                If Not IsDBNull(row(8)) Then mname = row(8).ToString()
-                                If Not IsDBNull(row(3)) Then fdate = row(3).ToString()
-                                If Not IsDBNull(row(10)) Then fnamedoc = row(10).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fperson)) Then mname = row(enum_grddbcrdue.fperson).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fdate)) Then fdate = row(enum_grddbcrdue.fdate).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fnote)) Then fnamedoc = row(enum_grddbcrdue.fnote).ToString()
 
-                                If Not IsDBNull(row(1)) Then idpaperno = row(1).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fnocb)) Then idpaperno = row(enum_grddbcrdue.fnocb).ToString()
 
-                                If Not IsDBNull(row(7)) Then fdatedue = row(7).ToString()
-                                If Not IsDBNull(row(9)) Then fterm = row(9).ToString()
-                                If Not IsDBNull(row(5)) Then ddamana = row(5).ToString()
-                                If Not IsDBNull(row(4)) Then fvaldoc = row(4).ToString()
-                                If Not IsDBNull(row(2)) Then fkied = row(2).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fdatedue)) Then fdatedue = row(enum_grddbcrdue.fdatedue).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fterm)) Then fterm = row(enum_grddbcrdue.fterm).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.famountsdad)) Then ddamana = row(enum_grddbcrdue.famountsdad).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.famountdue)) Then fvaldoc = row(enum_grddbcrdue.famountdue).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.idno_s)) Then fkied = row(enum_grddbcrdue.idno_s).ToString()
                                 fkied = Trim(fkied)
                                 ' The invoice number is appended unless it is empty or "0"; for
                                 ' example, note "رصيد" with invoice 12 becomes "رصيد الفاتورة 12".
@@ -210,11 +210,11 @@ Partial Public Class Form1
                                 fterm = Trim(fterm)
                                 idpaperno = Trim(idpaperno)
                                 mname = Trim(mname)
-                                If Not IsDBNull(row(6)) Then
+                                If Not IsDBNull(row(enum_grddbcrdue.famountnet)) Then
                                     ' If the remaining value does not parse, numb stays 0. The row
                                     ' then fails the check below and is neither posted nor written
                                     ' to the text file.
-                                    System.Decimal.TryParse(row(6), numb)
+                                    System.Decimal.TryParse(row(enum_grddbcrdue.famountnet), numb)
                                 End If
                                 ' The sheet's sign is dropped. Direction comes only from the
                                 ' optdbcr1 choice, stored in @fdbcr.
