@@ -20,26 +20,24 @@ Partial Public Class Form1
 
         Dim connExcel As OleDbConnection
         Dim ok1 As Boolean = False
-        Dim tr As Integer = 0
-        Dim fnumperson As String = ""
+        Dim trycount As Integer = 0
+        Dim fperson As String = ""
         Dim idperson As String = ""
         Dim drawby As String = ""
         Dim fbank As String = ""
-        Dim i%
         Dim ds As DataSet
         Dim adapter As OleDbDataAdapter
         Dim openFile As New OpenFileDialog
 
         Dim path As String
-        Dim gidgroupperson_cusumpplir As String = ""
+        Dim gidkindperson As String = ""
         Dim gidgroupperson As String = ""
 
         Try
-            i = 1
             seekdatarows(gmysqlkindperson & " where fkindperson='عميل' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
             If Not IsNothing(mseekrowdata) Then
                 If Not IsDBNull(mseekrowdata(1)) Then
-                    gidgroupperson_cusumpplir = mseekrowdata(1)
+                    gidkindperson = mseekrowdata(1)
                 End If
                 mseekrowdata = Nothing
             End If
@@ -59,7 +57,7 @@ Partial Public Class Form1
                 MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
                 Return
             End If
-            If gidgroupperson_cusumpplir = "" Then
+            If gidkindperson = "" Then
                 MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
                 Return
             End If
@@ -74,7 +72,7 @@ Partial Public Class Form1
 
                 While True
                     path = openFile.FileName
-                    If System.IO.Path.GetExtension(path).ToUpper = ".XLS" And tr = 0 Then
+                    If System.IO.Path.GetExtension(path).ToUpper = ".XLS" And trycount = 0 Then
                         connExcel = New System.Data.OleDb.OleDbConnection("provider=Microsoft.Jet.OLEDB.4.0;data source='" + path + "';Extended Properties='Excel 8.0; HDR=Yes; IMEX=1'")
                     Else
                         connExcel = New System.Data.OleDb.OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;data source='" + path + "';Extended Properties='Excel 12.0; HDR=Yes; IMEX=1'")
@@ -85,8 +83,8 @@ Partial Public Class Form1
                     Dim dtfirst As New DataTable()
                     Try
                         adapter.Fill(dtfirst)
-                    Catch ex As Exception When InStr(ex.ToString, "Failure creating file") > 0 And tr = 0
-                        tr = 1
+                    Catch ex As Exception When InStr(ex.ToString, "Failure creating file") > 0 And trycount = 0
+                        trycount = 1
                         Continue While
                     End Try
 
@@ -153,17 +151,17 @@ Partial Public Class Form1
 
                     Dim fdebit As Double = 0
                     Dim fdate As String = ""
-                    Dim fname As String = ""
-                    Dim fcurpath As String = ""
+                    Dim fnote As String = ""
+                    Dim fkindcb As String = ""
                     Dim fnocb As String = ""
-                    Dim fkind As String = ""
+                    Dim idno_s As String = ""
                     Dim fno_bank As String = ""
                     Dim fdatedue As String = ""
-                    Dim fvis As String = ""
+                    Dim fdraw As String = ""
                     Dim fterm As String = ""
-                    Dim fdatedrav As String = ""
-                    Dim fno_pap As String = ""
-                    Dim fprcurrancy As String = ""
+                    Dim fdateinbank As String = ""
+                    Dim famountdue As String = ""
+                    Dim famountsdad As String = ""
 
 
                     adapter = New OleDbDataAdapter("select * from [Sheet1$]", connExcel)
@@ -193,64 +191,59 @@ Partial Public Class Form1
 
                             Dim idaccked As Long = 0
                             For Each row As DataRow In ds.Tables(0).Rows
-                                fnumperson = ""
+                                fperson = ""
                                 Gidpersonnew = ""
                                 fdebit = 0
                                 fdate = ""
-                                fname = ""
-                                fcurpath = ""
+                                fnote = ""
+                                fkindcb = ""
                                 fnocb = ""
                                 fno_bank = ""
                                 fbank = ""
                                 drawby = ""
                                 idperson = ""
                                 fdatedue = ""
-                                fvis = ""
+                                fdraw = ""
                                 fterm = ""
-                                fdatedrav = ""
-                                fkind = ""
-                                fno_pap = ""
-                                fprcurrancy = ""
+                                fdateinbank = ""
+                                idno_s = ""
+                                famountdue = ""
+                                famountsdad = ""
 
                                 If Not IsDBNull(row(enum_grdchek.fperson)) Then
-                                    fnumperson = row(enum_grdchek.fperson).ToString
+                                    fperson = row(enum_grdchek.fperson).ToString
                                 End If
 
                                 If Not IsDBNull(row(enum_grdchek.fdate)) Then fdate = row(enum_grdchek.fdate).ToString
-                                If Not IsDBNull(row(enum_grdchek.fnote)) Then fname = row(enum_grdchek.fnote).ToString
-                                If Not IsDBNull(row(enum_grdchek.fkindcb)) Then fcurpath = row(enum_grdchek.fkindcb).ToString
+                                If Not IsDBNull(row(enum_grdchek.fnote)) Then fnote = row(enum_grdchek.fnote).ToString
+                                If Not IsDBNull(row(enum_grdchek.fkindcb)) Then fkindcb = row(enum_grdchek.fkindcb).ToString
                                 If Not IsDBNull(row(enum_grdchek.fnocb)) Then fnocb = row(enum_grdchek.fnocb).ToString
                                 If Not IsDBNull(row(enum_grdchek.fno_bank)) Then fno_bank = row(enum_grdchek.fno_bank).ToString
                                 If Not IsDBNull(row(enum_grdchek.fdatedue)) Then fdatedue = row(enum_grdchek.fdatedue).ToString
-                                If Not IsDBNull(row(enum_grdchek.fdraw)) Then fvis = row(enum_grdchek.fdraw).ToString
+                                If Not IsDBNull(row(enum_grdchek.fdraw)) Then fdraw = row(enum_grdchek.fdraw).ToString
                                 If Not IsDBNull(row(enum_grdchek.fterm)) Then fterm = row(enum_grdchek.fterm).ToString
-                                If Not IsDBNull(row(enum_grdchek.fdateinbank)) Then fdatedrav = row(enum_grdchek.fdateinbank).ToString
-                                If Not IsDBNull(row(enum_grdchek.famountsdad)) Then fprcurrancy = row(enum_grdchek.famountsdad).ToString
-                                If Not IsDBNull(row(enum_grdchek.famountdue)) Then fno_pap = row(enum_grdchek.famountdue).ToString
-                                If Not IsDBNull(row(enum_grdchek.idno_s)) Then fkind = row(enum_grdchek.idno_s).ToString
-                                fkind = Trim(fkind)
-                                If fkind <> "" And fkind <> "0" Then
-                                    fname = Trim(fname) & " الفاتورة " & fkind
+                                If Not IsDBNull(row(enum_grdchek.fdateinbank)) Then fdateinbank = row(enum_grdchek.fdateinbank).ToString
+                                If Not IsDBNull(row(enum_grdchek.famountsdad)) Then famountsdad = row(enum_grdchek.famountsdad).ToString
+                                If Not IsDBNull(row(enum_grdchek.famountdue)) Then famountdue = row(enum_grdchek.famountdue).ToString
+                                If Not IsDBNull(row(enum_grdchek.idno_s)) Then idno_s = row(enum_grdchek.idno_s).ToString
+                                idno_s = Trim(idno_s)
+                                If idno_s <> "" And idno_s <> "0" Then
+                                    fnote = Trim(fnote) & " الفاتورة " & idno_s
 
                                 End If
-                                fname = Mid(fname, 1, 50)
-                                If fprcurrancy <> "" Then
-                                    fterm = fno_pap & "-(" & fprcurrancy & ")"
+                                fnote = Mid(fnote, 1, 50)
+                                If famountsdad <> "" Then
+                                    fterm = famountdue & "-(" & famountsdad & ")"
                                 End If
-                                fterm = fterm.Replace(" ", "")
-                                fterm = fterm.Replace(" ", "")
-                                fterm = fterm.Replace(" ", "")
-                                fterm = fterm.Replace(" ", "")
-                                fterm = fterm.Replace(" ", "")
                                 fterm = fterm.Replace(" ", "")
                                 fterm = Mid(fterm, 1, 50)
 
                                 fno_bank = Trim(fno_bank)
-                                fname = Trim(fname)
+                                fnote = Trim(fnote)
                                 fterm = Trim(fterm)
-                                fvis = Trim(fvis)
+                                fdraw = Trim(fdraw)
                                 fnocb = Trim(fnocb)
-                                fnumperson = Trim(fnumperson)
+                                fperson = Trim(fperson)
 
 
                                 If Not IsDBNull(row(enum_grdchek.famountnet)) Then
@@ -260,10 +253,10 @@ Partial Public Class Form1
                                 If fdebit < 0 Then
                                     fdebit = Math.Abs(fdebit)
                                 End If
-                                If fvis = "" Then fvis = fnumperson
+                                If fdraw = "" Then fdraw = fperson
 
 
-                                If fnumperson <> "" And fdatedue <> "" And fdate <> "" And fdebit <> 0 Then
+                                If fperson <> "" And fdatedue <> "" And fdate <> "" And fdebit <> 0 Then
                                     If hprintfldscont = 1 Then
                                         sqlCommand1.Parameters.AddWithValue("@iduser", Giduser)
                                         sqlCommand1.Parameters.AddWithValue("@dateentry", Now)
@@ -340,9 +333,9 @@ Partial Public Class Form1
 
                                     hprintfldscont = 2
 
-                                    If gidgroupperson <> "" Or gidgroupperson_cusumpplir <> "" Or Trim(fnumperson) <> "" Then
+                                    If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fperson) <> "" Then
                                         idperson = ""
-                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fnumperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
 
                                         If Not IsNothing(mseekrowdata) Then
                                             If Not IsDBNull(mseekrowdata(1)) Then
@@ -352,15 +345,15 @@ Partial Public Class Form1
                                             End If
                                             mseekrowdata = Nothing
                                         End If
-                                        If idperson = "" And Trim(fnumperson) <> "" Then
-                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidgroupperson_cusumpplir, "", Trim(fnumperson), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                        If idperson = "" And Trim(fperson) <> "" Then
+                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(fperson), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
                                         End If
 
                                         idperson = Gidpersonnew
                                     End If
-                                    If gidgroupperson <> "" Or gidgroupperson_cusumpplir <> "" Or Trim(fvis) <> "" Or Trim(fnumperson) <> Trim(fvis) Then
+                                    If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fdraw) <> "" Or Trim(fperson) <> Trim(fdraw) Then
                                         drawby = ""
-                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fvis.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fdraw.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
 
                                         If Not IsNothing(mseekrowdata) Then
                                             If Not IsDBNull(mseekrowdata(1)) Then
@@ -369,15 +362,15 @@ Partial Public Class Form1
                                             End If
                                             mseekrowdata = Nothing
                                         End If
-                                        If drawby = "" And Trim(fvis) <> "" Then
-                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidgroupperson_cusumpplir, "", Trim(fvis), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                        If drawby = "" And Trim(fdraw) <> "" Then
+                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(fdraw), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
                                         End If
                                         drawby = Gidpersonnew
                                     End If
                                     If drawby = "" Then
                                         drawby = idperson
                                     End If
-                                    If Trim(fno_bank) <> "" And fdatedrav <> "" Then
+                                    If Trim(fno_bank) <> "" And fdateinbank <> "" Then
                                         fbank = ""
                                         seekdatarows("Select fno_bank,idbank from bank  where fno_bank='" & Trim(fno_bank).Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
                                         If Not IsNothing(mseekrowdata) Then
@@ -423,7 +416,7 @@ Partial Public Class Form1
                                     sqlCommand1.CommandText = sqlQuery
 
                                     If IsNumeric(idperson) = False Or fno_bank <> "" And fbank = "" Then
-                                        sw.WriteLine(vbTab & fcurpath & vbTab & fnocb & vbTab & fkind & vbTab & fno_bank & vbTab & fdate & vbTab & fno_pap & vbTab & fprcurrancy & vbTab & fdebit & vbTab & fdatedue & vbTab & fnumperson & vbTab & fvis & vbTab & fterm & vbTab & fdatedrav & vbTab & fname)
+                                        sw.WriteLine(vbTab & fkindcb & vbTab & fnocb & vbTab & idno_s & vbTab & fno_bank & vbTab & fdate & vbTab & famountdue & vbTab & famountsdad & vbTab & fdebit & vbTab & fdatedue & vbTab & fperson & vbTab & fdraw & vbTab & fterm & vbTab & fdateinbank & vbTab & fnote)
                                         ok1 = True
                                     Else
 
@@ -440,7 +433,7 @@ Partial Public Class Form1
 
                                         sqlCommand1.Parameters("@famount").Value = fdebit
 
-                                        sqlCommand1.Parameters("@fnote").Value = fname
+                                        sqlCommand1.Parameters("@fnote").Value = fnote
 
                                         sqlCommand1.Parameters("@fterm").Value = fterm
 
@@ -448,17 +441,17 @@ Partial Public Class Form1
 
 
                                         sqlCommand1.Parameters("@fdatedue").Value = Convert.ToDateTime(fdatedue)
-                                        If fbank <> "" And fdatedrav <> "" Then
+                                        If fbank <> "" And fdateinbank <> "" Then
                                             sqlCommand1.Parameters("@idacckeddateinbank").Value = idaccked
                                             sqlCommand1.Parameters("@idbank").Value = fbank
-                                            sqlCommand1.Parameters("@fdateinbank").Value = Convert.ToDateTime(fdatedrav)
+                                            sqlCommand1.Parameters("@fdateinbank").Value = Convert.ToDateTime(fdateinbank)
                                         Else
                                             sqlCommand1.Parameters("@idacckeddateinbank").Value = DBNull.Value
                                             sqlCommand1.Parameters("@idbank").Value = DBNull.Value
                                             sqlCommand1.Parameters("@fdateinbank").Value = DBNull.Value
                                         End If
                                         Dim idkindcb As Integer
-                                        If fcurpath = "شيك" Then
+                                        If fkindcb = "شيك" Then
                                             idkindcb = 1
                                         Else
                                             idkindcb = 2
@@ -493,8 +486,8 @@ Partial Public Class Form1
                                 ' Handles any errors that may have occurred 
                                 '  on the server that would cause the rollback to fail, 
                                 '  such as a closed connection.
-                                If (InStr(ex.ToString, "Failure creating file")) > 0 And tr = 0 Then
-                                    tr = 1
+                                If (InStr(ex.ToString, "Failure creating file")) > 0 And trycount = 0 Then
+                                    trycount = 1
                                     Continue While
                                 End If
                                 savrerr("btnchek2", ex2.ToString)

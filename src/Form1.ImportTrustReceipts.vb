@@ -22,18 +22,18 @@ Partial Public Class Form1
         Dim errflag As Boolean = False
 
 
-        Dim md As Integer = 0
-        Dim mname As String = ""
-        Dim tmpid As String = ""
+        Dim trycount As Integer = 0
+        Dim fperson As String = ""
+        Dim idperson As String = ""
 
         Dim openFileDialog1 As New OpenFileDialog()
-        Dim sg As String = ""
-        Dim sk As String = ""
+        Dim gidgroupperson As String = ""
+        Dim gidkindperson As String = ""
         Try
             seekdatarows(gmysqlkindperson & " where fkindperson='عميل' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
             If Not IsNothing(mseekrowdata) Then
                 If Not IsDBNull(mseekrowdata(1)) Then
-                    sk = mseekrowdata(1)
+                    gidkindperson = mseekrowdata(1)
                 End If
                 mseekrowdata = Nothing
             End If
@@ -42,7 +42,7 @@ Partial Public Class Form1
             seekdatarows(gmysqlgroupperson & " where idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text & " order by idgroupperson ", 2)
             If Not IsNothing(mseekrowdata) Then
                 If Not IsDBNull(mseekrowdata(1)) Then
-                    sg = mseekrowdata(1)
+                    gidgroupperson = mseekrowdata(1)
                 End If
                 mseekrowdata = Nothing
             End If
@@ -52,11 +52,11 @@ Partial Public Class Form1
                 MsgBox("قم باضافة مستخدم جديد من الخيارات لهذا الفرع")
                 Return
             End If
-            If sg = "" Then
+            If gidgroupperson = "" Then
                 MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
                 Return
             End If
-            If sk = "" Then
+            If gidkindperson = "" Then
                 MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
                 Return
             End If
@@ -68,13 +68,13 @@ Partial Public Class Form1
             If (openFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK) Then
                 Dim oleDbConn As OleDbConnection
                 ' The loop runs once and ends at Exit Do. It repeats only when the handler below
-                ' sets md to 1, which forces the ACE provider on the next pass.
+                ' sets trycount to 1, which forces the ACE provider on the next pass.
                 Do While True
                     Dim FileName As String = openFileDialog1.FileName
                     ' Jet 4.0 reads only the older .xls format; .xlsx files, and any retry, use
                     ' ACE 12.0. HDR=Yes takes the first sheet row as column names, and IMEX=1
                     ' reads mixed-type columns as text.
-                    If (Path.GetExtension(FileName).ToUpper = ".XLS" And md = 0) Then
+                    If (Path.GetExtension(FileName).ToUpper = ".XLS" And trycount = 0) Then
                         oleDbConn = New OleDbConnection("provider=Microsoft.Jet.OLEDB.4.0;data source='" & FileName & "';Extended Properties='Excel 8.0; HDR=Yes; IMEX=1'")
                     Else
                         oleDbConn = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;data source='" & FileName & "';Extended Properties='Excel 12.0; HDR=Yes; IMEX=1'")
@@ -82,14 +82,14 @@ Partial Public Class Form1
 
                     ' The condition 1=0 returns no rows, only the column names, so the layout is
                     ' checked before the data is read. The sheet must be named Sheet1.
-                    Dim oleDbCmd As OleDbDataAdapter = _
+                    Dim oleDbAdapter As OleDbDataAdapter = _
                                New OleDbDataAdapter("select * from [Sheet1$] where 1=0 ", oleDbConn)
-                    oleDbCmd.TableMappings.Add("Table", "Test")
-                    Dim DataTable As DataTable = New DataTable()
+                    oleDbAdapter.TableMappings.Add("Table", "Test")
+                    Dim dtfirst As DataTable = New DataTable()
                     Try
-                        oleDbCmd.Fill(DataTable)
-                    Catch ex As Exception When InStr(ex.ToString(), "Failure creating file") > 0 And md = 0
-                        md = 1
+                        oleDbAdapter.Fill(dtfirst)
+                    Catch ex As Exception When InStr(ex.ToString(), "Failure creating file") > 0 And trycount = 0
+                        trycount = 1
                         Continue Do
                     End Try
 
@@ -98,12 +98,12 @@ Partial Public Class Form1
                     ' famountdue and famountsdad (invoice, journal date, value and paid) are read
                     ' unchecked. A sheet with fewer than 11 columns throws here, which the outer
                     ' handler catches.
-                    If LCase(DataTable.Columns(enum_grddbcrdue.fnocb).ColumnName) <> "رقم الورقة" Then dattrue = False
-                    If LCase(DataTable.Columns(enum_grddbcrdue.famountnet).ColumnName) <> "الباقى" Then dattrue = False
-                    If LCase(DataTable.Columns(enum_grddbcrdue.fdatedue).ColumnName) <> "تاريخ الاستحقاق" Then dattrue = False
-                    If LCase(DataTable.Columns(enum_grddbcrdue.fperson).ColumnName) <> "الاسـم" Then dattrue = False
-                    If LCase(DataTable.Columns(enum_grddbcrdue.fterm).ColumnName) <> "شرط الدفع" Then dattrue = False
-                    If LCase(DataTable.Columns(enum_grddbcrdue.fnote).ColumnName) <> "ملاحظات" Then dattrue = False
+                    If LCase(dtfirst.Columns(enum_grddbcrdue.fnocb).ColumnName) <> "رقم الورقة" Then dattrue = False
+                    If LCase(dtfirst.Columns(enum_grddbcrdue.famountnet).ColumnName) <> "الباقى" Then dattrue = False
+                    If LCase(dtfirst.Columns(enum_grddbcrdue.fdatedue).ColumnName) <> "تاريخ الاستحقاق" Then dattrue = False
+                    If LCase(dtfirst.Columns(enum_grddbcrdue.fperson).ColumnName) <> "الاسـم" Then dattrue = False
+                    If LCase(dtfirst.Columns(enum_grddbcrdue.fterm).ColumnName) <> "شرط الدفع" Then dattrue = False
+                    If LCase(dtfirst.Columns(enum_grddbcrdue.fnote).ColumnName) <> "ملاحظات" Then dattrue = False
                     If dattrue = False Then
                         MsgBox("اعمدة جدول الاكسل غير مطابقة مع النماذج القياسى")
                         Return
@@ -124,24 +124,24 @@ Partial Public Class Form1
                     command.Parameters.AddWithValue("@iduser", Giduser)
                     command.Parameters.AddWithValue("@dateentry", Now)
                     sqlConn.Close()
-                    Dim numb As Double = 0
-                    Dim idpaperno As String = ""
-                    Dim fkied As String = ""
+                    Dim famount As Double = 0
+                    Dim fnocb As String = ""
+                    Dim idno_s As String = ""
                     Dim fdate As String = ""
 
                     Dim fdatedue As String = ""
                     Dim fterm As String = ""
-                    Dim fnamedoc As String = ""
-                    Dim ddamana As String = ""
-                    Dim fvaldoc As String = ""
+                    Dim fnote As String = ""
+                    Dim famountsdad As String = ""
+                    Dim famountdue As String = ""
 
 
-                    oleDbCmd = New OleDbDataAdapter("select * from [Sheet1$]", oleDbConn)
+                    oleDbAdapter = New OleDbDataAdapter("select * from [Sheet1$]", oleDbConn)
 
-                    oleDbCmd.TableMappings.Add("Table", "Test")
+                    oleDbAdapter.TableMappings.Add("Table", "Test")
 
                     Dim ds As New DataSet
-                    oleDbCmd.Fill(ds)
+                    oleDbAdapter.Fill(ds)
                     ' All inserts go through mcommand on this transaction, so either the whole
                     ' import is committed or none of it.
                     Using connection As New SqlConnection(conectstr)
@@ -159,77 +159,72 @@ Partial Public Class Form1
                             mcommand.Connection = connection
                             mcommand.Transaction = sqlTrans
                             Dim cmddec As String = ""
-                            Dim x As Integer = 1
+                            Dim loopstep As Integer = 1
                             Dim idaccked As Long = 0
                             For Each row As DataRow In ds.Tables(0).Rows
                                 ' Every field is reset so that values from an earlier row never
                                 ' carry into a row with empty cells.
-                                mname = ""
+                                fperson = ""
                                 Gidpersonnew = ""
-                                numb = 0
-                                idpaperno = ""
-                                fkied = ""
+                                famount = 0
+                                fnocb = ""
+                                idno_s = ""
                                 fdate = ""
-                                tmpid = ""
+                                idperson = ""
                                 fdatedue = ""
 
                                 fterm = ""
-                                fnamedoc = ""
-                                ddamana = ""
-                                fvaldoc = ""
+                                fnote = ""
+                                famountsdad = ""
+                                famountdue = ""
 
-                                If Not IsDBNull(row(enum_grddbcrdue.fperson)) Then mname = row(enum_grddbcrdue.fperson).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fperson)) Then fperson = row(enum_grddbcrdue.fperson).ToString()
                                 If Not IsDBNull(row(enum_grddbcrdue.fdate)) Then fdate = row(enum_grddbcrdue.fdate).ToString()
-                                If Not IsDBNull(row(enum_grddbcrdue.fnote)) Then fnamedoc = row(enum_grddbcrdue.fnote).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fnote)) Then fnote = row(enum_grddbcrdue.fnote).ToString()
 
-                                If Not IsDBNull(row(enum_grddbcrdue.fnocb)) Then idpaperno = row(enum_grddbcrdue.fnocb).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.fnocb)) Then fnocb = row(enum_grddbcrdue.fnocb).ToString()
 
                                 If Not IsDBNull(row(enum_grddbcrdue.fdatedue)) Then fdatedue = row(enum_grddbcrdue.fdatedue).ToString()
                                 If Not IsDBNull(row(enum_grddbcrdue.fterm)) Then fterm = row(enum_grddbcrdue.fterm).ToString()
-                                If Not IsDBNull(row(enum_grddbcrdue.famountsdad)) Then ddamana = row(enum_grddbcrdue.famountsdad).ToString()
-                                If Not IsDBNull(row(enum_grddbcrdue.famountdue)) Then fvaldoc = row(enum_grddbcrdue.famountdue).ToString()
-                                If Not IsDBNull(row(enum_grddbcrdue.idno_s)) Then fkied = row(enum_grddbcrdue.idno_s).ToString()
-                                fkied = Trim(fkied)
+                                If Not IsDBNull(row(enum_grddbcrdue.famountsdad)) Then famountsdad = row(enum_grddbcrdue.famountsdad).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.famountdue)) Then famountdue = row(enum_grddbcrdue.famountdue).ToString()
+                                If Not IsDBNull(row(enum_grddbcrdue.idno_s)) Then idno_s = row(enum_grddbcrdue.idno_s).ToString()
+                                idno_s = Trim(idno_s)
                                 ' The invoice number is appended unless it is empty or "0"; for
                                 ' example, note "رصيد" with invoice 12 becomes "رصيد الفاتورة 12".
                                 ' The result is then cut to 50 characters.
-                                If fkied <> "" And fkied <> "0" Then fnamedoc = Trim(fnamedoc) & " الفاتورة " & fkied
-                                fnamedoc = Mid(fnamedoc, 1, 50)
+                                If idno_s <> "" And idno_s <> "0" Then fnote = Trim(fnote) & " الفاتورة " & idno_s
+                                fnote = Mid(fnote, 1, 50)
                                 ' When the paid column has a value, the sheet's term is replaced
                                 ' by value-(paid); for example, 1000 and 400 give "1000-(400)".
                                 ' Spaces are then removed and the text is cut to 50 characters.
-                                If ddamana <> "" Then fterm = fvaldoc & "-(" & ddamana & ")"
-                                fterm = fterm.Replace(" ", "")
-                                fterm = fterm.Replace(" ", "")
-                                fterm = fterm.Replace(" ", "")
-                                fterm = fterm.Replace(" ", "")
-                                fterm = fterm.Replace(" ", "")
+                                If famountsdad <> "" Then fterm = famountdue & "-(" & famountsdad & ")"
                                 fterm = fterm.Replace(" ", "")
                                 fterm = Mid(fterm, 1, 50)
-                                fnamedoc = Trim(fnamedoc)
+                                fnote = Trim(fnote)
                                 fterm = Trim(fterm)
-                                idpaperno = Trim(idpaperno)
-                                mname = Trim(mname)
+                                fnocb = Trim(fnocb)
+                                fperson = Trim(fperson)
                                 If Not IsDBNull(row(enum_grddbcrdue.famountnet)) Then
-                                    ' If the remaining value does not parse, numb stays 0. The row
+                                    ' If the remaining value does not parse, famount stays 0. The row
                                     ' then fails the check below and is neither posted nor written
                                     ' to the text file.
-                                    System.Decimal.TryParse(row(enum_grddbcrdue.famountnet), numb)
+                                    System.Decimal.TryParse(row(enum_grddbcrdue.famountnet), famount)
                                 End If
                                 ' The sheet's sign is dropped. Direction comes only from the
                                 ' optdbcr1 choice, stored in @fdbcr.
-                                If numb < 0 Then numb = Math.Abs(numb)
+                                If famount < 0 Then famount = Math.Abs(famount)
                                 ' A row needs a name, a due date, a journal date and a nonzero
                                 ' amount. Rows failing this are skipped silently, without a line
                                 ' in the text file.
-                                If mname <> "" And fdatedue <> "" And fdate <> "" And numb <> 0 Then
+                                If fperson <> "" And fdatedue <> "" And fdate <> "" And famount <> 0 Then
                                     ' Everything in this block runs only for the first row that
                                     ' passes the check above. So the journal date, the entry
                                     ' header and the shared parameters come from that row, and
                                     ' every due line reuses them. If no row qualifies, no entry is
                                     ' inserted, yet the commit and the success message still
                                     ' happen.
-                                    If x = 1 Then
+                                    If loopstep = 1 Then
 
 
                                         mcommand.Parameters.AddWithValue("@iduser", Giduser)
@@ -307,31 +302,33 @@ Partial Public Class Form1
 
 
                                     End If
-                                    x = 2
-                                    ' sg and sk were already required to be non-empty before the
-                                    ' file was opened, so this block always runs.
-                                    If sg <> "" Or sk <> "" Or Trim(mname) <> "" Then
+                                    loopstep = 2
+                                    ' gidgroupperson and gidkindperson were already required to be
+                                    ' non-empty before the file was opened, so this block always
+                                    ' runs.
+                                    If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fperson) <> "" Then
 
-                                        tmpid = ""
+                                        idperson = ""
                                         ' Single quotes in the name are doubled so the name can
                                         ' sit inside the SQL literal. The match is exact, within
                                         ' the chosen branch and activity.
-                                        seekdatarows("Select fperson,idperson from person  where fperson='" & mname.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
                                         If Not IsNothing(mseekrowdata) Then
                                             If Not IsDBNull(mseekrowdata(1)) Then
-                                                tmpid = mseekrowdata(1)
+                                                idperson = mseekrowdata(1)
                                                 Gidpersonnew = mseekrowdata(1)
                                             End If
                                             mseekrowdata = Nothing
                                         End If
-                                        ' An unknown name creates a new person in group sg with
-                                        ' classification sk. A non-numeric result sends the row to
-                                        ' the text file instead of posting it.
-                                        If tmpid = "" And Trim(mname) <> "" Then
+                                        ' An unknown name creates a new person in group
+                                        ' gidgroupperson with classification gidkindperson. A
+                                        ' non-numeric result sends the row to the text file instead
+                                        ' of posting it.
+                                        If idperson = "" And Trim(fperson) <> "" Then
 
-                                            Gidpersonnew = addeditperson(txtmsg, Me, sg, "", "", "", "", "", "", "", "", sk, "", Trim(mname), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(fperson), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
                                         End If
-                                        tmpid = Gidpersonnew
+                                        idperson = Gidpersonnew
                                     End If
                                     ' The due number is MAX+1 per branch and activity, computed
                                     ' inside the same transaction as the entry.
@@ -352,8 +349,8 @@ Partial Public Class Form1
                                     ' Rows without a numeric person id are logged in the same
                                     ' column order as the header line. The amount logged is the
                                     ' absolute value.
-                                    If Not IsNumeric(tmpid) Then
-                                        sr.WriteLine(vbTab & idpaperno & vbTab & fkied & vbTab & fdate & vbTab & fvaldoc & vbTab & ddamana & vbTab & numb & vbTab & fdatedue & vbTab & mname & vbTab & fterm & vbTab & fnamedoc)
+                                    If Not IsNumeric(idperson) Then
+                                        sr.WriteLine(vbTab & fnocb & vbTab & idno_s & vbTab & fdate & vbTab & famountdue & vbTab & famountsdad & vbTab & famount & vbTab & fdatedue & vbTab & fperson & vbTab & fterm & vbTab & fnote)
                                         errflag = True
                                     Else
 
@@ -362,11 +359,11 @@ Partial Public Class Form1
                                         Else
                                             mcommand.Parameters("@idpersonaccount").Value = 5
                                         End If
-                                        mcommand.Parameters("@idperson").Value = tmpid
-                                        mcommand.Parameters("@famount").Value = numb
-                                        mcommand.Parameters("@fnote").Value = fnamedoc
+                                        mcommand.Parameters("@idperson").Value = idperson
+                                        mcommand.Parameters("@famount").Value = famount
+                                        mcommand.Parameters("@fnote").Value = fnote
                                         mcommand.Parameters("@fterm").Value = fterm
-                                        mcommand.Parameters("@fnocb").Value = idpaperno
+                                        mcommand.Parameters("@fnocb").Value = fnocb
                                         mcommand.Parameters("@fdatedue").Value = System.Convert.ToDateTime(fdatedue)
                                         mcommand.ExecuteNonQuery()
                                     End If
@@ -394,8 +391,8 @@ Partial Public Class Form1
                                 ' server that would cause the rollback to fail, such as
                                 ' a closed connection.
 
-                                If InStr(ex.ToString(), "Failure creating file") > 0 And md = 0 Then
-                                    md = 1
+                                If InStr(ex.ToString(), "Failure creating file") > 0 And trycount = 0 Then
+                                    trycount = 1
                                     GoTo nextmd
                                 End If
                                 savrerr("btndbcrdue2", ex1.ToString())
