@@ -29,12 +29,12 @@ Partial Public Class Form1
             Exit Sub
         End If
         Dim trycount As Integer = 0
-        Dim mcheckperson As String = ""
-        Dim mcheck1 As String = ""
+        Dim fperson As String = ""
+        Dim idperson As String = ""
         Dim OpenFileDialog1 As New OpenFileDialog()
         Dim filepath1 As String
-        Dim mexcelpers As String = ""
-        Dim mexcelgroups As String = ""
+        Dim gidkindperson As String = ""
+        Dim gidgroupperson As String = ""
         Try
             Dim loopquestion As Integer = 1
             ' The result is read from mseekrowdata, using its second value. The array is cleared
@@ -42,14 +42,14 @@ Partial Public Class Form1
             seekdatarows(gmysqlkindperson & " where fkindperson='عميل' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
             If Not IsNothing(mseekrowdata) Then
                 If Not IsDBNull(mseekrowdata(1)) Then
-                    mexcelpers = mseekrowdata(1)
+                    gidkindperson = mseekrowdata(1)
                 End If
                 mseekrowdata = Nothing
             End If
             seekdatarows(gmysqlgroupperson & " where idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text & " order by idgroupperson ", 2)
             If Not IsNothing(mseekrowdata) Then
                 If Not IsDBNull(mseekrowdata(1)) Then
-                    mexcelgroups = mseekrowdata(1)
+                    gidgroupperson = mseekrowdata(1)
                 End If
                 mseekrowdata = Nothing
             End If
@@ -59,11 +59,11 @@ Partial Public Class Form1
                 MsgBox("قم باضافة مستخدم جديد من الخيارات لهذا الفرع")
                 Exit Sub
             End If
-            If mexcelgroups = "" Then
+            If gidgroupperson = "" Then
                 MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
                 Exit Sub
             End If
-            If mexcelpers = "" Then
+            If gidkindperson = "" Then
                 MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
                 Exit Sub
             End If
@@ -73,7 +73,8 @@ Partial Public Class Form1
                 .Title = "Import data from Excel file"
             End With
             If OpenFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-1010:           filepath1 = OpenFileDialog1.FileName
+opensheet:
+                filepath1 = OpenFileDialog1.FileName
 
                 Dim ocn As System.Data.OleDb.OleDbConnection
                 ' Jet with Excel 8.0 is used only for .xls files on the first attempt; every other
@@ -95,25 +96,25 @@ Partial Public Class Form1
                     oda.Fill(dsxcel)
                 Catch ex As Exception When InStr(ex.ToString, "Failure creating file") > 0 And trycount = 0
                     trycount = 1
-                    GoTo 1010
+                    GoTo opensheet
                 End Try
-                Dim ff1 As Boolean = True
+                Dim fldcolumn As Boolean = True
                 ' Columns are checked by position and compared case-insensitively. The loop reads
                 ' them by the same positions, those of enum_dbcr. A sheet with fewer than five
                 ' columns throws here and reaches the outer Catch.
-                If LCase(dsxcel.Columns(enum_dbcr.autono).ColumnName) <> "autono" Then ff1 = False
-                If LCase(dsxcel.Columns(enum_dbcr.famount).ColumnName) <> "kst" Then ff1 = False
-                If LCase(dsxcel.Columns(enum_dbcr.fperson).ColumnName) <> "to" Then ff1 = False
-                If LCase(dsxcel.Columns(enum_dbcr.fdate).ColumnName) <> "da_s" Then ff1 = False
-                If LCase(dsxcel.Columns(enum_dbcr.fnote).ColumnName) <> "kind" Then ff1 = False
-                If ff1 = False Then
+                If LCase(dsxcel.Columns(enum_dbcr.autono).ColumnName) <> "autono" Then fldcolumn = False
+                If LCase(dsxcel.Columns(enum_dbcr.famount).ColumnName) <> "kst" Then fldcolumn = False
+                If LCase(dsxcel.Columns(enum_dbcr.fperson).ColumnName) <> "to" Then fldcolumn = False
+                If LCase(dsxcel.Columns(enum_dbcr.fdate).ColumnName) <> "da_s" Then fldcolumn = False
+                If LCase(dsxcel.Columns(enum_dbcr.fnote).ColumnName) <> "kind" Then fldcolumn = False
+                If fldcolumn = False Then
                     MsgBox("اعمدة جدول الاكسل غير مطابقة مع النماذج القياسى")
                     Exit Sub
                 End If
-                Dim i1 As Double = 0
-                Dim ftype1 As String = ""
-                Dim fdate1 As String = ""
-                Dim fnote1 As String = ""
+                Dim famount As Double = 0
+                Dim fdbcr As String = ""
+                Dim fdate As String = ""
+                Dim fnote As String = ""
                 oda = New System.Data.OleDb.OleDbDataAdapter("select * from [Sheet1$]", ocn)
                 oda.TableMappings.Add("Table", "Test")
                 Dim ds As New DataSet()
@@ -132,36 +133,36 @@ Partial Public Class Form1
                         Dim mcomdest As String = ""
                         Dim loopstep As Integer = 1
                         For Each r As DataRow In ds.Tables(0).Rows
-                            mcheckperson = ""
+                            fperson = ""
                             Gidpersonnew = ""
-                            i1 = 0
-                            ftype1 = "1"
-                            fdate1 = ""
-                            fnote1 = ""
+                            famount = 0
+                            fdbcr = "1"
+                            fdate = ""
+                            fnote = ""
                             If Not IsDBNull(r(enum_dbcr.fperson)) Then
-                                mcheckperson = r(enum_dbcr.fperson).ToString
+                                fperson = r(enum_dbcr.fperson).ToString
                             End If
                             If Not IsDBNull(r(enum_dbcr.fdate)) Then
-                                fdate1 = r(enum_dbcr.fdate).ToString
+                                fdate = r(enum_dbcr.fdate).ToString
                             End If
                             If Not IsDBNull(r(enum_dbcr.fnote)) Then
-                                fnote1 = r(enum_dbcr.fnote).ToString
+                                fnote = r(enum_dbcr.fnote).ToString
                             End If
                             If Not IsDBNull(r(enum_dbcr.famount)) Then
-                                ' An amount that does not parse leaves i1 at 0, so the row is
+                                ' An amount that does not parse leaves famount at 0, so the row is
                                 ' skipped below.
-                                Decimal.TryParse(r(enum_dbcr.famount), i1)
+                                Decimal.TryParse(r(enum_dbcr.famount), famount)
                             End If
                             ' A negative amount becomes a credit line stored as its absolute
                             ' value. For example, -250 is stored as famount 250, fdbcr -1 and
                             ' idpersonaccount 5.
-                            If i1 < 0 Then
-                                ftype1 = "-1"
-                                i1 = Math.Abs(i1)
+                            If famount < 0 Then
+                                fdbcr = "-1"
+                                famount = Math.Abs(famount)
                             End If
                             ' A row without a name or date, or with a zero amount, adds nothing
                             ' and does not trigger creation of the journal header.
-                            If mcheckperson = "" Or fdate1 = "" Or i1 = 0 Then Continue For
+                            If fperson = "" Or fdate = "" Or famount = 0 Then Continue For
                             ' The header and all shared parameters are created once, on the first
                             ' usable row. Later rows only change parameter values. The header date
                             ' comes from this row and every line reuses the same @fdate.
@@ -172,12 +173,12 @@ Partial Public Class Form1
                                 command.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
                                 ' An invalid date on the first usable row abandons the whole
                                 ' import.
-                                If Not IsDate(fdate1) Then
+                                If Not IsDate(fdate) Then
                                     transaction.Rollback()
                                     txtmsg.Text = "التاريخ غير صحيح fdate"
                                     Exit Sub
                                 Else
-                                    Dim mfdate As Date = Convert.ToDateTime(fdate1)
+                                    Dim mfdate As Date = Convert.ToDateTime(fdate)
                                     command.Parameters.AddWithValue("@fdate", mfdate)
                                 End If
                                 Dim idaccked As Long = 0
@@ -221,15 +222,15 @@ Partial Public Class Form1
                             End If
                             loopstep = 2
 
-                            If mexcelgroups <> "" Or mexcelpers <> "" Or Trim(mcheckperson) <> "" Then
+                            If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fperson) <> "" Then
                                 'seek person exist or no
-                                mcheck1 = ""
+                                idperson = ""
                                 ' The person is matched by exact name within the selected branch
                                 ' and program item. Single quotes are doubled inside the literal.
-                                seekdatarows("Select fperson,idperson from person  where fperson='" & mcheckperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+                                seekdatarows("Select fperson,idperson from person  where fperson='" & fperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
                                 If Not IsNothing(mseekrowdata) Then
                                     If Not IsDBNull(mseekrowdata(1)) Then
-                                        mcheck1 = mseekrowdata(1)
+                                        idperson = mseekrowdata(1)
                                         Gidpersonnew = mseekrowdata(1)
                                     End If
                                     mseekrowdata = Nothing
@@ -237,8 +238,8 @@ Partial Public Class Form1
 
                                 ' A missing person is created with the first group and the
                                 ' customer kind found before the dialog opened.
-                                If mcheck1 = "" And Trim(mcheckperson) <> "" Then
-                                    Gidpersonnew = addeditperson(txtmsg, Me, mexcelgroups, "", "", "", "", "", "", "", "", mexcelpers, "", Trim(mcheckperson),
+                                If idperson = "" And Trim(fperson) <> "" Then
+                                    Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(fperson),
                                         "", "", "", "", "", "", "", "", "", "", 0,
                                         False, False, False, False, False, False, False, "", 0, 0,
                                         "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "",
@@ -249,7 +250,7 @@ Partial Public Class Form1
                             mcomdest = "INSERT INTO dbcr (idcentercost,idaccked,idpersonaccount,idperson,idbranch,idprogramitems,idcurrancydbcr,famount, fdbcr, fdate, fprcurrancydbcr, fnote,iduser,dateentry) values (@idcentercost,@idaccked,@idpersonaccount,@idperson,@idbranch,@idprogramitems,@idcurrancydbcr, @famount, @fdbcr, @fdate, @fprcurrancydbcr, @fnote,@iduser,@dateentry)"
                             command.CommandText = mcomdest
                             ' Debit lines post to account 1 and credit lines to account 5.
-                            If CType(ftype1, Integer) = 1 Then
+                            If CType(fdbcr, Integer) = 1 Then
                                 command.Parameters("@idpersonaccount").Value = 1
                             Else
                                 command.Parameters("@idpersonaccount").Value = 5
@@ -258,14 +259,14 @@ Partial Public Class Form1
                             ' is left out. Other rows continue, and the rest are still committed.
                             If Not IsNumeric(Gidpersonnew) Then
                                 MsgBox("لم يسجل " & _
-                                       mcheckperson)
+                                       fperson)
                                 Continue For
                             End If
 
                             command.Parameters("@idperson").Value = Gidpersonnew
-                            command.Parameters("@famount").Value = i1
-                            command.Parameters("@fdbcr").Value = ftype1
-                            command.Parameters("@fnote").Value = fnote1
+                            command.Parameters("@famount").Value = famount
+                            command.Parameters("@fdbcr").Value = fdbcr
+                            command.Parameters("@fnote").Value = fnote
                             command.ExecuteNonQuery()
                         Next
                         ' All lines and the header commit together. Any exception in the loop
@@ -284,7 +285,7 @@ Partial Public Class Form1
                                 ' mentions "Failure creating file". It retries once from the
                                 ' file-path step with trycount set to 1, which makes the
                                 ' connection below use ACE even for an .xls file.
-                                GoTo 1010
+                                GoTo opensheet
                             End If
                             savrerr("btndbcr2", ex2.ToString)
                             MsgBox(ex2.Message & " " & ex2.Source)

@@ -22,21 +22,21 @@ Partial Public Class Form1
             cmbbranchseek.Focus()
             Exit Sub
         End If
-        Dim mexcelpers As String = ""
-        Dim mexcelgroups As String = ""
+        Dim gidkindperson As String = ""
+        Dim gidgroupperson As String = ""
         Dim OpenFileDialog1 As New OpenFileDialog()
         Try
             seekdatarows(gmysqlkindperson & " where fkindperson='عميل' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
             If Not IsNothing(mseekrowdata) Then
                 If Not IsDBNull(mseekrowdata(1)) Then
-                    mexcelpers = mseekrowdata(1)
+                    gidkindperson = mseekrowdata(1)
                 End If
                 mseekrowdata = Nothing
             End If
             seekdatarows(gmysqlgroupperson & " where idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text & " order by idgroupperson ", 2)
             If Not IsNothing(mseekrowdata) Then
                 If Not IsDBNull(mseekrowdata(1)) Then
-                    mexcelgroups = mseekrowdata(1)
+                    gidgroupperson = mseekrowdata(1)
                 End If
                 mseekrowdata = Nothing
             End If
@@ -44,11 +44,11 @@ Partial Public Class Form1
                 MsgBox("قم باضافة مستخدم جديد من الخيارات لهذا الفرع")
                 Exit Sub
             End If
-            If mexcelgroups = "" Then
+            If gidgroupperson = "" Then
                 MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
                 Exit Sub
             End If
-            If mexcelpers = "" Then
+            If gidkindperson = "" Then
                 MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
                 Exit Sub
             End If
@@ -74,11 +74,11 @@ Partial Public Class Form1
                         If mperson = "" Then Continue For
                         command.Parameters("@fperson").Value = mperson
                         If Not IsNothing(command.ExecuteScalar()) Then Continue For
-                        Dim midgroup As String = mexcelgroups
+                        Dim midgroup As String = gidgroupperson
                         If mcell(enum_person.fgroupperson) <> "" Then
                             savenew("groupperson", "fgroupperson", mcell(enum_person.fgroupperson), "idbranch", idbranchseek.Text, "", "", True, "idprogramitems", idprogramitemsseek.Text, "idgroupperson", midgroup)
                         End If
-                        Dim midkind As String = mexcelpers
+                        Dim midkind As String = gidkindperson
                         If mcell(enum_person.fkindperson) <> "" Then
                             savenew("kindperson", "fkindperson", mcell(enum_person.fkindperson), "idbranch", idbranchseek.Text, "", "", True, "idprogramitems", idprogramitemsseek.Text, "idkindperson", midkind)
                         End If
@@ -124,23 +124,23 @@ Partial Public Class Form1
             cmbbranchseek.Focus()
             Exit Sub
         End If
-        Dim type_personmore As String = ""
+        Dim gidkindperson As String = ""
         seekdatarows(gmysqlkindperson & " where fkindperson='مورد' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
-        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then type_personmore = mseekrowdata(1)
+        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then gidkindperson = mseekrowdata(1)
         mseekrowdata = Nothing
-        Dim idgr As String = ""
+        Dim gidgroupperson As String = ""
         seekdatarows(gmysqlgroupperson & " where idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text & " order by idgroupperson ", 2)
-        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then idgr = mseekrowdata(1)
+        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then gidgroupperson = mseekrowdata(1)
         mseekrowdata = Nothing
         If Giduser = "" Then
             MsgBox("قم باضافة مستخدم جديد من الخيارات لهذا الفرع")
             Exit Sub
         End If
-        If idgr = "" Then
+        If gidgroupperson = "" Then
             MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
             Exit Sub
         End If
-        If type_personmore = "" Then
+        If gidkindperson = "" Then
             MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
             Exit Sub
         End If
@@ -196,7 +196,7 @@ Partial Public Class Form1
                         seekid("person", "fperson", mcompany, "", "", lblperson, "idperson", " and idprogramitems=" & idprogramitemsseek.Text & " and idbranch=" & idbranchseek.Text)
                         mcompanies(i) = lblperson.Text
                         If mcompanies(i) = "" Then
-                            mcompanies(i) = addeditperson(txtmsg, Me, idgr, "", "", "", "", "", "", "", "", type_personmore, "", mcompany, "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "-", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                            mcompanies(i) = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", mcompany, "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "-", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
                         End If
                     Next
                     Gidpersonnew = mcompanies(0)

@@ -32,48 +32,39 @@ Partial Public Class Form1
             cmbstorseek.Focus()
             Exit Sub
         End If
-        ' errtry stays 0 on the first pass. The inner Catch sets it to 1 and jumps back through
+        ' trycount stays 0 on the first pass. The inner Catch sets it to 1 and jumps back through
         ' the While loop, so an .xls file is then opened through ACE instead of Jet.
-        Dim errtry As Integer = 0
+        Dim trycount As Integer = 0
         '----------------------------------------------------------------------
-        Dim type_personmore As String = ""
+        Dim gidkindperson As String = ""
         seekdatarows(gmysqlkindperson & " where fkindperson='مورد' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
-        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then type_personmore = mseekrowdata(1)
+        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then gidkindperson = mseekrowdata(1)
         mseekrowdata = Nothing
         '----------------------------------------------------------------------
-        Dim idgr As String = ""
+        Dim gidgroupperson As String = ""
         seekdatarows(gmysqlgroupperson & " where idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text & " order by idgroupperson ", 2)
-        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then idgr = mseekrowdata(1)
+        If IsNothing(mseekrowdata) = False Then If IsDBNull(mseekrowdata(1)) = False Then gidgroupperson = mseekrowdata(1)
         mseekrowdata = Nothing
         '----------------------------------------------------------------------
         If Giduser = "" Then
             MsgBox("قم باضافة مستخدم جديد من الخيارات لهذا الفرع")
             Exit Sub
         End If
-        If idgr = "" Then
+        If gidgroupperson = "" Then
             MsgBox("قم باضافة مجموعة جديدة للاشخاص لهذا الفرع")
             Exit Sub
         End If
-        If type_personmore = "" Then
+        If gidkindperson = "" Then
             MsgBox("قم باضافة تصنيف جديد للاشخاص باسم عميل وكذلك مورد لهذا الفرع")
             Exit Sub
         End If
-        Dim savecolor As Integer = 1
-        Dim oldshow As String = ""
-        Dim oldkind As Double = 0
-        Dim oldname As String = ""
-        Dim oldcolor As String = ""
-        Dim oldsize As String = ""
-        Dim oldfarz As String = ""
         Dim oldunit As Integer = 1
         Dim olddet As String = ""
         Dim txtunit As String = ""
         Dim fbkgun2 As Double = 1
         Dim fbkgun3 As Double = 1
-        Dim txtexdate As String = ""
-        Dim txtexpdate As String = ""
         Dim txtexperson As String = ""
-        Dim txtideprson As String = ""
+        Dim txtidperson As String = ""
         Dim OpenFileDialog1 As New OpenFileDialog
         With OpenFileDialog1
             .Filter = "Excel files(*.xls)|*.xls|files(*.xlsx)|*.xlsx|All files (*.*)|*.*"
@@ -89,7 +80,7 @@ Partial Public Class Form1
                 ' On the first attempt .xls uses Jet 4.0 with Excel 8.0. Everything else,
                 ' including .xlsx and the retry, uses ACE 12.0. HDR=Yes takes the first sheet row
                 ' as column names, and IMEX=1 reads mixed-type columns as text.
-                If Path.GetExtension(FileName).ToUpper() = ".XLS" And errtry = 0 Then
+                If Path.GetExtension(FileName).ToUpper() = ".XLS" And trycount = 0 Then
                     oleDbConn = New OleDbConnection("provider=Microsoft.Jet.OLEDB.4.0;data source='" & FileName & "';Extended Properties='Excel 8.0; HDR=Yes; IMEX=1'")
                 Else
                     oleDbConn = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;data source='" & FileName & "';Extended Properties='Excel 12.0; HDR=Yes; IMEX=1'")
@@ -102,14 +93,13 @@ Partial Public Class Form1
                 Dim testDataTable As New DataTable
                 Try
                     oleDbAdapter.Fill(testDataTable)
-                Catch ex As Exception When InStr(ex.ToString(), "Failure creating file") > 0 And errtry = 0
-                    errtry = 1
+                Catch ex As Exception When InStr(ex.ToString(), "Failure creating file") > 0 And trycount = 0
+                    trycount = 1
                     Continue While
                 End Try
                 Dim fldcolumn As Boolean = True
                 ' Headers are checked by position, not case-sensitive, for the first eight columns
-                ' only. Columns da_exp, da_expcode, too, da_s and size, which are read later, are not
-                ' checked.
+                ' only. Columns da_exp, too, da_s and size, which are read later, are not checked.
                 If LCase(testDataTable.Columns(enum_gard.stor).ColumnName) <> "stor" Then fldcolumn = False
                 If LCase(testDataTable.Columns(enum_gard.name).ColumnName) <> "name" Then fldcolumn = False
                 If LCase(testDataTable.Columns(enum_gard.color).ColumnName) <> "color" Then fldcolumn = False
@@ -165,13 +155,12 @@ Partial Public Class Form1
                     Try
                         '-----------------------------------------------------------
                         Dim txt_day As String = ""
-                        Dim txt_month As String = ""
                         Dim txtkind As String = ""
                         Dim txtname As String = ""
                         Dim txtcolor As String = "*"
                         Dim txtsize As String = "*"
                         Dim txtfarz As String = "*"
-                        Dim txtexp_date As String = ""
+                        Dim txtfdate As String = ""
                         Dim rowcount As Integer = 1
                         Dim oldstor As String = ""
                         Dim txtstor As String = ""
@@ -180,36 +169,36 @@ Partial Public Class Form1
                             ' person (too), and these apply to every line. An invalid date
                             ' rolls everything back and skips to ngard.
                             If rowcount = 1 Then
-                                If IsDBNull(row(enum_gard.da_s)) = False Then txtexp_date = row(enum_gard.da_s).ToString
-                                If IsDate(txtexp_date) = False Then
+                                If IsDBNull(row(enum_gard.da_s)) = False Then txtfdate = row(enum_gard.da_s).ToString
+                                If IsDate(txtfdate) = False Then
                                     sw9.Close()
                                     command.Transaction.Rollback()
                                     txtmsg.Text = "التاريخ غير صحيح da_s"
                                     idaccked = ""
                                     GoTo ngard
                                 End If
-                                Dim txtdateime2 As DateTime = Convert.ToDateTime(txtexp_date)
-                                command.Parameters.AddWithValue("@fdate", txtdateime2)
+                                Dim mfdate As DateTime = Convert.ToDateTime(txtfdate)
+                                command.Parameters.AddWithValue("@fdate", mfdate)
                                 If IsDBNull(row(enum_gard.too)) = False Then txtexperson = Trim(row(enum_gard.too).ToString)
                                 ' A blank person defaults to "جرد", so the check below is always
                                 ' true and a person id is always looked up or created.
                                 If txtexperson = "" Then txtexperson = "جرد"
                                 Gidpersonnew = ""
                                 If Trim(txtexperson) <> "" Then
-                                    txtideprson = ""
+                                    txtidperson = ""
                                     seekdatarows("select fperson,idperson from person  where fperson='" & txtexperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
                                     If IsNothing(mseekrowdata) = False Then
                                         If IsDBNull(mseekrowdata(1)) = False Then
-                                            txtideprson = mseekrowdata(1)
+                                            txtidperson = mseekrowdata(1)
                                             Gidpersonnew = mseekrowdata(1)
                                         End If
                                         mseekrowdata = Nothing
                                     End If
-                                    If txtideprson = "" And Trim(txtexperson) <> "" Then
+                                    If txtidperson = "" And Trim(txtexperson) <> "" Then
                                         ' When no person of that name exists in this branch and
                                         ' activity, one is added using the group and the supplier
                                         ' classification found above.
-                                        Gidpersonnew = addeditperson(txtmsg, Me, idgr, "", "", "", "", "", "", "", "", type_personmore, "", Trim(txtexperson), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "-", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                        Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(txtexperson), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "-", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
                                     End If
                                 End If
                                 command.Parameters.AddWithValue("@facckedcode", "")
@@ -353,11 +342,11 @@ Partial Public Class Form1
                             ' on the form, and the next row naming a store looks it up again.
                             If lblshowstor.Visible = True And IsDBNull(row(enum_gard.stor)) = False Then
                                 If oldstor <> row(enum_gard.stor) Then
-                                    Dim lblyy3 As New Label
-                                    lblyy3.Text = ""
-                                    seekid("stor", "fstor", row(enum_gard.stor).ToString, "", "", lblyy3, "idstor", " and idprogramitems=" & idprogramitemsseek.Text & " and idbranch=" & idbranchseek.Text)
-                                    If lblyy3.Text <> "" Then
-                                        txtstor = lblyy3.Text
+                                    Dim lblstor As New Label
+                                    lblstor.Text = ""
+                                    seekid("stor", "fstor", row(enum_gard.stor).ToString, "", "", lblstor, "idstor", " and idprogramitems=" & idprogramitemsseek.Text & " and idbranch=" & idbranchseek.Text)
+                                    If lblstor.Text <> "" Then
+                                        txtstor = lblstor.Text
                                     Else
                                         savenew("stor", "fstor", row(enum_gard.stor), "idbranch", idbranchseek.Text, "idprogramitems", idprogramitemsseek.Text, True, "", "", "idstor", txtstor)
                                     End If
@@ -375,14 +364,12 @@ Partial Public Class Form1
                                 If olddet <> "" Then
                                     If chkenterexdate.Checked = True Then '------------------------------------------------
                                         txt_day = ""
-                                        txt_month = ""
                                         If IsDBNull(row(enum_gard.da_exp)) = False Then
                                             ' Only a real date in da_exp is kept, formatted
                                             ' yyyy/MM/dd. Any other value leaves txt_day blank,
                                             ' and the blank is still passed to savenew.
                                             If IsDate(row(enum_gard.da_exp)) Then txt_day = Format(row(enum_gard.da_exp), "yyyy/MM/dd")
                                         End If
-                                        If IsDBNull(row(enum_gard.da_expcode)) = False Then txt_month = row(enum_gard.da_expcode).ToString
                                         ' 1900/01/01 is stored as no expiry date.
                                         If txt_day = "1900/01/01" Then
                                             command.Parameters("@idexpdate").Value = DBNull.Value
@@ -439,8 +426,8 @@ Partial Public Class Form1
                             savrerr("btngard", ex.ToString())
                             MsgBox(ex.Message & " " & ex.Source)
                         Catch ex2 As Exception
-                            If InStr(ex.ToString(), "Failure creating file") > 0 And errtry = 0 Then
-                                errtry = 1
+                            If InStr(ex.ToString(), "Failure creating file") > 0 And trycount = 0 Then
+                                trycount = 1
                                 GoTo oo
                             Else
                                 savrerr("btngard2", ex.ToString())
