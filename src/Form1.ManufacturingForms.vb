@@ -25,13 +25,13 @@ Partial Public Class Form1
         Using sourceConnection As New SqlConnection(conectstr)
             sourceConnection.Open()
 
-            Dim WithreadDataGrid As SqlCommand = sourceConnection.CreateCommand
+            Dim sourceCommand As SqlCommand = sourceConnection.CreateCommand
 
-            WithreadDataGrid.CommandTimeout = 120
+            sourceCommand.CommandTimeout = 120
             Try
 
 
-                WithreadDataGrid.Connection = sourceConnection
+                sourceCommand.Connection = sourceConnection
                 Dim idcoststepsname As Int64 = 0
                 searchsql = "SELECT top 1 idcoststepsname FROM coststepsname where  idprogramitems=@idprogramitems "
                 searchsql = searchsql.Replace("@idprogramitems", idprogramitemsseek.Text)
@@ -54,8 +54,8 @@ where mainitem.idprogramitems=@idprogramitems
 group by main.fname,mainitem.iddet "
                 searchsql = searchsql.Replace("@idprogramitems", idprogramitemsseek.Text)
 
-                WithreadDataGrid.CommandText = searchsql
-                Dim reader As SqlDataReader = WithreadDataGrid.ExecuteReader()
+                sourceCommand.CommandText = searchsql
+                Dim reader As SqlDataReader = sourceCommand.ExecuteReader()
                 If reader.HasRows Then
                     Do While reader.Read()
                         Dim idmanfforms As Int64 = 0
@@ -239,17 +239,6 @@ group by main.fname,mainitem.iddet "
 
         Catch ex As Exception
             MsgBox(ex.ToString)
-        End Try
-    End Sub
-
-    <System.Diagnostics.DebuggerNonUserCode()>
-    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        Try
-            If disposing AndAlso components IsNot Nothing Then
-                components.Dispose()
-            End If
-        Finally
-            MyBase.Dispose(disposing)
         End Try
     End Sub
 End Class
