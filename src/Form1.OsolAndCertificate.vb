@@ -145,7 +145,6 @@ SET IDENTITY_INSERT dbo.expdate off"
             strsql = "USE master;
 CREATE MASTER KEY ENCRYPTION BY PASSWORD = 'YOUR_MASTER_KEY_PASSWORD';
 CREATE CERTIFICATE TDE_Certificate WITH SUBJECT='Certificate for TDE';"
-            strsql = strsql.Replace("@cmbdata", cmbdata.Text)
             cmd.CommandText = strsql
             cmd.ExecuteNonQuery()
             MsgBox("CREATE  MASTER KEY+CERTIFICATE")

@@ -189,9 +189,8 @@ Partial Public Class Form1
     End Sub
 
     Public Function Getid(ByVal mtab As String, ByVal mfld As String, ByVal mdatafld As String, ByVal mshowmsg As Boolean, ByVal mfldseek As String, ByVal xtracond As String) As String
-        Dim mtemp, mtemp2 As String
+        Dim mtemp2 As String
         mtemp2 = ""
-        mtemp = ""
         If mdatafld = "" Then
             Getid = mtemp2
             Exit Function
@@ -207,7 +206,6 @@ Partial Public Class Form1
             End If
 
             Dim Qfldid As String = ""
-            Dim mref As String = ""
 
 
             Qfldid = "Select " & mfldseek & " from " & mtab & xstr
@@ -288,10 +286,10 @@ SET IDENTITY_INSERT dbo.maindet off
             End If
 
             Dim mchktrans As Boolean = False
-            Dim INforChangArabic As String = "Update maindet SET idcompany1=@idcompany1,idcompany2=@idcompany2,idcompany3=@idcompany3,fmodel=@fmodel,fnumdim=@fnumdim,fnum=@fnum,fdep=@fdep,fwid=@fwid,fhig=@fhig,fdarb=@fdarb,fprnum=@fprnum,fratpr_r1=@fratpr_r1,fratpr_r2=@fratpr_r2,fratpr_r3=@fratpr_r3,fratpr_r4=@fratpr_r4,fratpr_r5=@fratpr_r5,frat_gomhor=@frat_gomhor,frat_mandob=@frat_mandob,fpr_byqu_s=@fpr_byqu_s,fservice=@fservice,fchkrased=@fchkrased,ftaxp=@ftaxp,fexpdate=@fexpdate,fpr_spolicy=@fpr_spolicy,fpr_rpolicy=@fpr_rpolicy,fcalcpr_rfromfirst=@fcalcpr_rfromfirst,fqu_tow=@fqu_tow,fser=@fser,fvis=@fvis,falarm_s=@falarm_s,ftxtalarm_s=@ftxtalarm_s,falarm_w=@falarm_w,ftxtalarm_w=@ftxtalarm_w,fpdis_w=@fpdis_w,fprcent_w=@fprcent_w,fefect_w=@fefect_w,fpdis_s1=@fpdis_s1,fpdis_s2=@fpdis_s2,fpdis_s3=@fpdis_s3,fpdis_s4=@fpdis_s4,fpdis_s5=@fpdis_s5,fprcent_s=@fprcent_s,fefect_s=@fefect_s,fpotherdis_w=@fpotherdis_w,fpotherdis_s=@fpotherdis_s,fnote=@fnote,fshowpr_sd_s=@fshowpr_sd_s, fshowpdis_s=@fshowpdis_s, fshowpotherdis_s=@fshowpotherdis_s, fshowpr_sd_w=@fshowpr_sd_w, fshowpdis_w=@fshowpdis_w, fshowpotherdis_w=@fshowpotherdis_w, fshowtaxp=@fshowtaxp,fbounsforqu_s=@fbounsforqu_s where iddet=" & mtemp
+            Dim updatemaindetsql As String = "Update maindet SET idcompany1=@idcompany1,idcompany2=@idcompany2,idcompany3=@idcompany3,fmodel=@fmodel,fnumdim=@fnumdim,fnum=@fnum,fdep=@fdep,fwid=@fwid,fhig=@fhig,fdarb=@fdarb,fprnum=@fprnum,fratpr_r1=@fratpr_r1,fratpr_r2=@fratpr_r2,fratpr_r3=@fratpr_r3,fratpr_r4=@fratpr_r4,fratpr_r5=@fratpr_r5,frat_gomhor=@frat_gomhor,frat_mandob=@frat_mandob,fpr_byqu_s=@fpr_byqu_s,fservice=@fservice,fchkrased=@fchkrased,ftaxp=@ftaxp,fexpdate=@fexpdate,fpr_spolicy=@fpr_spolicy,fpr_rpolicy=@fpr_rpolicy,fcalcpr_rfromfirst=@fcalcpr_rfromfirst,fqu_tow=@fqu_tow,fser=@fser,fvis=@fvis,falarm_s=@falarm_s,ftxtalarm_s=@ftxtalarm_s,falarm_w=@falarm_w,ftxtalarm_w=@ftxtalarm_w,fpdis_w=@fpdis_w,fprcent_w=@fprcent_w,fefect_w=@fefect_w,fpdis_s1=@fpdis_s1,fpdis_s2=@fpdis_s2,fpdis_s3=@fpdis_s3,fpdis_s4=@fpdis_s4,fpdis_s5=@fpdis_s5,fprcent_s=@fprcent_s,fefect_s=@fefect_s,fpotherdis_w=@fpotherdis_w,fpotherdis_s=@fpotherdis_s,fnote=@fnote,fshowpr_sd_s=@fshowpr_sd_s, fshowpdis_s=@fshowpdis_s, fshowpotherdis_s=@fshowpotherdis_s, fshowpr_sd_w=@fshowpr_sd_w, fshowpdis_w=@fshowpdis_w, fshowpotherdis_w=@fshowpotherdis_w, fshowtaxp=@fshowtaxp,fbounsforqu_s=@fbounsforqu_s where iddet=" & mtemp
 
 
-            updatemaindet(INforChangArabic, "", Gidpersonnew, Gidpersonnew2, Gidpersonnew3, "", "",
+            updatemaindet(updatemaindetsql, "", Gidpersonnew, Gidpersonnew2, Gidpersonnew3, "", "",
                        Gfmodel, Gnumdim, Gnum, Gdep, Gwid, Ghig, Gdarb, "",
                         Gratpr_r1, Gratpr_r2, Gratpr_r3, Gratpr_r4, Gratpr_r5, Grat_gomhor, Grat_mandob,
                         Gfqunit1_max, Gfqunit1_min, False, Gservice, Gchkrased, Gtaxp,

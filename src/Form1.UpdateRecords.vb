@@ -18,7 +18,6 @@ Partial Public Class Form1
             MsgBox("file datachang.mdf not found")
         Else
 
-            Dim ifrom As Long = 0
             Dim strqry As String = ""
             ' This is the main connection for the set-based statements. After the first USE
             ' statement further down, its session stays in the database picked in cmbdata, so

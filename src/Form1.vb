@@ -197,21 +197,19 @@ UPDATE maindet
         If Mid(Application.StartupPath, 1, 2) = "\\" Then
             Exit Sub
         End If
-        Dim tstr As String = ""
         ' Only the first al*.mdf file returned is used, because the loop exits after one pass. The
         ' database name is the file path with its first character dropped, lowercased, ".mdf"
         ' removed, and then backslashes, dots, colons and spaces stripped. For example, "C:\App
         ' Data\al2020.mdf" becomes "appdataal2020".
-        Dim lines22() As String = System.IO.Directory.GetFiles(Gcurdir, "al*.mdf")
-        Dim tstr2 As String = ""
-        For Each line In lines22
-            tstr2 = ""
+        Dim mdffiles() As String = System.IO.Directory.GetFiles(Gcurdir, "al*.mdf")
+        Dim mdbname As String = ""
+        For Each line In mdffiles
             txtfile.Text = line
-            tstr2 = Mid(line, 2)
-            tstr2 = Replace(LCase(tstr2), ".mdf", "")
-            tstr2 = tstr2.Replace("\", "").Replace(".", "").Replace(":", "").Replace(" ", "")
+            mdbname = Mid(line, 2)
+            mdbname = Replace(LCase(mdbname), ".mdf", "")
+            mdbname = mdbname.Replace("\", "").Replace(".", "").Replace(":", "").Replace(" ", "")
 
-            cmbdata.Text = tstr2
+            cmbdata.Text = mdbname
             Exit For
         Next
         chkattachserver()
