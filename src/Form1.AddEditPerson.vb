@@ -23,7 +23,7 @@ Partial Public Class Form1
             ' The 300-second timeout applies to every statement sent through cmd.
             cmd.CommandTimeout = 300
             ' One transaction covers the duplicate check and every insert or update below. Only
-            ' the Commit at 308 makes the writes permanent. Returning before it leaves the
+            ' the Commit at the end makes the writes permanent. Returning before it leaves the
             ' transaction open, and disposing the connection at End Using rolls it back.
             Dim sqlTran As SqlTransaction = cn.BeginTransaction("SampleTransaction")
             Try
@@ -226,23 +226,23 @@ Partial Public Class Form1
                 cmd.Parameters.AddWithValue("@fmalt", cmbmalt)
                 cmd.Parameters.AddWithValue("@fovertime", chkovertime)
 
-                Dim q As String
-                Dim r As String
-                Dim r2 As String
-                Dim r3 As String
-                Dim r4 As String
-                Dim r7 As String
+                Dim sqlperson As String
+                Dim sqlpersondb As String
+                Dim sqlpersonemp As String
+                Dim sqlpersondbother As String
+                Dim sqlpersonpartners As String
+                Dim sqlpersoncr As String
 
                 Dim idpersonreturn As String
-                ' For edits, the returned id is the one passed in. For inserts, it is replaced at
-                ' 223 by the id the database assigned.
+                ' For edits, the returned id is the one passed in. For inserts, it is replaced below
+                ' by the id the database assigned.
                 idpersonreturn = idperson
 
                 If idperson = "" Then
                     '------------------------------------------------------------------------------person
-                    q = "INSERT INTO person (idperson,idprogramitems,idbranch,idgroupperson, idmandob,idkindperson, fperson, fEperson, fgov, fcity, fadres, ftel1, ftel2, ftel3, ftel4, femail, fpictpath, fwarn, fhid, fnote, fdballow,fcodeperson,fhidemp,fhiddb,fhiddbother,fhidcr,fhidcrother,fhidcurrent,fhidpartners,fpict,ftaxcard,ftaxnofile,finsuranceno) OUTPUT INSERTED.idperson values((SELECT IIF(NOT MAX(idperson) IS NULL,MAX(idperson)+1,100) FROM person where idprogramitems=@idprogramitems AND idbranch=@idbranch),@idprogramitems,@idbranch,@idgroupperson, @idmandob, @idkindperson, @fperson, @fEperson, @fgov, @fcity, @fadres, @ftel1, @ftel2, @ftel3, @ftel4, @femail, @fpictpath, @fwarn, @fhid, @fnote, @fdballow,@fcodeperson,@fhidemp,@fhiddb,@fhiddbother,@fhidcr,@fhidcrother,@fhidcurrent,@fhidpartners,@fpict,@ftaxcard,@ftaxnofile,@finsuranceno) "
+                    sqlperson = "INSERT INTO person (idperson,idprogramitems,idbranch,idgroupperson, idmandob,idkindperson, fperson, fEperson, fgov, fcity, fadres, ftel1, ftel2, ftel3, ftel4, femail, fpictpath, fwarn, fhid, fnote, fdballow,fcodeperson,fhidemp,fhiddb,fhiddbother,fhidcr,fhidcrother,fhidcurrent,fhidpartners,fpict,ftaxcard,ftaxnofile,finsuranceno) OUTPUT INSERTED.idperson values((SELECT IIF(NOT MAX(idperson) IS NULL,MAX(idperson)+1,100) FROM person where idprogramitems=@idprogramitems AND idbranch=@idbranch),@idprogramitems,@idbranch,@idgroupperson, @idmandob, @idkindperson, @fperson, @fEperson, @fgov, @fcity, @fadres, @ftel1, @ftel2, @ftel3, @ftel4, @femail, @fpictpath, @fwarn, @fhid, @fnote, @fdballow,@fcodeperson,@fhidemp,@fhiddb,@fhiddbother,@fhidcr,@fhidcrother,@fhidcurrent,@fhidpartners,@fpict,@ftaxcard,@ftaxnofile,@finsuranceno) "
 
-                    cmd.CommandText = q
+                    cmd.CommandText = sqlperson
                     Dim rdr As SqlDataReader
                     rdr = cmd.ExecuteReader
                     If rdr.HasRows Then
@@ -264,30 +264,30 @@ Partial Public Class Form1
                     ' Every new person gets one row in each of the seven account tables, each with
                     ' a fixed idpersonaccount from 1 to 7. The edit branch only runs UPDATEs, so
                     ' it relies on these rows already existing.
-                    r = "INSERT INTO persondb (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersondb, fprlist, fprlist2) values(@idprogramitems,@idbranch,@idperson,'1',@fcodepersondb, @fprlist, @fprlist2)"
-                    r2 = "INSERT INTO personemp (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersonemp,idcashstor, idshift, idcurrancy, fkind, fgrad, fjob,iddep, fdep, idsarf,fsarf, fsalary, fkstslf, fdisallslf, fdatestart, fdateend, fnocard, fcardkind, fmalt, fovertime,fprcurrancy,fp_empcomation) values(@idprogramitems,@idbranch,@idperson,'2',@fcodepersonemp,@idcashstor, @idshift, @idcurrancy, @fkind, @fgrad, @fjob,@iddep, @fdep, @idsarf,@fsarf, @fsalary, @fkstslf, @fdisallslf, @fdatestart, @fdateend, @fnocard, @fcardkind, @fmalt, @fovertime,@fprcurrancy,@fp_empcomation)"
-                    r3 = "INSERT INTO persondbother (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersondbother) values(@idprogramitems,@idbranch,@idperson,'3',@fcodepersondbother)"
-                    r4 = "INSERT INTO personpartners (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersonpartners) values(@idprogramitems,@idbranch,@idperson,'4',@fcodepersonpartners)"
-                    r7 = "INSERT INTO personcr (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersoncr) values(@idprogramitems,@idbranch,@idperson,'5',@fcodepersoncr)"
-                    Dim r8 As String
-                    r8 = "INSERT INTO personcrother (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersoncrother) values(@idprogramitems,@idbranch,@idperson,'6',@fcodepersoncrother)"
-                    Dim r9 As String
-                    r9 = "INSERT INTO personcurrent (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersoncurrent) values(@idprogramitems,@idbranch,@idperson,'7',@fcodepersoncurrent)"
+                    sqlpersondb = "INSERT INTO persondb (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersondb, fprlist, fprlist2) values(@idprogramitems,@idbranch,@idperson,'1',@fcodepersondb, @fprlist, @fprlist2)"
+                    sqlpersonemp = "INSERT INTO personemp (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersonemp,idcashstor, idshift, idcurrancy, fkind, fgrad, fjob,iddep, fdep, idsarf,fsarf, fsalary, fkstslf, fdisallslf, fdatestart, fdateend, fnocard, fcardkind, fmalt, fovertime,fprcurrancy,fp_empcomation) values(@idprogramitems,@idbranch,@idperson,'2',@fcodepersonemp,@idcashstor, @idshift, @idcurrancy, @fkind, @fgrad, @fjob,@iddep, @fdep, @idsarf,@fsarf, @fsalary, @fkstslf, @fdisallslf, @fdatestart, @fdateend, @fnocard, @fcardkind, @fmalt, @fovertime,@fprcurrancy,@fp_empcomation)"
+                    sqlpersondbother = "INSERT INTO persondbother (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersondbother) values(@idprogramitems,@idbranch,@idperson,'3',@fcodepersondbother)"
+                    sqlpersonpartners = "INSERT INTO personpartners (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersonpartners) values(@idprogramitems,@idbranch,@idperson,'4',@fcodepersonpartners)"
+                    sqlpersoncr = "INSERT INTO personcr (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersoncr) values(@idprogramitems,@idbranch,@idperson,'5',@fcodepersoncr)"
+                    Dim sqlpersoncrother As String
+                    sqlpersoncrother = "INSERT INTO personcrother (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersoncrother) values(@idprogramitems,@idbranch,@idperson,'6',@fcodepersoncrother)"
+                    Dim sqlpersoncurrent As String
+                    sqlpersoncurrent = "INSERT INTO personcurrent (idprogramitems,idbranch,idperson,idpersonaccount,fcodepersoncurrent) values(@idprogramitems,@idbranch,@idperson,'7',@fcodepersoncurrent)"
 
-                    cmd.CommandText = r
+                    cmd.CommandText = sqlpersondb
                     cmd.ExecuteNonQuery()
-                    cmd.CommandText = r2
+                    cmd.CommandText = sqlpersonemp
                     cmd.ExecuteNonQuery()
-                    cmd.CommandText = r3
+                    cmd.CommandText = sqlpersondbother
                     cmd.ExecuteNonQuery()
 
-                    cmd.CommandText = r4
+                    cmd.CommandText = sqlpersonpartners
                     cmd.ExecuteNonQuery()
-                    cmd.CommandText = r7
+                    cmd.CommandText = sqlpersoncr
                     cmd.ExecuteNonQuery()
-                    cmd.CommandText = r8
+                    cmd.CommandText = sqlpersoncrother
                     cmd.ExecuteNonQuery()
-                    cmd.CommandText = r9
+                    cmd.CommandText = sqlpersoncurrent
                     cmd.ExecuteNonQuery()
 
                 Else
@@ -302,45 +302,45 @@ Partial Public Class Form1
                         '-------------------------------------------تعديل
                         cmd.Parameters.AddWithValue("@idperson", idperson)
 
-                        q = "update person Set fpict=@fpict,idgroupperson=@idgroupperson, idmandob=@idmandob,idkindperson=@idkindperson,fperson=@fperson, fEperson=@fEperson, fgov=@fgov, fcity=@fcity, fadres=@fadres, ftel1=@ftel1, ftel2=@ftel2, ftel3=@ftel3, ftel4=@ftel4, femail=@femail, fpictpath=@fpictpath, fwarn=@fwarn, fhid=@fhid, fnote=@fnote, fdballow=@fdballow,fcodeperson=@fcodeperson,fhidemp=@fhidemp,fhiddb=@fhiddb,fhiddbother=@fhiddbother,fhidcr=@fhidcr,fhidcrother=@fhidcrother,fhidcurrent=@fhidcurrent,fhidpartners=@fhidpartners,ftaxcard=@ftaxcard,ftaxnofile=@ftaxnofile,finsuranceno=@finsuranceno where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch "
-                        cmd.CommandText = q
+                        sqlperson = "update person Set fpict=@fpict,idgroupperson=@idgroupperson, idmandob=@idmandob,idkindperson=@idkindperson,fperson=@fperson, fEperson=@fEperson, fgov=@fgov, fcity=@fcity, fadres=@fadres, ftel1=@ftel1, ftel2=@ftel2, ftel3=@ftel3, ftel4=@ftel4, femail=@femail, fpictpath=@fpictpath, fwarn=@fwarn, fhid=@fhid, fnote=@fnote, fdballow=@fdballow,fcodeperson=@fcodeperson,fhidemp=@fhidemp,fhiddb=@fhiddb,fhiddbother=@fhiddbother,fhidcr=@fhidcr,fhidcrother=@fhidcrother,fhidcurrent=@fhidcurrent,fhidpartners=@fhidpartners,ftaxcard=@ftaxcard,ftaxnofile=@ftaxnofile,finsuranceno=@finsuranceno where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch "
+                        cmd.CommandText = sqlperson
                         cmd.ExecuteNonQuery()
 
-                        r = "update persondb SET fcodepersondb=@fcodepersondb, fprlist=@fprlist, fprlist2=@fprlist2 where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
-                        cmd.CommandText = r
+                        sqlpersondb = "update persondb SET fcodepersondb=@fcodepersondb, fprlist=@fprlist, fprlist2=@fprlist2 where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        cmd.CommandText = sqlpersondb
                         cmd.ExecuteNonQuery()
 
-                        r2 = "update personemp SET fcodepersonemp=@fcodepersonemp,idcashstor=@idcashstor, idshift=@idshift, idcurrancy=@idcurrancy, fkind=@fkind, fgrad=@fgrad, fjob=@fjob, iddep=@iddep, fdep=@fdep, idsarf=@idsarf,fsarf=@fsarf, fsalary=@fsalary, fkstslf=@fkstslf, fdisallslf=@fdisallslf, fdatestart=@fdatestart, fdateend=@fdateend, fnocard=@fnocard, fcardkind=@fcardkind, fmalt=@fmalt, fovertime=@fovertime,fprcurrancy=@fprcurrancy,fp_empcomation=@fp_empcomation where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
-                        cmd.CommandText = r2
+                        sqlpersonemp = "update personemp SET fcodepersonemp=@fcodepersonemp,idcashstor=@idcashstor, idshift=@idshift, idcurrancy=@idcurrancy, fkind=@fkind, fgrad=@fgrad, fjob=@fjob, iddep=@iddep, fdep=@fdep, idsarf=@idsarf,fsarf=@fsarf, fsalary=@fsalary, fkstslf=@fkstslf, fdisallslf=@fdisallslf, fdatestart=@fdatestart, fdateend=@fdateend, fnocard=@fnocard, fcardkind=@fcardkind, fmalt=@fmalt, fovertime=@fovertime,fprcurrancy=@fprcurrancy,fp_empcomation=@fp_empcomation where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        cmd.CommandText = sqlpersonemp
                         cmd.ExecuteNonQuery()
-                        r3 = "update persondbother SET fcodepersondbother=@fcodepersondbother where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        sqlpersondbother = "update persondbother SET fcodepersondbother=@fcodepersondbother where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
 
-                        cmd.CommandText = r3
+                        cmd.CommandText = sqlpersondbother
                         cmd.ExecuteNonQuery()
-                        r4 = "update personpartners SET fcodepersonpartners=@fcodepersonpartners where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        sqlpersonpartners = "update personpartners SET fcodepersonpartners=@fcodepersonpartners where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
 
-                        cmd.CommandText = r4
+                        cmd.CommandText = sqlpersonpartners
                         cmd.ExecuteNonQuery()
-                        r7 = "update personcr SET fcodepersoncr=@fcodepersoncr where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
-                        cmd.CommandText = r7
+                        sqlpersoncr = "update personcr SET fcodepersoncr=@fcodepersoncr where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        cmd.CommandText = sqlpersoncr
                         cmd.ExecuteNonQuery()
-                        Dim r8 As String
-                        r8 = "update personcrother SET fcodepersoncrother=@fcodepersoncrother where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
-                        cmd.CommandText = r8
+                        Dim sqlpersoncrother As String
+                        sqlpersoncrother = "update personcrother SET fcodepersoncrother=@fcodepersoncrother where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        cmd.CommandText = sqlpersoncrother
                         cmd.ExecuteNonQuery()
-                        Dim r9 As String
-                        r9 = "update personcurrent SET fcodepersoncurrent=@fcodepersoncurrent where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
-                        cmd.CommandText = r9
+                        Dim sqlpersoncurrent As String
+                        sqlpersoncurrent = "update personcurrent SET fcodepersoncurrent=@fcodepersoncurrent where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        cmd.CommandText = sqlpersoncurrent
                         cmd.ExecuteNonQuery()
                     ElseIf mfrm.Name = "frminputgard" Or mfrm.Name = "frmrest" Then
                         cmd.Parameters.AddWithValue("@idperson", idperson)
                         '-------------------------------------------- update لمدير الامن
-                        q = "update person SET idgroupperson=@idgroupperson, idmandob=@idmandob, fcodeperson=@fcodeperson, idkindperson=@idkindperson, fperson=@fperson, fgov=@fgov, fcity=@fcity, fadres=@fadres, ftel1=@ftel1, ftel2=@ftel2 where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        sqlperson = "update person SET idgroupperson=@idgroupperson, idmandob=@idmandob, fcodeperson=@fcodeperson, idkindperson=@idkindperson, fperson=@fperson, fgov=@fgov, fcity=@fcity, fadres=@fadres, ftel1=@ftel1, ftel2=@ftel2 where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
 
-                        cmd.CommandText = q
+                        cmd.CommandText = sqlperson
                         cmd.ExecuteNonQuery()
-                        r = "Update persondb SET  fprlist=@fprlist where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
-                        cmd.CommandText = r
+                        sqlpersondb = "Update persondb SET  fprlist=@fprlist where idperson=@idperson and idprogramitems=@idprogramitems and idbranch=@idbranch"
+                        cmd.CommandText = sqlpersondb
                         cmd.ExecuteNonQuery()
 
                     End If
