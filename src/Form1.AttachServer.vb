@@ -166,28 +166,28 @@ Partial Public Class Form1
                     ' Gcurdir does not fail on a duplicate database name.
                     If (File.Exists(Gcurdir & "\datachang.mdf")) = True Then
                         Using cn2 As New SqlConnection("server=" & txtserver.Text & "\" & Gserverinstant & ";User ID=sa;Password=" & Gserverinstantpass & ";Connect Timeout=120")
-                        Dim cmd As SqlCommand
-                        cn2.Open()
+                            Dim cmd As SqlCommand
+                            cn2.Open()
 
-                        cmd = cn2.CreateCommand
-                        cmd.CommandTimeout = 300
-                        cmd.CommandType = CommandType.Text
-                        cmd.Connection = cn2
+                            cmd = cn2.CreateCommand
+                            cmd.CommandTimeout = 300
+                            cmd.CommandType = CommandType.Text
+                            cmd.Connection = cn2
 
-                        strsql = vbCrLf & vbCrLf & "USE [master]" & vbCrLf & "BEGIN" & vbCrLf & "IF EXISTS (" & vbCrLf & "SELECT  db.name ,  Physical_Name FROM sys.master_files mf INNER JOIN     sys.databases db ON db.database_id = mf.database_id " & vbTab & "where lower(db.name) = 'datachang'" & vbCrLf & ")" & vbCrLf & "BEGIN" & vbCrLf & "    EXEC master.dbo.sp_detach_db @dbname = N'datachang'" & vbCrLf & vbTab & vbCrLf & "END" & vbCrLf & "End" & vbCrLf & vbCrLf & vbCrLf
+                            strsql = vbCrLf & vbCrLf & "USE [master]" & vbCrLf & "BEGIN" & vbCrLf & "IF EXISTS (" & vbCrLf & "SELECT  db.name ,  Physical_Name FROM sys.master_files mf INNER JOIN     sys.databases db ON db.database_id = mf.database_id " & vbTab & "where lower(db.name) = 'datachang'" & vbCrLf & ")" & vbCrLf & "BEGIN" & vbCrLf & "    EXEC master.dbo.sp_detach_db @dbname = N'datachang'" & vbCrLf & vbTab & vbCrLf & "END" & vbCrLf & "End" & vbCrLf & vbCrLf & vbCrLf
 
-                        cmd.CommandText = strsql
-                        cmd.ExecuteNonQuery()
+                            cmd.CommandText = strsql
+                            cmd.ExecuteNonQuery()
 
-                        strsql = "sp_attach_db 'datachang',@filename1,@filename2"
-                        cmd.CommandText = strsql
-                        cmd.Parameters.AddWithValue("@filename1", Gcurdir & "\datachang.mdf")
-                        cmd.Parameters.AddWithValue("@filename2", Gcurdir & "\datachang_log.ldf")
-                        cmd.ExecuteScalar()
+                            strsql = "sp_attach_db 'datachang',@filename1,@filename2"
+                            cmd.CommandText = strsql
+                            cmd.Parameters.AddWithValue("@filename1", Gcurdir & "\datachang.mdf")
+                            cmd.Parameters.AddWithValue("@filename2", Gcurdir & "\datachang_log.ldf")
+                            cmd.ExecuteScalar()
 
-                        ' This is set only when the helper file exists. Otherwise
-                        ' conectstrfrom keeps its earlier value.
-                        conectstrfrom = "server=" & txtserver.Text & "\" & Gserverinstant & ";database=datachang;User ID=sa;Password=" & Gserverinstantpass & ";Connect Timeout=120"
+                            ' This is set only when the helper file exists. Otherwise
+                            ' conectstrfrom keeps its earlier value.
+                            conectstrfrom = "server=" & txtserver.Text & "\" & Gserverinstant & ";database=datachang;User ID=sa;Password=" & Gserverinstantpass & ";Connect Timeout=120"
                         End Using
 
                     End If

@@ -416,16 +416,16 @@ opensheet:
             ' This connects to the named instance as sa, so it works even when the work database
             ' is absent.
             Using lconn1 As New SqlConnection("server=" & txtserver.Text & "\" + Gserverinstant & ";User ID=sa;Password=" + Gserverinstantpass + ";Connect Timeout=120")
-            lconn1.Open()
-            Dim command As SqlCommand
+                lconn1.Open()
+                Dim command As SqlCommand
 
-            command = lconn1.CreateCommand()
-            command.CommandTimeout = 120
-            command.CommandType = CommandType.Text
-            ' SINGLE_USER WITH ROLLBACK IMMEDIATE disconnects other sessions and rolls back their
-            ' open transactions, which the detach requires. The block does nothing when datachang
-            ' is not attached, and the name is compared in lower case.
-            Dim mstr As String = "
+                command = lconn1.CreateCommand()
+                command.CommandTimeout = 120
+                command.CommandType = CommandType.Text
+                ' SINGLE_USER WITH ROLLBACK IMMEDIATE disconnects other sessions and rolls back their
+                ' open transactions, which the detach requires. The block does nothing when datachang
+                ' is not attached, and the name is compared in lower case.
+                Dim mstr As String = "
 
 USE [master]
 
@@ -440,8 +440,8 @@ BEGIN
 END
 End
 "
-            command.CommandText = mstr
-            command.ExecuteNonQuery()
+                command.CommandText = mstr
+                command.ExecuteNonQuery()
             End Using
         Catch ex As Exception
             ' A failure is only shown, and the form still closes.

@@ -157,14 +157,14 @@ CREATE UNIQUE NONCLUSTERED INDEX [NonClusteredIndex-20200415-002249] ON [dbo].[e
         Else
             Using sqlConnection1 As New SqlConnection(conectstr)
 
-            sqlConnection1.Open()
-            Dim cmdtamyiz As SqlCommand = sqlConnection1.CreateCommand
-            cmdtamyiz.CommandTimeout = 300
-            cmdtamyiz.Connection = sqlConnection1
-            ' Adds one row per item of the activity for the branch and skips combinations already
-            ' present. The WHERE on kind discards items whose join chain does not reach a kind
-            ' row.
-            Dim str As String = "USE [" + cmbdata.Text.Replace("]", "]]") + "];   
+                sqlConnection1.Open()
+                Dim cmdtamyiz As SqlCommand = sqlConnection1.CreateCommand
+                cmdtamyiz.CommandTimeout = 300
+                cmdtamyiz.Connection = sqlConnection1
+                ' Adds one row per item of the activity for the branch and skips combinations already
+                ' present. The WHERE on kind discards items whose join chain does not reach a kind
+                ' row.
+                Dim str As String = "USE [" + cmbdata.Text.Replace("]", "]]") + "];   
 INSERT INTO maindetbranch (
 idprogramitems,idbranch,iddet) 
 select @idprogramitems,@idbranch,iddet FROM maindet
@@ -174,13 +174,13 @@ left join maincolor on maincolor.idcolor=mainsize.idcolor
 left join main on main.idname=maincolor.idname
 Left join kind on kind.idkind=main.idkind 
 where kind.idprogramitems=@idprogramitems and CAST(@idprogramitems AS VARCHAR(100))+'-'+CAST(@idbranch AS VARCHAR(100))+'-'+CAST(iddet AS VARCHAR(100))  NOT IN (SELECT CAST(idprogramitems AS VARCHAR(100))+'-'+CAST(idbranch AS VARCHAR(100))+'-'+CAST(iddet AS VARCHAR(100)) FROM maindetbranch)"
-            ' Values are passed as label text and converted by SQL Server.
-            cmdtamyiz.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
-            cmdtamyiz.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                ' Values are passed as label text and converted by SQL Server.
+                cmdtamyiz.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+                cmdtamyiz.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
 
-            cmdtamyiz.CommandText = str
-            cmdtamyiz.ExecuteNonQuery()
-            MsgBox("تمت " + btnupdatemaindetbranch.Text)
+                cmdtamyiz.CommandText = str
+                cmdtamyiz.ExecuteNonQuery()
+                MsgBox("تمت " + btnupdatemaindetbranch.Text)
             End Using
         End If
     End Sub

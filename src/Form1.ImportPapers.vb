@@ -136,369 +136,369 @@ Partial Public Class Form1
                     nomfile = nomfile.Replace(":", "_")
                     Using sw As New StreamWriter(Gcurdir & "\" & nomfile)
 
-                    sw.WriteLine("م" & vbTab & "الورقة" & vbTab & "رقم الورقة" & vbTab & "الفاتورة" & vbTab & "رقم الحساب" & vbTab & "اليومية" & vbTab & "القيمة" & vbTab & "المسدد" & vbTab & "الباقى" & vbTab & "تاريخ الاستحقاق" & vbTab & "الاسـم" & vbTab & "مسحوب على" & vbTab & "شرط الدفع" & vbTab & "تاريخ التحويل" & vbTab & "ملاحظات")
+                        sw.WriteLine("م" & vbTab & "الورقة" & vbTab & "رقم الورقة" & vbTab & "الفاتورة" & vbTab & "رقم الحساب" & vbTab & "اليومية" & vbTab & "القيمة" & vbTab & "المسدد" & vbTab & "الباقى" & vbTab & "تاريخ الاستحقاق" & vbTab & "الاسـم" & vbTab & "مسحوب على" & vbTab & "شرط الدفع" & vbTab & "تاريخ التحويل" & vbTab & "ملاحظات")
 
-                    Using firstconnection As New SqlConnection(conectstr)
-                    firstconnection.Open()
-                    Dim sqlCommand As SqlCommand = firstconnection.CreateCommand
+                        Using firstconnection As New SqlConnection(conectstr)
+                            firstconnection.Open()
+                            Dim sqlCommand As SqlCommand = firstconnection.CreateCommand
 
-                    sqlCommand.CommandTimeout = 300
+                            sqlCommand.CommandTimeout = 300
 
-                    sqlCommand.Parameters.AddWithValue("@iduser", Giduser)
+                            sqlCommand.Parameters.AddWithValue("@iduser", Giduser)
 
-                    sqlCommand.Parameters.AddWithValue("@dateentry", Now)
-
-
-                    Dim fdebit As Double = 0
-                    Dim fdate As String = ""
-                    Dim fnote As String = ""
-                    Dim fkindcb As String = ""
-                    Dim fnocb As String = ""
-                    Dim idno_s As String = ""
-                    Dim fno_bank As String = ""
-                    Dim fdatedue As String = ""
-                    Dim fdraw As String = ""
-                    Dim fterm As String = ""
-                    Dim fdateinbank As String = ""
-                    Dim famountdue As String = ""
-                    Dim famountsdad As String = ""
+                            sqlCommand.Parameters.AddWithValue("@dateentry", Now)
 
 
-                    adapter = New OleDbDataAdapter("select * from [Sheet1$]", connExcel)
-                    adapter.TableMappings.Add("Table", "Test")
-                    ds = New DataSet
-                    adapter.Fill(ds)
-
-                    Using connection As SqlConnection = New SqlConnection(conectstr)
-                        connection.Open()
-                        Dim sqlCommand1 As SqlCommand = connection.CreateCommand
-                        sqlCommand1.CommandTimeout = 300
-
-                        Dim transaction As SqlTransaction
-
-
-                        transaction = connection.BeginTransaction("SampleTransaction")
-
-                        ' Must assign both transaction object and connection
-                        ' to Command object for a pending local transaction
-                        Try
-                            sqlCommand1.Connection = connection
-                            sqlCommand1.Transaction = transaction
+                            Dim fdebit As Double = 0
+                            Dim fdate As String = ""
+                            Dim fnote As String = ""
+                            Dim fkindcb As String = ""
+                            Dim fnocb As String = ""
+                            Dim idno_s As String = ""
+                            Dim fno_bank As String = ""
+                            Dim fdatedue As String = ""
+                            Dim fdraw As String = ""
+                            Dim fterm As String = ""
+                            Dim fdateinbank As String = ""
+                            Dim famountdue As String = ""
+                            Dim famountsdad As String = ""
 
 
-                            Dim sqlQuery As String = ""
-                            Dim hprintfldscont As Integer = 1
+                            adapter = New OleDbDataAdapter("select * from [Sheet1$]", connExcel)
+                            adapter.TableMappings.Add("Table", "Test")
+                            ds = New DataSet
+                            adapter.Fill(ds)
 
-                            Dim idaccked As Long = 0
-                            For Each row As DataRow In ds.Tables(0).Rows
-                                fperson = ""
-                                Gidpersonnew = ""
-                                fdebit = 0
-                                fdate = ""
-                                fnote = ""
-                                fkindcb = ""
-                                fnocb = ""
-                                fno_bank = ""
-                                fbank = ""
-                                drawby = ""
-                                idperson = ""
-                                fdatedue = ""
-                                fdraw = ""
-                                fterm = ""
-                                fdateinbank = ""
-                                idno_s = ""
-                                famountdue = ""
-                                famountsdad = ""
+                            Using connection As SqlConnection = New SqlConnection(conectstr)
+                                connection.Open()
+                                Dim sqlCommand1 As SqlCommand = connection.CreateCommand
+                                sqlCommand1.CommandTimeout = 300
 
-                                If Not IsDBNull(row(enum_grdchek.fperson)) Then
-                                    fperson = row(enum_grdchek.fperson).ToString
-                                End If
-
-                                If Not IsDBNull(row(enum_grdchek.fdate)) Then fdate = row(enum_grdchek.fdate).ToString
-                                If Not IsDBNull(row(enum_grdchek.fnote)) Then fnote = row(enum_grdchek.fnote).ToString
-                                If Not IsDBNull(row(enum_grdchek.fkindcb)) Then fkindcb = row(enum_grdchek.fkindcb).ToString
-                                If Not IsDBNull(row(enum_grdchek.fnocb)) Then fnocb = row(enum_grdchek.fnocb).ToString
-                                If Not IsDBNull(row(enum_grdchek.fno_bank)) Then fno_bank = row(enum_grdchek.fno_bank).ToString
-                                If Not IsDBNull(row(enum_grdchek.fdatedue)) Then fdatedue = row(enum_grdchek.fdatedue).ToString
-                                If Not IsDBNull(row(enum_grdchek.fdraw)) Then fdraw = row(enum_grdchek.fdraw).ToString
-                                If Not IsDBNull(row(enum_grdchek.fterm)) Then fterm = row(enum_grdchek.fterm).ToString
-                                If Not IsDBNull(row(enum_grdchek.fdateinbank)) Then fdateinbank = row(enum_grdchek.fdateinbank).ToString
-                                If Not IsDBNull(row(enum_grdchek.famountsdad)) Then famountsdad = row(enum_grdchek.famountsdad).ToString
-                                If Not IsDBNull(row(enum_grdchek.famountdue)) Then famountdue = row(enum_grdchek.famountdue).ToString
-                                If Not IsDBNull(row(enum_grdchek.idno_s)) Then idno_s = row(enum_grdchek.idno_s).ToString
-                                idno_s = Trim(idno_s)
-                                If idno_s <> "" And idno_s <> "0" Then
-                                    fnote = Trim(fnote) & " الفاتورة " & idno_s
-
-                                End If
-                                fnote = Mid(fnote, 1, 50)
-                                If famountsdad <> "" Then
-                                    fterm = famountdue & "-(" & famountsdad & ")"
-                                End If
-                                fterm = fterm.Replace(" ", "")
-                                fterm = Mid(fterm, 1, 50)
-
-                                fno_bank = Trim(fno_bank)
-                                fnote = Trim(fnote)
-                                fterm = Trim(fterm)
-                                fdraw = Trim(fdraw)
-                                fnocb = Trim(fnocb)
-                                fperson = Trim(fperson)
+                                Dim transaction As SqlTransaction
 
 
-                                If Not IsDBNull(row(enum_grdchek.famountnet)) Then
-                                    Decimal.TryParse(row(enum_grdchek.famountnet), fdebit)
-                                End If
+                                transaction = connection.BeginTransaction("SampleTransaction")
 
-                                If fdebit < 0 Then
-                                    fdebit = Math.Abs(fdebit)
-                                End If
-                                If fdraw = "" Then fdraw = fperson
-
-
-                                If fperson <> "" And fdatedue <> "" And fdate <> "" And fdebit <> 0 Then
-                                    If hprintfldscont = 1 Then
-                                        sqlCommand1.Parameters.AddWithValue("@iduser", Giduser)
-                                        sqlCommand1.Parameters.AddWithValue("@dateentry", Now)
-                                        sqlCommand1.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
-                                        sqlCommand1.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+                                ' Must assign both transaction object and connection
+                                ' to Command object for a pending local transaction
+                                Try
+                                    sqlCommand1.Connection = connection
+                                    sqlCommand1.Transaction = transaction
 
 
-                                        If IsDate(fdate) = False Then
-                                            transaction.Rollback()
-                                            txtmsg.Text = ("التاريخ غير صحيح fdate")
-                                            Exit Sub
-                                        End If
-                                        If IsDate(fdatedue) = False Then
-                                            transaction.Rollback()
-                                            txtmsg.Text = ("التاريخ غير صحيح fdatedue")
-                                            Exit Sub
-                                        End If
-                                        Dim gdatetest As DateTime = Convert.ToDateTime(fdate)
+                                    Dim sqlQuery As String = ""
+                                    Dim hprintfldscont As Integer = 1
 
-                                        sqlCommand1.Parameters.AddWithValue("@fdate", gdatetest)
-                                        sqlCommand1.Parameters.AddWithValue("@facckedcode", "")
-                                        sqlCommand1.Parameters.AddWithValue("@faccked", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
-                                        sqlCommand1.Parameters.AddWithValue("@facckedshort", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
-                                        sqlCommand1.Parameters.AddWithValue("@fld", "dbcr")
-                                        sqlCommand1.Parameters.AddWithValue("@autoked", TriState.True)
-                                        sqlCommand1.CommandText = "INSERT INTO accked (idbranch,idprogramitems,idaccked,facckedcode,fdate,faccked,facckedmanual,facckedshort,fld,autoked,iduser,dateentry) OUTPUT INSERTED.idaccked values (@idbranch,@idprogramitems,(SELECT IIF(NOT MAX(idaccked) IS NULL,MAX(idaccked)+1,1) FROM accked where idprogramitems=@idprogramitems AND idbranch=@idbranch),@facckedcode,@fdate,@faccked,@faccked,@facckedshort,@fld,@autoked,@iduser,@dateentry)"
-
-                                        Dim readerfast6 As SqlDataReader = sqlCommand1.ExecuteReader()
-
-
-                                        If readerfast6.HasRows = True Then
-                                            readerfast6.Read()
-                                            idaccked = (readerfast6("idaccked"))
-
-                                            sqlCommand1.Parameters.AddWithValue("@idaccked", idaccked)
-
-
-                                            readerfast6.Close()
-                                        Else
-                                            readerfast6.Close()
-
-                                            transaction.Rollback()
-                                            txtmsg.Text = ("لم يتم تسجيل قيد")
-                                            idaccked = 0
-                                            Exit Sub
-                                        End If
-
-                                        sqlCommand1.Parameters.Add("@idpersonaccount", SqlDbType.Int)
-                                        sqlCommand1.Parameters.Add("@idkindcb", SqlDbType.Int)
-                                        sqlCommand1.Parameters.Add("@idperson", SqlDbType.BigInt)
-                                        sqlCommand1.Parameters.Add("@iddraw", SqlDbType.BigInt)
-
-                                        sqlCommand1.Parameters.Add("@famount", SqlDbType.Float)
-
-                                        sqlCommand1.Parameters.Add("@fnote", SqlDbType.VarChar)
-                                        sqlCommand1.Parameters.Add("@fterm", SqlDbType.VarChar)
-
-                                        sqlCommand1.Parameters.Add("@fnocb", SqlDbType.VarChar)
-
-                                        sqlCommand1.Parameters.Add("@fdatedue", SqlDbType.DateTime)
-                                        sqlCommand1.Parameters.AddWithValue("@idcurrancydue", idcurrancyseek.Text)
-                                        sqlCommand1.Parameters.AddWithValue("@fprcurrancydue", 1)
-                                        sqlCommand1.Parameters.Add("@idacckeddateinbank", SqlDbType.BigInt)
-                                        sqlCommand1.Parameters.Add("@idbank", SqlDbType.BigInt)
-                                        sqlCommand1.Parameters.Add("@fdateinbank", SqlDbType.DateTime)
-
-                                        If optdbcr1.Checked = True Then
-                                            sqlCommand1.Parameters.AddWithValue("@fdbcr", -1)
-                                        Else
-                                            sqlCommand1.Parameters.AddWithValue("@fdbcr", 1)
-                                        End If
-
-                                    End If 'End First
-
-                                    hprintfldscont = 2
-
-                                    If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fperson) <> "" Then
-                                        idperson = ""
-                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
-
-                                        If Not IsNothing(mseekrowdata) Then
-                                            If Not IsDBNull(mseekrowdata(1)) Then
-                                                idperson = mseekrowdata(1)
-                                                Gidpersonnew = mseekrowdata(1)
-
-                                            End If
-                                            mseekrowdata = Nothing
-                                        End If
-                                        If idperson = "" And Trim(fperson) <> "" Then
-                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(fperson), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
-                                        End If
-
-                                        idperson = Gidpersonnew
-                                    End If
-                                    If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fdraw) <> "" Or Trim(fperson) <> Trim(fdraw) Then
-                                        drawby = ""
-                                        seekdatarows("Select fperson,idperson from person  where fperson='" & fdraw.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
-
-                                        If Not IsNothing(mseekrowdata) Then
-                                            If Not IsDBNull(mseekrowdata(1)) Then
-                                                drawby = mseekrowdata(1)
-                                                Gidpersonnew = mseekrowdata(1)
-                                            End If
-                                            mseekrowdata = Nothing
-                                        End If
-                                        If drawby = "" And Trim(fdraw) <> "" Then
-                                            Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(fdraw), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
-                                        End If
-                                        drawby = Gidpersonnew
-                                    End If
-                                    If drawby = "" Then
-                                        drawby = idperson
-                                    End If
-                                    If Trim(fno_bank) <> "" And fdateinbank <> "" Then
+                                    Dim idaccked As Long = 0
+                                    For Each row As DataRow In ds.Tables(0).Rows
+                                        fperson = ""
+                                        Gidpersonnew = ""
+                                        fdebit = 0
+                                        fdate = ""
+                                        fnote = ""
+                                        fkindcb = ""
+                                        fnocb = ""
+                                        fno_bank = ""
                                         fbank = ""
-                                        seekdatarows("Select fno_bank,idbank from bank  where fno_bank='" & Trim(fno_bank).Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
-                                        If Not IsNothing(mseekrowdata) Then
-                                            If Not IsDBNull(mseekrowdata(1)) Then
-                                                If Not IsNothing(mseekrowdata(1)) Then
-                                                    fbank = mseekrowdata(1)
-                                                End If
-                                            End If
-                                            mseekrowdata = Nothing
+                                        drawby = ""
+                                        idperson = ""
+                                        fdatedue = ""
+                                        fdraw = ""
+                                        fterm = ""
+                                        fdateinbank = ""
+                                        idno_s = ""
+                                        famountdue = ""
+                                        famountsdad = ""
+
+                                        If Not IsDBNull(row(enum_grdchek.fperson)) Then
+                                            fperson = row(enum_grdchek.fperson).ToString
                                         End If
-                                        If fbank = "" Then
-                                            sqlQuery = "INSERT INTO  bank (idbank,idbranch,idprogramitems,fvisa,fno_bank,fvisbank,fbank    ,fbransh,fackind  ,fphone1,fphone2,fphone3,fphone4,fmail,fnotebank,faddres,iduser,dateentry,fvis) OUTPUT INSERTED.idbank values((SELECT IIF(NOT MAX(idbank) IS NULL,MAX(idbank)+1,1) FROM bank where idprogramitems=@idprogramitems AND idbranch=@idbranch)
+
+                                        If Not IsDBNull(row(enum_grdchek.fdate)) Then fdate = row(enum_grdchek.fdate).ToString
+                                        If Not IsDBNull(row(enum_grdchek.fnote)) Then fnote = row(enum_grdchek.fnote).ToString
+                                        If Not IsDBNull(row(enum_grdchek.fkindcb)) Then fkindcb = row(enum_grdchek.fkindcb).ToString
+                                        If Not IsDBNull(row(enum_grdchek.fnocb)) Then fnocb = row(enum_grdchek.fnocb).ToString
+                                        If Not IsDBNull(row(enum_grdchek.fno_bank)) Then fno_bank = row(enum_grdchek.fno_bank).ToString
+                                        If Not IsDBNull(row(enum_grdchek.fdatedue)) Then fdatedue = row(enum_grdchek.fdatedue).ToString
+                                        If Not IsDBNull(row(enum_grdchek.fdraw)) Then fdraw = row(enum_grdchek.fdraw).ToString
+                                        If Not IsDBNull(row(enum_grdchek.fterm)) Then fterm = row(enum_grdchek.fterm).ToString
+                                        If Not IsDBNull(row(enum_grdchek.fdateinbank)) Then fdateinbank = row(enum_grdchek.fdateinbank).ToString
+                                        If Not IsDBNull(row(enum_grdchek.famountsdad)) Then famountsdad = row(enum_grdchek.famountsdad).ToString
+                                        If Not IsDBNull(row(enum_grdchek.famountdue)) Then famountdue = row(enum_grdchek.famountdue).ToString
+                                        If Not IsDBNull(row(enum_grdchek.idno_s)) Then idno_s = row(enum_grdchek.idno_s).ToString
+                                        idno_s = Trim(idno_s)
+                                        If idno_s <> "" And idno_s <> "0" Then
+                                            fnote = Trim(fnote) & " الفاتورة " & idno_s
+
+                                        End If
+                                        fnote = Mid(fnote, 1, 50)
+                                        If famountsdad <> "" Then
+                                            fterm = famountdue & "-(" & famountsdad & ")"
+                                        End If
+                                        fterm = fterm.Replace(" ", "")
+                                        fterm = Mid(fterm, 1, 50)
+
+                                        fno_bank = Trim(fno_bank)
+                                        fnote = Trim(fnote)
+                                        fterm = Trim(fterm)
+                                        fdraw = Trim(fdraw)
+                                        fnocb = Trim(fnocb)
+                                        fperson = Trim(fperson)
+
+
+                                        If Not IsDBNull(row(enum_grdchek.famountnet)) Then
+                                            Decimal.TryParse(row(enum_grdchek.famountnet), fdebit)
+                                        End If
+
+                                        If fdebit < 0 Then
+                                            fdebit = Math.Abs(fdebit)
+                                        End If
+                                        If fdraw = "" Then fdraw = fperson
+
+
+                                        If fperson <> "" And fdatedue <> "" And fdate <> "" And fdebit <> 0 Then
+                                            If hprintfldscont = 1 Then
+                                                sqlCommand1.Parameters.AddWithValue("@iduser", Giduser)
+                                                sqlCommand1.Parameters.AddWithValue("@dateentry", Now)
+                                                sqlCommand1.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                                                sqlCommand1.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+
+
+                                                If IsDate(fdate) = False Then
+                                                    transaction.Rollback()
+                                                    txtmsg.Text = ("التاريخ غير صحيح fdate")
+                                                    Exit Sub
+                                                End If
+                                                If IsDate(fdatedue) = False Then
+                                                    transaction.Rollback()
+                                                    txtmsg.Text = ("التاريخ غير صحيح fdatedue")
+                                                    Exit Sub
+                                                End If
+                                                Dim gdatetest As DateTime = Convert.ToDateTime(fdate)
+
+                                                sqlCommand1.Parameters.AddWithValue("@fdate", gdatetest)
+                                                sqlCommand1.Parameters.AddWithValue("@facckedcode", "")
+                                                sqlCommand1.Parameters.AddWithValue("@faccked", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
+                                                sqlCommand1.Parameters.AddWithValue("@facckedshort", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
+                                                sqlCommand1.Parameters.AddWithValue("@fld", "dbcr")
+                                                sqlCommand1.Parameters.AddWithValue("@autoked", TriState.True)
+                                                sqlCommand1.CommandText = "INSERT INTO accked (idbranch,idprogramitems,idaccked,facckedcode,fdate,faccked,facckedmanual,facckedshort,fld,autoked,iduser,dateentry) OUTPUT INSERTED.idaccked values (@idbranch,@idprogramitems,(SELECT IIF(NOT MAX(idaccked) IS NULL,MAX(idaccked)+1,1) FROM accked where idprogramitems=@idprogramitems AND idbranch=@idbranch),@facckedcode,@fdate,@faccked,@faccked,@facckedshort,@fld,@autoked,@iduser,@dateentry)"
+
+                                                Dim readerfast6 As SqlDataReader = sqlCommand1.ExecuteReader()
+
+
+                                                If readerfast6.HasRows = True Then
+                                                    readerfast6.Read()
+                                                    idaccked = (readerfast6("idaccked"))
+
+                                                    sqlCommand1.Parameters.AddWithValue("@idaccked", idaccked)
+
+
+                                                    readerfast6.Close()
+                                                Else
+                                                    readerfast6.Close()
+
+                                                    transaction.Rollback()
+                                                    txtmsg.Text = ("لم يتم تسجيل قيد")
+                                                    idaccked = 0
+                                                    Exit Sub
+                                                End If
+
+                                                sqlCommand1.Parameters.Add("@idpersonaccount", SqlDbType.Int)
+                                                sqlCommand1.Parameters.Add("@idkindcb", SqlDbType.Int)
+                                                sqlCommand1.Parameters.Add("@idperson", SqlDbType.BigInt)
+                                                sqlCommand1.Parameters.Add("@iddraw", SqlDbType.BigInt)
+
+                                                sqlCommand1.Parameters.Add("@famount", SqlDbType.Float)
+
+                                                sqlCommand1.Parameters.Add("@fnote", SqlDbType.VarChar)
+                                                sqlCommand1.Parameters.Add("@fterm", SqlDbType.VarChar)
+
+                                                sqlCommand1.Parameters.Add("@fnocb", SqlDbType.VarChar)
+
+                                                sqlCommand1.Parameters.Add("@fdatedue", SqlDbType.DateTime)
+                                                sqlCommand1.Parameters.AddWithValue("@idcurrancydue", idcurrancyseek.Text)
+                                                sqlCommand1.Parameters.AddWithValue("@fprcurrancydue", 1)
+                                                sqlCommand1.Parameters.Add("@idacckeddateinbank", SqlDbType.BigInt)
+                                                sqlCommand1.Parameters.Add("@idbank", SqlDbType.BigInt)
+                                                sqlCommand1.Parameters.Add("@fdateinbank", SqlDbType.DateTime)
+
+                                                If optdbcr1.Checked = True Then
+                                                    sqlCommand1.Parameters.AddWithValue("@fdbcr", -1)
+                                                Else
+                                                    sqlCommand1.Parameters.AddWithValue("@fdbcr", 1)
+                                                End If
+
+                                            End If 'End First
+
+                                            hprintfldscont = 2
+
+                                            If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fperson) <> "" Then
+                                                idperson = ""
+                                                seekdatarows("Select fperson,idperson from person  where fperson='" & fperson.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+
+                                                If Not IsNothing(mseekrowdata) Then
+                                                    If Not IsDBNull(mseekrowdata(1)) Then
+                                                        idperson = mseekrowdata(1)
+                                                        Gidpersonnew = mseekrowdata(1)
+
+                                                    End If
+                                                    mseekrowdata = Nothing
+                                                End If
+                                                If idperson = "" And Trim(fperson) <> "" Then
+                                                    Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(fperson), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                                End If
+
+                                                idperson = Gidpersonnew
+                                            End If
+                                            If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fdraw) <> "" Or Trim(fperson) <> Trim(fdraw) Then
+                                                drawby = ""
+                                                seekdatarows("Select fperson,idperson from person  where fperson='" & fdraw.Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+
+                                                If Not IsNothing(mseekrowdata) Then
+                                                    If Not IsDBNull(mseekrowdata(1)) Then
+                                                        drawby = mseekrowdata(1)
+                                                        Gidpersonnew = mseekrowdata(1)
+                                                    End If
+                                                    mseekrowdata = Nothing
+                                                End If
+                                                If drawby = "" And Trim(fdraw) <> "" Then
+                                                    Gidpersonnew = addeditperson(txtmsg, Me, gidgroupperson, "", "", "", "", "", "", "", "", gidkindperson, "", Trim(fdraw), "", "", "", "", "", "", "", "", "", "", 0, False, False, False, False, False, False, False, "", 0, 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, False, "", "", False, "", False, "", "", "", "", Nothing, idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
+                                                End If
+                                                drawby = Gidpersonnew
+                                            End If
+                                            If drawby = "" Then
+                                                drawby = idperson
+                                            End If
+                                            If Trim(fno_bank) <> "" And fdateinbank <> "" Then
+                                                fbank = ""
+                                                seekdatarows("Select fno_bank,idbank from bank  where fno_bank='" & Trim(fno_bank).Replace("'", "''") & "' and idbranch=" & idbranchseek.Text & " and idprogramitems=" & idprogramitemsseek.Text, 2)
+                                                If Not IsNothing(mseekrowdata) Then
+                                                    If Not IsDBNull(mseekrowdata(1)) Then
+                                                        If Not IsNothing(mseekrowdata(1)) Then
+                                                            fbank = mseekrowdata(1)
+                                                        End If
+                                                    End If
+                                                    mseekrowdata = Nothing
+                                                End If
+                                                If fbank = "" Then
+                                                    sqlQuery = "INSERT INTO  bank (idbank,idbranch,idprogramitems,fvisa,fno_bank,fvisbank,fbank    ,fbransh,fackind  ,fphone1,fphone2,fphone3,fphone4,fmail,fnotebank,faddres,iduser,dateentry,fvis) OUTPUT INSERTED.idbank values((SELECT IIF(NOT MAX(idbank) IS NULL,MAX(idbank)+1,1) FROM bank where idprogramitems=@idprogramitems AND idbranch=@idbranch)
                                                                           ,@idbranch,@idprogramitems,0  ,@fno_bank ,0     ,@fno_bank,'القاهرة','جارى',''      ,''    ,''     ,''     ,''   ,''       ,''     ,@iduser,@dateentry,0) "
 
-                                            If Not sqlCommand.Parameters.Contains("@idbranch") Then
-                                                sqlCommand.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
-                                                sqlCommand.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
-                                                sqlCommand.Parameters.Add("@fno_bank", SqlDbType.VarChar)
+                                                    If Not sqlCommand.Parameters.Contains("@idbranch") Then
+                                                        sqlCommand.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                                                        sqlCommand.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+                                                        sqlCommand.Parameters.Add("@fno_bank", SqlDbType.VarChar)
+                                                    End If
+                                                    sqlCommand.Parameters("@fno_bank").Value = Trim(fno_bank)
+
+                                                    sqlCommand.CommandText = sqlQuery
+                                                    Dim readerfast6 As SqlDataReader = sqlCommand.ExecuteReader()
+
+
+                                                    If readerfast6.HasRows = True Then
+                                                        readerfast6.Read()
+                                                        fbank = readerfast6("idbank")
+
+                                                    End If
+                                                    readerfast6.Close()
+                                                End If
                                             End If
-                                            sqlCommand.Parameters("@fno_bank").Value = Trim(fno_bank)
-
-                                            sqlCommand.CommandText = sqlQuery
-                                            Dim readerfast6 As SqlDataReader = sqlCommand.ExecuteReader()
-
-
-                                            If readerfast6.HasRows = True Then
-                                                readerfast6.Read()
-                                                fbank = readerfast6("idbank")
-
-                                            End If
-                                            readerfast6.Close()
-                                        End If
-                                    End If
-                                    sqlQuery = "INSERT INTO chek  (idno_cb,idcentercost,idbranch,idprogramitems,firstked,idaccked,idperson,idpersonaccount, iddraw,idpersonaccountdraw,fnocb, idkindcb, fdbcr,     famount,frat,famountrat, fdate,fdatedue, fterm,fnote,idcurrancydue,fprcurrancydue,iduser,dateentry,idacckeddateinbank,idbank,fdateinbank) OUTPUT INSERTED.idno_cb values ((SELECT IIF(NOT MAX(idno_cb) IS NULL,MAX(idno_cb)+1,1) FROM chek where idprogramitems=@idprogramitems AND idbranch=@idbranch)
+                                            sqlQuery = "INSERT INTO chek  (idno_cb,idcentercost,idbranch,idprogramitems,firstked,idaccked,idperson,idpersonaccount, iddraw,idpersonaccountdraw,fnocb, idkindcb, fdbcr,     famount,frat,famountrat, fdate,fdatedue, fterm,fnote,idcurrancydue,fprcurrancydue,iduser,dateentry,idacckeddateinbank,idbank,fdateinbank) OUTPUT INSERTED.idno_cb values ((SELECT IIF(NOT MAX(idno_cb) IS NULL,MAX(idno_cb)+1,1) FROM chek where idprogramitems=@idprogramitems AND idbranch=@idbranch)
                                                                    ,Null        ,@idbranch,@idprogramitems,@firstked,@idaccked,@idperson,  @idpersonaccount, @iddraw,1,                 @fnocb, @idkindcb, @fdbcr,   @famount,0   ,0         , @fdate,@fdatedue, @fterm,@fnote,@idcurrancydue,@fprcurrancydue,@iduser,@dateentry,@idacckeddateinbank,@idbank,@fdateinbank)"
-                                    If optfirstked1.Checked = True Then
-                                        sqlQuery = sqlQuery.Replace("@firstked", "1")
-                                    Else
-                                        sqlQuery = sqlQuery.Replace("@firstked", "0")
+                                            If optfirstked1.Checked = True Then
+                                                sqlQuery = sqlQuery.Replace("@firstked", "1")
+                                            Else
+                                                sqlQuery = sqlQuery.Replace("@firstked", "0")
+                                            End If
+
+
+                                            sqlCommand1.CommandText = sqlQuery
+
+                                            If IsNumeric(idperson) = False Or fno_bank <> "" And fbank = "" Then
+                                                sw.WriteLine(vbTab & fkindcb & vbTab & fnocb & vbTab & idno_s & vbTab & fno_bank & vbTab & fdate & vbTab & famountdue & vbTab & famountsdad & vbTab & fdebit & vbTab & fdatedue & vbTab & fperson & vbTab & fdraw & vbTab & fterm & vbTab & fdateinbank & vbTab & fnote)
+                                                ok1 = True
+                                            Else
+
+                                                If optdbcr1.Checked = True Then
+                                                    sqlCommand1.Parameters("@idpersonaccount").Value = 1
+                                                Else
+                                                    sqlCommand1.Parameters("@idpersonaccount").Value = 5
+                                                End If
+
+                                                sqlCommand1.Parameters("@idperson").Value = idperson
+
+
+                                                sqlCommand1.Parameters("@iddraw").Value = drawby
+
+                                                sqlCommand1.Parameters("@famount").Value = fdebit
+
+                                                sqlCommand1.Parameters("@fnote").Value = fnote
+
+                                                sqlCommand1.Parameters("@fterm").Value = fterm
+
+                                                sqlCommand1.Parameters("@fnocb").Value = fnocb
+
+
+                                                sqlCommand1.Parameters("@fdatedue").Value = Convert.ToDateTime(fdatedue)
+                                                If fbank <> "" And fdateinbank <> "" Then
+                                                    sqlCommand1.Parameters("@idacckeddateinbank").Value = idaccked
+                                                    sqlCommand1.Parameters("@idbank").Value = fbank
+                                                    sqlCommand1.Parameters("@fdateinbank").Value = Convert.ToDateTime(fdateinbank)
+                                                Else
+                                                    sqlCommand1.Parameters("@idacckeddateinbank").Value = DBNull.Value
+                                                    sqlCommand1.Parameters("@idbank").Value = DBNull.Value
+                                                    sqlCommand1.Parameters("@fdateinbank").Value = DBNull.Value
+                                                End If
+                                                Dim idkindcb As Integer
+                                                If fkindcb = "شيك" Then
+                                                    idkindcb = 1
+                                                Else
+                                                    idkindcb = 2
+                                                End If
+                                                sqlCommand1.Parameters("@idkindcb").Value = idkindcb
+
+                                                sqlCommand1.ExecuteNonQuery()
+                                            End If
+
+
+                                        End If 'end if
+
+                                    Next row
+
+                                    transaction.Commit()
+                                    MsgBox("تمت العملية بنجاح")
+                                    sw.Close()
+                                    If ok1 Then
+                                        MsgBox("ملف الاوراق التى لم تسجل  " & nomfile)
+                                        txtmsg.Text = "افتح الملف " & nomfile
                                     End If
+                                Catch ex As Exception
+                                    Try
+                                        ' Attempt to roll back the transaction.
+                                        transaction.Rollback()
+                                        savrerr("btnchek", ex.ToString)
+
+                                        MsgBox(ex.Message & " " & ex.Source)
 
 
-                                    sqlCommand1.CommandText = sqlQuery
-
-                                    If IsNumeric(idperson) = False Or fno_bank <> "" And fbank = "" Then
-                                        sw.WriteLine(vbTab & fkindcb & vbTab & fnocb & vbTab & idno_s & vbTab & fno_bank & vbTab & fdate & vbTab & famountdue & vbTab & famountsdad & vbTab & fdebit & vbTab & fdatedue & vbTab & fperson & vbTab & fdraw & vbTab & fterm & vbTab & fdateinbank & vbTab & fnote)
-                                        ok1 = True
-                                    Else
-
-                                        If optdbcr1.Checked = True Then
-                                            sqlCommand1.Parameters("@idpersonaccount").Value = 1
-                                        Else
-                                            sqlCommand1.Parameters("@idpersonaccount").Value = 5
+                                    Catch ex2 As Exception
+                                        ' Handles any errors that may have occurred 
+                                        '  on the server that would cause the rollback to fail, 
+                                        '  such as a closed connection.
+                                        If (InStr(ex.ToString, "Failure creating file")) > 0 And trycount = 0 Then
+                                            trycount = 1
+                                            Continue While
                                         End If
+                                        savrerr("btnchek2", ex2.ToString)
 
-                                        sqlCommand1.Parameters("@idperson").Value = idperson
+                                        MsgBox(ex2.Message & " " & ex2.Source)
+                                    End Try
 
-
-                                        sqlCommand1.Parameters("@iddraw").Value = drawby
-
-                                        sqlCommand1.Parameters("@famount").Value = fdebit
-
-                                        sqlCommand1.Parameters("@fnote").Value = fnote
-
-                                        sqlCommand1.Parameters("@fterm").Value = fterm
-
-                                        sqlCommand1.Parameters("@fnocb").Value = fnocb
-
-
-                                        sqlCommand1.Parameters("@fdatedue").Value = Convert.ToDateTime(fdatedue)
-                                        If fbank <> "" And fdateinbank <> "" Then
-                                            sqlCommand1.Parameters("@idacckeddateinbank").Value = idaccked
-                                            sqlCommand1.Parameters("@idbank").Value = fbank
-                                            sqlCommand1.Parameters("@fdateinbank").Value = Convert.ToDateTime(fdateinbank)
-                                        Else
-                                            sqlCommand1.Parameters("@idacckeddateinbank").Value = DBNull.Value
-                                            sqlCommand1.Parameters("@idbank").Value = DBNull.Value
-                                            sqlCommand1.Parameters("@fdateinbank").Value = DBNull.Value
-                                        End If
-                                        Dim idkindcb As Integer
-                                        If fkindcb = "شيك" Then
-                                            idkindcb = 1
-                                        Else
-                                            idkindcb = 2
-                                        End If
-                                        sqlCommand1.Parameters("@idkindcb").Value = idkindcb
-
-                                        sqlCommand1.ExecuteNonQuery()
-                                    End If
-
-
-                                End If 'end if
-
-                            Next row
-
-                            transaction.Commit()
-                            MsgBox("تمت العملية بنجاح")
-                            sw.Close()
-                            If ok1 Then
-                                MsgBox("ملف الاوراق التى لم تسجل  " & nomfile)
-                                txtmsg.Text = "افتح الملف " & nomfile
-                            End If
-                        Catch ex As Exception
-                            Try
-                                ' Attempt to roll back the transaction.
-                                transaction.Rollback()
-                                savrerr("btnchek", ex.ToString)
-
-                                MsgBox(ex.Message & " " & ex.Source)
-
-
-                            Catch ex2 As Exception
-                                ' Handles any errors that may have occurred 
-                                '  on the server that would cause the rollback to fail, 
-                                '  such as a closed connection.
-                                If (InStr(ex.ToString, "Failure creating file")) > 0 And trycount = 0 Then
-                                    trycount = 1
-                                    Continue While
-                                End If
-                                savrerr("btnchek2", ex2.ToString)
-
-                                MsgBox(ex2.Message & " " & ex2.Source)
-                            End Try
-
-                        End Try
-                        Exit While
-                    End Using
-                    End Using
+                                End Try
+                                Exit While
+                            End Using
+                        End Using
                     End Using
 
                 End While

@@ -255,56 +255,56 @@ Partial Public Class Form1
         Try
             Using cn As New SqlClient.SqlConnection(conectstr)
 
-            cb.DataSource = Nothing
-            cb.ValueMember = Nothing
-            Dim Dt As New DataTable
-            Dt.Clear()
-            If mflds >= 1 Then Dt.Columns.Add(New DataColumn("fld1", GetType(String)))
-            If mflds >= 2 Then Dt.Columns.Add(New DataColumn("fld2", GetType(String)))
-            If mflds >= 3 Then Dt.Columns.Add(New DataColumn("fld3", GetType(String)))
-            If mflds >= 4 Then Dt.Columns.Add(New DataColumn("fld4", GetType(String)))
-            If mflds >= 5 Then Dt.Columns.Add(New DataColumn("fld5", GetType(String)))
-            If mflds >= 6 Then Dt.Columns.Add(New DataColumn("fld6", GetType(String)))
-            If mflds >= 7 Then Dt.Columns.Add(New DataColumn("fld7", GetType(String)))
-            If mflds >= 8 Then Dt.Columns.Add(New DataColumn("fld8", GetType(String)))
-            If mflds >= 9 Then Dt.Columns.Add(New DataColumn("fld9", GetType(String)))
-            If mflds >= 10 Then Dt.Columns.Add(New DataColumn("fld10", GetType(String)))
-            If mflds >= 11 Then Dt.Columns.Add(New DataColumn("fld11", GetType(String)))
-            Dim R As DataRow
-            Dim cmd As New SqlClient.SqlCommand(sql, cn)
-            If cn.State <> ConnectionState.Open Then cn.Open()
+                cb.DataSource = Nothing
+                cb.ValueMember = Nothing
+                Dim Dt As New DataTable
+                Dt.Clear()
+                If mflds >= 1 Then Dt.Columns.Add(New DataColumn("fld1", GetType(String)))
+                If mflds >= 2 Then Dt.Columns.Add(New DataColumn("fld2", GetType(String)))
+                If mflds >= 3 Then Dt.Columns.Add(New DataColumn("fld3", GetType(String)))
+                If mflds >= 4 Then Dt.Columns.Add(New DataColumn("fld4", GetType(String)))
+                If mflds >= 5 Then Dt.Columns.Add(New DataColumn("fld5", GetType(String)))
+                If mflds >= 6 Then Dt.Columns.Add(New DataColumn("fld6", GetType(String)))
+                If mflds >= 7 Then Dt.Columns.Add(New DataColumn("fld7", GetType(String)))
+                If mflds >= 8 Then Dt.Columns.Add(New DataColumn("fld8", GetType(String)))
+                If mflds >= 9 Then Dt.Columns.Add(New DataColumn("fld9", GetType(String)))
+                If mflds >= 10 Then Dt.Columns.Add(New DataColumn("fld10", GetType(String)))
+                If mflds >= 11 Then Dt.Columns.Add(New DataColumn("fld11", GetType(String)))
+                Dim R As DataRow
+                Dim cmd As New SqlClient.SqlCommand(sql, cn)
+                If cn.State <> ConnectionState.Open Then cn.Open()
 
-            cmd.CommandTimeout = 300
-            Dim Read As SqlClient.SqlDataReader = cmd.ExecuteReader()
-            If Read.HasRows Then
-                While Read.Read
-                    R = Dt.NewRow
-                    If mflds >= 1 Then R(0) = Read(0)
-                    If mflds >= 2 Then R(1) = Read(1)
-                    If mflds >= 3 Then R(2) = Read(2)
-                    If mflds >= 4 Then R(3) = Read(3)
-                    If mflds >= 5 Then R(4) = Read(4)
-                    If mflds >= 6 Then R(5) = Read(5)
-                    If mflds >= 7 Then R(6) = Read(6)
-                    If mflds >= 8 Then R(7) = Read(7)
-                    If mflds >= 9 Then R(8) = Read(8)
-                    If mflds >= 10 Then R(9) = Read(9)
-                    If mflds >= 11 Then R(10) = Read(10)
+                cmd.CommandTimeout = 300
+                Dim Read As SqlClient.SqlDataReader = cmd.ExecuteReader()
+                If Read.HasRows Then
+                    While Read.Read
+                        R = Dt.NewRow
+                        If mflds >= 1 Then R(0) = Read(0)
+                        If mflds >= 2 Then R(1) = Read(1)
+                        If mflds >= 3 Then R(2) = Read(2)
+                        If mflds >= 4 Then R(3) = Read(3)
+                        If mflds >= 5 Then R(4) = Read(4)
+                        If mflds >= 6 Then R(5) = Read(5)
+                        If mflds >= 7 Then R(6) = Read(6)
+                        If mflds >= 8 Then R(7) = Read(7)
+                        If mflds >= 9 Then R(8) = Read(8)
+                        If mflds >= 10 Then R(9) = Read(9)
+                        If mflds >= 11 Then R(10) = Read(10)
 
-                    Dt.Rows.Add(R)
+                        Dt.Rows.Add(R)
 
-                End While
+                    End While
 
-                cb.DataSource = Dt
-                cb.ValueMember = "fld1"
-                If autoselectfirst = -1 Then
-                    cb.Text = ""
-                    cb.SelectedIndex = -1
-                Else
-                    cb.SelectedIndex = 0
+                    cb.DataSource = Dt
+                    cb.ValueMember = "fld1"
+                    If autoselectfirst = -1 Then
+                        cb.Text = ""
+                        cb.SelectedIndex = -1
+                    Else
+                        cb.SelectedIndex = 0
+                    End If
                 End If
-            End If
-            Read.Close()
+                Read.Close()
             End Using
         Catch er As Exception
             MsgBox(er.ToString)

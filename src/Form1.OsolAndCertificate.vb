@@ -17,15 +17,15 @@ Partial Public Class Form1
         ' The connection is opened only after both ids are checked, so a missing choice never
         ' reaches the database.
         Using conn As New SqlConnection(conectstr)
-        conn.Open()
-        Dim cmd As SqlCommand = conn.CreateCommand
-        cmd.CommandTimeout = 300
-        cmd.Connection = conn
-        Dim strsql As String
-        ' Each update copies the deleting user and date from osol, matching on idosol, idbranch
-        ' and idprogramitems together, for deleted osol rows in the chosen branch and activity
-        ' only.
-        strsql = "update osolcurdep set deleted=1, iduserdeleted=osol.iduserdeleted, datedeleted=osol.datedeleted
+            conn.Open()
+            Dim cmd As SqlCommand = conn.CreateCommand
+            cmd.CommandTimeout = 300
+            cmd.Connection = conn
+            Dim strsql As String
+            ' Each update copies the deleting user and date from osol, matching on idosol, idbranch
+            ' and idprogramitems together, for deleted osol rows in the chosen branch and activity
+            ' only.
+            strsql = "update osolcurdep set deleted=1, iduserdeleted=osol.iduserdeleted, datedeleted=osol.datedeleted
 from 
 osol
 left join osolcurdep on osol.idosol=osolcurdep.idosol and osol.idbranch=osolcurdep.idbranch and osol.idprogramitems=osolcurdep.idprogramitems 
@@ -43,11 +43,11 @@ osol
 left join osolsadr on osol.idosol=osolsadr.idosol and osol.idbranch=osolsadr.idbranch and osol.idprogramitems=osolsadr.idprogramitems 
 where osol.idbranch=@idbranch and osol.idprogramitems=@idprogramitems AND osol.deleted=1
 "
-        cmd.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
-        cmd.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
-        cmd.CommandText = strsql
-        cmd.ExecuteNonQuery()
-        MsgBox("ok")
+            cmd.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+            cmd.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+            cmd.CommandText = strsql
+            cmd.ExecuteNonQuery()
+            MsgBox("ok")
         End Using
 
     End Sub
@@ -135,19 +135,19 @@ SET IDENTITY_INSERT dbo.expdate off"
         Try
 
             Using conn As SqlConnection = New SqlConnection(conectstr)
-            conn.Open()
-            Dim cmd As SqlCommand = conn.CreateCommand
-            cmd.CommandTimeout = 300
-            cmd.Connection = conn
-            Dim strsql As String
+                conn.Open()
+                Dim cmd As SqlCommand = conn.CreateCommand
+                cmd.CommandTimeout = 300
+                cmd.Connection = conn
+                Dim strsql As String
 
-            ' The TDE certificate is created in master, where the server looks for it.
-            strsql = "USE master;
+                ' The TDE certificate is created in master, where the server looks for it.
+                strsql = "USE master;
 CREATE MASTER KEY ENCRYPTION BY PASSWORD = 'YOUR_MASTER_KEY_PASSWORD';
 CREATE CERTIFICATE TDE_Certificate WITH SUBJECT='Certificate for TDE';"
-            cmd.CommandText = strsql
-            cmd.ExecuteNonQuery()
-            MsgBox("CREATE  MASTER KEY+CERTIFICATE")
+                cmd.CommandText = strsql
+                cmd.ExecuteNonQuery()
+                MsgBox("CREATE  MASTER KEY+CERTIFICATE")
             End Using
 
 
@@ -160,20 +160,20 @@ CREATE CERTIFICATE TDE_Certificate WITH SUBJECT='Certificate for TDE';"
         Try
 
             Using conn As SqlConnection = New SqlConnection(conectstr)
-            conn.Open()
-            Dim cmd As SqlCommand = conn.CreateCommand
-            cmd.CommandTimeout = 300
-            cmd.Connection = conn
-            Dim strsql As String
+                conn.Open()
+                Dim cmd As SqlCommand = conn.CreateCommand
+                cmd.CommandTimeout = 300
+                cmd.Connection = conn
+                Dim strsql As String
 
-            strsql = "USE [@cmbdata];
+                strsql = "USE [@cmbdata];
 CREATE DATABASE ENCRYPTION KEY WITH ALGORITHM = AES_256 ENCRYPTION BY SERVER CERTIFICATE TDE_Certificate;  
 ALTER DATABASE [@cmbdata] SET ENCRYPTION ON;"
-            ' Doubling ] keeps the name inside the brackets, so a]b becomes [a]]b].
-            strsql = strsql.Replace("@cmbdata", cmbdata.Text.Replace("]", "]]"))
-            cmd.CommandText = strsql
-            cmd.ExecuteNonQuery()
-            MsgBox("CREATE DATABASE ENCRYPTION")
+                ' Doubling ] keeps the name inside the brackets, so a]b becomes [a]]b].
+                strsql = strsql.Replace("@cmbdata", cmbdata.Text.Replace("]", "]]"))
+                cmd.CommandText = strsql
+                cmd.ExecuteNonQuery()
+                MsgBox("CREATE DATABASE ENCRYPTION")
             End Using
 
 

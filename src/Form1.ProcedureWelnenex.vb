@@ -11,12 +11,12 @@ Imports System.Data.OleDb
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-  ''' <summary>
-  ''' Maintenance action that rewrites the definition of dbo.welnenex on the database named by
-  ''' conectstr. Clicking it more than once stores the same definition again and changes no data.
-  ''' </summary>
-  Private Sub btnupprocmohsen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnupprocmohsen.Click
-            Using con As New SqlConnection(conectstr)
+    ''' <summary>
+    ''' Maintenance action that rewrites the definition of dbo.welnenex on the database named by
+    ''' conectstr. Clicking it more than once stores the same definition again and changes no data.
+    ''' </summary>
+    Private Sub btnupprocmohsen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnupprocmohsen.Click
+        Using con As New SqlConnection(conectstr)
             ' The connection must be open before CreateCommand's command is executed. The command
             ' takes this connection, so the ALTER runs under the rights of the login in conectstr.
             con.Open()
@@ -25,11 +25,11 @@ Partial Public Class Form1
             ' does not govern how long the recalculation may run when the procedure is called
             ' later.
             cmd.CommandTimeout = 300
-       
+
             cmd.Connection = con
 
 
- 
+
             ' This click only replaces the stored definition of dbo.welnenex. No cost is
             ' recalculated here; that happens only when something runs the procedure. ALTER
             ' PROCEDURE needs the procedure to exist already and must be the first statement of
@@ -57,7 +57,7 @@ ALTER PROCEDURE dbo.welnenex
 @uidprogramitems int =1
 
 
-		
+
 AS
 DECLARE
 @Iddet BIGINT=0,
@@ -167,7 +167,7 @@ BEGIN
 			left join restinvo on restinvo.idno_s =restsadr.idno_s and restinvo.idprogramitems=restsadr.idprogramitems and restinvo.idbranch=restsadr.idbranch and restinvo.idcloseshift=restsadr.idcloseshift
 			where restsadr.deleted = 0 and restinvo.deleted=0 and restinvo.idbranch=@idbranch and restinvo.idprogramitems=@idprogramitems
 
-			
+
 			union select trans.iddet from trans
 			left join invo_trans on invo_trans.idno_s=trans.idno_s and invo_trans.idprogramitems=trans.idprogramitems and invo_trans.idbranch=trans.idbranch 
 			where trans.deleted = 0 and invo_trans.deleted=0 and invo_trans.idbranch=@idbranch and invo_trans.idprogramitems=@idprogramitems
@@ -179,19 +179,19 @@ BEGIN
 			union select sarf_w.iddet from sarf_w
 			left join invo_sarf_w on invo_sarf_w.idno_s=sarf_w.idno_s and invo_sarf_w.idprogramitems=sarf_w.idprogramitems and invo_sarf_w.idbranch=sarf_w.idbranch
 			where sarf_w.deleted = 0 and invo_sarf_w.deleted=0 and invo_sarf_w.idbranch=@idbranch and invo_sarf_w.idprogramitems=@idprogramitems
-		   
+
 		    union select transstorbranch.iddet from transstorbranch
 			left join invo_transstorbranch on invo_transstorbranch.idno_s=transstorbranch.idno_s and invo_transstorbranch.idprogramitems=transstorbranch.idprogramitems and invo_transstorbranch.idbranch=transstorbranch.idbranch
 			where transstorbranch.deleted = 0 and invo_transstorbranch.deleted=0 and transstorbranch.idbranch=@idbranch and transstorbranch.idprogramitems=@idprogramitems
-		   
+
 		   )xiddet WHERE xiddet.iddet=@Iddet2
 	END
-	
-	
-			
-			
-    
-	
+
+
+
+
+
+
 SET @currentRowiddet=1
 WHILE (@currentRowiddet <= @rowCountiddet)
 
@@ -205,7 +205,7 @@ SET @moldgoodinoutcalcqun1 =0
 SET @mgoodinoutcalcqun1=0
  	IF @Iddet2=0
 	BEGIN
-	
+
   SELECT TOP 1 @iddet=rt.iddet
   FROM (
          SELECT ROW_NUMBER() OVER (ORDER BY t.iddet) AS [RowNumber] ,t.iddet FROM (
@@ -246,14 +246,14 @@ SET @mgoodinoutcalcqun1=0
 			where transstorbranch.deleted = 0 and invo_transstorbranch.deleted=0 and transstorbranch.idbranch=@idbranch and transstorbranch.idprogramitems=@idprogramitems
 			) t
        ) rt
-    	
+
 		WHERE rt.[RowNumber] = @currentRowiddet;
 	END   
-	
-	
+
+
 	Else
 	BEGIN
-	
+
   SELECT TOP 1 @iddet=rt.iddet
   FROM (
          SELECT ROW_NUMBER() OVER (ORDER BY t.iddet) AS [RowNumber] ,t.iddet FROM (
@@ -297,11 +297,11 @@ SET @mgoodinoutcalcqun1=0
 			) t
 			WHERE t.iddet=@Iddet2
        ) rt
-    	
+
 		WHERE rt.[RowNumber] = @currentRowiddet;
 	END
-	
-	
+
+
 	   SET @currentRowiddet = @currentRowiddet + 1;
 
 
@@ -332,7 +332,7 @@ SET @mgoodinoutcalcqun1=0
 					where sarf_w.deleted=0 and invo_sarf_w.deleted=0 and invo_sarf_w.idbranch=@idbranch and invo_sarf_w.idprogramitems=@idprogramitems
 
 
-					
+
 					union all SELECT manf.idmanf, 'manf',1,idcurrancyinvo,fprcurrancyinvo,invo_manf.fcoststepsdateclosed,manf.dateentry, manf.iddet,manf.idunit,manf.fquntity,manf.fbouns,manf.fpr_s,manf.fpr_c,manf.fvtax,manf.fbkgun1,manf.fbkgun2,manf.fbkgun3
 					   FROM            manf 
 					left join invo_manf on invo_manf.idno_s=manf.idno_s and invo_manf.idprogramitems=manf.idprogramitems and invo_manf.idbranch=manf.idbranch 
@@ -363,8 +363,8 @@ SET @currentRow=1
 WHILE (@currentRow <= @rowCount)
 
 BEGIN
-  
-      
+
+
 
   SELECT TOP 1 @iddet=rt.iddet,@mquntityun1 =@mquntityun1+ rt.fcalcqun1,@fdbtot=rt.fdbtot,@fdate=rt.fdate
   FROM (										
@@ -392,7 +392,7 @@ BEGIN
 					left join invo_transstorbranch on invo_transstorbranch.idno_s=transstorbranch.idno_s and invo_transstorbranch.idprogramitems=transstorbranch.idprogramitems and invo_transstorbranch.idbranch=transstorbranch.idbranch
 					where transstorbranch.deleted=0 and invo_transstorbranch.deleted=0 and transstorbranch.idbranchtrans=@idbranch and transstorbranch.idprogramitems=@idprogramitems
 
-					
+
 					union all SELECT manf.idmanf, 'manf',1,idcurrancyinvo,fprcurrancyinvo,invo_manf.fcoststepsdateclosed,manf.dateentry, manf.iddet,manf.idunit,manf.fquntity,manf.fbouns,manf.fpr_s,manf.fpr_c,manf.fvtax,manf.fbkgun1,manf.fbkgun2,manf.fbkgun3
 					   FROM            manf 
 					left join invo_manf on invo_manf.idno_s=manf.idno_s and invo_manf.idprogramitems=manf.idprogramitems and invo_manf.idbranch=manf.idbranch 
@@ -411,14 +411,14 @@ BEGIN
 					)goodprward
 					WHERE goodprward.iddet=@Iddet
 		          GROUP BY goodprward.fdate,iddet
-		
-			
+
+
 			) t
        ) rt
         WHERE rt.[RowNumber] = @currentRow;
        SET @currentRow = @currentRow + 1;
 
-	   
+
 
 	   SET @moldgoodinoutcalcqun1=@mgoodinoutcalcqun1
 		 SELECT @mgoodinoutcalcqun1=IIF(NOT SUM(mgoodinoutcalcqun1) IS NULL,SUM(mgoodinoutcalcqun1),0) FROM(
@@ -430,7 +430,7 @@ BEGIN
 					where return_s.deleted=0 and invo_return_s.deleted=0 and invo_return_s.idbranch=@idbranch and invo_return_s.idprogramitems=@idprogramitems AND fprward>0
 
 
-					
+
 					union all SELECT 'sadr',-1,invo_s.fdate,sadr.dateentry, sadr.iddet,sadr.idunit,sadr.fquntity,sadr.fbouns,sadr.fbkgun1,sadr.fbkgun2,sadr.fbkgun3
 					   FROM            sadr 
 					left join invo_s on invo_s.idno_s=sadr.idno_s and invo_s.idprogramitems=sadr.idprogramitems and invo_s.idbranch=sadr.idbranch
@@ -462,13 +462,13 @@ BEGIN
 					   FROM            itemssadr 
 					left join invo_s on invo_s.idno_s=itemssadr.idno_s and invo_s.idprogramitems=itemssadr.idprogramitems and invo_s.idbranch=itemssadr.idbranch
 					where itemssadr.deleted=0  and invo_s.deleted=0 and invo_s.idbranch=@idbranch and invo_s.idprogramitems=@idprogramitems
-					
-					
+
+
 					union all SELECT 'itemssadr',-1,restinvo.fdate,restitemssadr.dateentry, restitemssadr.iddet,restitemssadr.idunit,restitemssadr.fquntity,0,restitemssadr.fbkgun1,restitemssadr.fbkgun2,restitemssadr.fbkgun3
 					   FROM            restitemssadr 
 					left join restinvo on restinvo.idno_s =restitemssadr.idno_s and restinvo.idprogramitems=restitemssadr.idprogramitems and restinvo.idbranch=restitemssadr.idbranch and restinvo.idcloseshift=restitemssadr.idcloseshift
                     where restitemssadr.deleted=0  and restinvo.deleted=0 and restinvo.idbranch=@idbranch and restinvo.idprogramitems=@idprogramitems
-					
+
 
 					   union all SELECT 'costitemsward',-1,costitemsward.fdate,costitemsward.dateentry,costitemsward.iddet,costitemsward.idunit,costitemsward.fquntity,0,costitemsward.fbkgun1,costitemsward.fbkgun2,costitemsward.fbkgun3
 						 FROM            costitemsward 
@@ -480,8 +480,8 @@ BEGIN
 					   left JOIN invo_sarf_w on invo_sarf_w.idno_s =costitemssarf_w.idno_s and invo_sarf_w.idprogramitems=costitemssarf_w.idprogramitems and invo_sarf_w.idbranch=costitemssarf_w.idbranch
 					   where costitemssarf_w.deleted=0 and invo_sarf_w.deleted=0 and invo_sarf_w.idbranch=@idbranch and invo_sarf_w.idprogramitems=@idprogramitems
 
-   
-					 
+
+
 
 					   union all SELECT 'costitemsmanf',-1,costitemsmanf.fdate,costitemsmanf.dateentry,costitemsmanf.iddet,costitemsmanf.idunit,costitemsmanf.fquntity,0,costitemsmanf.fbkgun1,costitemsmanf.fbkgun2,costitemsmanf.fbkgun3
 					   FROM            costitemsmanf 
@@ -491,57 +491,57 @@ BEGIN
 					   WHERE Iddet=@iddet AND fdate<@fdate
 					   GROUP BY goodinout.fdate,iddet)xinout
 
-					   
 
-		                  
+
+
 							    SET @mtotcostgoodinout=(@mgoodinoutcalcqun1-@moldgoodinoutcalcqun1)*@mpr_costun1
 							    SET @mtotcost = @mtotcost + @fdbtot-@mtotcostgoodinout
 								IF @mquntityun1-@mgoodinoutcalcqun1 > 0 And @mtotcost <> 0 
 								BEGIN
 									SET @mpr_costun1 = @mtotcost/(@mquntityun1-@mgoodinoutcalcqun1)
 								END
-					            
+
 							   UPDATE ward SET ward.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) from ward ward
 							   left join invo_w on invo_w.idno_s=ward.idno_s and invo_w.idprogramitems=ward.idprogramitems and invo_w.idbranch=ward.idbranch
 							   WHERE fdate>=@fdate AND iddet=@Iddet and ward.idbranch=@idbranch and ward.idprogramitems=@idprogramitems
-							 
+
 							   UPDATE gard SET gard.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) from gard gard
 							   left join invo_gard on gard.idno_s=invo_gard.idno_s and invo_gard.idprogramitems=gard.idprogramitems and invo_gard.idbranch=gard.idbranch
 							   WHERE fdate>=@fdate AND iddet=@Iddet and gard.idbranch=@idbranch and gard.idprogramitems=@idprogramitems
-							 
+
 							   UPDATE sarf_w SET sarf_w.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) from sarf_w sarf_w
 							   left join invo_sarf_w on invo_sarf_w.idno_s=sarf_w.idno_s and invo_sarf_w.idprogramitems=sarf_w.idprogramitems and invo_sarf_w.idbranch=sarf_w.idbranch
 							   WHERE fdate>=@fdate AND iddet=@Iddet and sarf_w.idbranch=@idbranch and sarf_w.idprogramitems=@idprogramitems
-							 
+
 							   UPDATE manf SET manf.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) from manf manf
 							   left join invo_manf on invo_manf.idno_s=manf.idno_s and invo_manf.idprogramitems=manf.idprogramitems and invo_manf.idbranch=manf.idbranch 
 							   WHERE fcoststepsdateclosed>=@fdate AND iddet=@Iddet and manf.idbranch=@idbranch and manf.idprogramitems=@idprogramitems
-							 
-                             
+
+
 							   UPDATE return_s SET return_s.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) from return_s return_s
 						       left join invo_return_s on invo_return_s.idno_s=return_s.idno_s and invo_return_s.idprogramitems=return_s.idprogramitems and invo_return_s.idbranch=return_s.idbranch
 							   WHERE fdate>=@fdate AND iddet=@Iddet and return_s.idbranch=@idbranch and return_s.idprogramitems=@idprogramitems
-							 
-							   
+
+
 							   UPDATE return_w SET return_w.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) from return_w  return_w
 							   left join invo_return_w on invo_return_w.idno_s=return_w.idno_s and invo_return_w.idprogramitems=return_w.idprogramitems and invo_return_w.idbranch=return_w.idbranch
 							   WHERE fdate>=@fdate AND iddet=@Iddet and invo_return_w.idbranch=@idbranch and invo_return_w.idprogramitems=@idprogramitems
-							 
-							   
+
+
 							   UPDATE sadr SET sadr.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) from sadr sadr
 							   left join invo_s on invo_s.idno_s=sadr.idno_s and invo_s.idprogramitems=sadr.idprogramitems and invo_s.idbranch=sadr.idbranch
 							   WHERE fdate>=@fdate AND iddet=@Iddet and sadr.idbranch=@idbranch and sadr.idprogramitems=@idprogramitems
-							 
+
 							  UPDATE restsadr SET restsadr.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) from restsadr restsadr
 							   left join restinvo on restinvo.idno_s =restsadr.idno_s and restinvo.idprogramitems=restsadr.idprogramitems and restinvo.idbranch=restsadr.idbranch and restinvo.idcloseshift=restsadr.idcloseshift
 							   WHERE fdate>=@fdate AND iddet=@Iddet and restsadr.idbranch=@idbranch and restsadr.idprogramitems=@idprogramitems
-							 
-							   
+
+
 
 							   UPDATE sarf_s SET sarf_s.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) ,fpr_s=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0)))  from sarf_s  
 							   left join invo_sarf_s on invo_sarf_s.idno_s=sarf_s.idno_s and invo_sarf_s.idprogramitems=sarf_s.idprogramitems and invo_sarf_s.idbranch=sarf_s.idbranch
 							   WHERE fdate>=@fdate AND iddet=@Iddet and sarf_s.idbranch=@idbranch and sarf_s.idprogramitems=@idprogramitems
-							 
+
 							   UPDATE trans SET trans.fprward=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0))) ,fpr_s=iif(idunit=1,@mpr_costun1,iif(idunit=2,@mpr_costun1/fbkgun2,iif(idunit=3,@mpr_costun1/(fbkgun2*fbkgun3),0)))  from trans  
 							   left join invo_trans on invo_trans.idno_s=trans.idno_s and invo_trans.idprogramitems=trans.idprogramitems and invo_trans.idbranch=trans.idbranch 
 							   WHERE fdate>=@fdate AND iddet=@Iddet and invo_trans.idbranch=@idbranch and invo_trans.idprogramitems=@idprogramitems
@@ -561,11 +561,11 @@ End
             cmd.ExecuteNonQuery()
 
 
-' This message means only that the new procedure definition was stored. No cost has been
-' recalculated at this point.
-MsgBox("ok")
-            End Using
+            ' This message means only that the new procedure definition was stored. No cost has been
+            ' recalculated at this point.
+            MsgBox("ok")
+        End Using
 
 
-        End Sub
+    End Sub
 End Class

@@ -37,113 +37,113 @@ Partial Public Class Form1
             Exit Sub
         End If
         Try
-        Dim mitemp As Integer = 1
-        Do
-            If IsNothing(cmdsavenew) Then
-                Connsavenew = New SqlConnection(conectstr)
-                Connsavenew.Open()
-                cmdsavenew = Connsavenew.CreateCommand
-                cmdsavenew.CommandTimeout = 300
-            End If
-            cmdsavenew.Parameters.Clear()
-            cmdsavenew.Parameters.Add("@flddata", SqlDbType.VarChar)
-            If fld <> "fexpdate" Then
-                cmdsavenew.Parameters.Add("@fldiddata", SqlDbType.VarChar)
-            End If
-            If ttab = "stor" Then
-                cmdsavenew.Parameters.Add("@fldiddata2", SqlDbType.VarChar)
-            End If
+            Dim mitemp As Integer = 1
+            Do
+                If IsNothing(cmdsavenew) Then
+                    Connsavenew = New SqlConnection(conectstr)
+                    Connsavenew.Open()
+                    cmdsavenew = Connsavenew.CreateCommand
+                    cmdsavenew.CommandTimeout = 300
+                End If
+                cmdsavenew.Parameters.Clear()
+                cmdsavenew.Parameters.Add("@flddata", SqlDbType.VarChar)
+                If fld <> "fexpdate" Then
+                    cmdsavenew.Parameters.Add("@fldiddata", SqlDbType.VarChar)
+                End If
+                If ttab = "stor" Then
+                    cmdsavenew.Parameters.Add("@fldiddata2", SqlDbType.VarChar)
+                End If
 
-            If fld = "fexpdate" Then
-                cmdsavenew.Parameters("@flddata").Value = flddata
-            Else
-                If fld <> "" Then
+                If fld = "fexpdate" Then
                     cmdsavenew.Parameters("@flddata").Value = flddata
-                End If
-            End If
-
-            If fldiddata <> "" Then
-                cmdsavenew.Parameters("@fldiddata").Value = fldiddata
-                If Efld = "" Then
-
-
-                    If fldiddata2 <> "" Then
-                        cmdsavenew.Parameters("@fldiddata2").Value = fldiddata2
+                Else
+                    If fld <> "" Then
+                        cmdsavenew.Parameters("@flddata").Value = flddata
                     End If
+                End If
 
-                    If mitemp = 1 Then
-                        cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & fld & "," & fldid & ") OUTPUT INSERTED." & mgetidfld & " As id values(@flddata,@fldiddata)"
+                If fldiddata <> "" Then
+                    cmdsavenew.Parameters("@fldiddata").Value = fldiddata
+                    If Efld = "" Then
+
+
                         If fldiddata2 <> "" Then
-                            cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & IIf(fld <> "", fld & ",", "") & fldid & "," & fldid2 & ") OUTPUT INSERTED." & mgetidfld & " As id values(" & IIf(fld <> "", "@flddata,", "") & "@fldiddata,@fldiddata2)"
+                            cmdsavenew.Parameters("@fldiddata2").Value = fldiddata2
                         End If
-                    Else
-                        cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & fld & "=@flddata And " & fldid & "=@fldiddata"
-                        If fldiddata2 <> "" Then
-                            cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & IIf(fld <> "", fld & "=@flddata And ", "") & fldid & "=@fldiddata And " & fldid2 & "=@fldiddata2"
+
+                        If mitemp = 1 Then
+                            cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & fld & "," & fldid & ") OUTPUT INSERTED." & mgetidfld & " As id values(@flddata,@fldiddata)"
+                            If fldiddata2 <> "" Then
+                                cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & IIf(fld <> "", fld & ",", "") & fldid & "," & fldid2 & ") OUTPUT INSERTED." & mgetidfld & " As id values(" & IIf(fld <> "", "@flddata,", "") & "@fldiddata,@fldiddata2)"
+                            End If
+                        Else
+                            cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & fld & "=@flddata And " & fldid & "=@fldiddata"
+                            If fldiddata2 <> "" Then
+                                cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & IIf(fld <> "", fld & "=@flddata And ", "") & fldid & "=@fldiddata And " & fldid2 & "=@fldiddata2"
+                            End If
                         End If
                     End If
-                End If
-                If Efld <> "" Then
-                    cmdsavenew.Parameters.AddWithValue("@Eflddata", Eflddata)
-                    If mitemp = 1 Then
-                        cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & fld & "," & fldid & "," & Efld & ") OUTPUT INSERTED." & mgetidfld & " As id values(@flddata,@fldiddata,@Eflddata)"
-                    Else
-                        cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & fld & "=@flddata And " & fldid & "=@fldiddata"
+                    If Efld <> "" Then
+                        cmdsavenew.Parameters.AddWithValue("@Eflddata", Eflddata)
+                        If mitemp = 1 Then
+                            cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & fld & "," & fldid & "," & Efld & ") OUTPUT INSERTED." & mgetidfld & " As id values(@flddata,@fldiddata,@Eflddata)"
+                        Else
+                            cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & fld & "=@flddata And " & fldid & "=@fldiddata"
+                        End If
+
                     End If
 
-                End If
+                Else
+                    If Efld = "" Then
+                        If mitemp = 1 Then
 
-            Else
-                If Efld = "" Then
-                    If mitemp = 1 Then
+                            If fld = "fexpdate" Then
+                                cmdsavenew.CommandText = "SET IDENTITY_INSERT expdate on;" &
+                                "INSERT INTO expdate (fexpdate,idexpdate) OUTPUT INSERTED.idexpdate As id values(@flddata,(SELECT IIF(NOT MAX(idexpdate) IS NULL,MAX(idexpdate)+1,1) FROM expdate))"
 
-                        If fld = "fexpdate" Then
-                            cmdsavenew.CommandText = "SET IDENTITY_INSERT expdate on;" &
-                            "INSERT INTO expdate (fexpdate,idexpdate) OUTPUT INSERTED.idexpdate As id values(@flddata,(SELECT IIF(NOT MAX(idexpdate) IS NULL,MAX(idexpdate)+1,1) FROM expdate))"
+                            Else
+                                cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & fld & ") OUTPUT INSERTED." & mgetidfld & " As id values(@flddata)"
+                            End If
 
                         Else
-                            cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & fld & ") OUTPUT INSERTED." & mgetidfld & " As id values(@flddata)"
+                            cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & fld & "=@flddata"
                         End If
 
-                    Else
-                        cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & fld & "=@flddata"
+                    End If
+                    If Efld <> "" Then
+                        cmdsavenew.Parameters.AddWithValue("@Eflddata", Eflddata)
+                        If mitemp = 1 Then
+                            cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & fld & "," & Efld & ") OUTPUT INSERTED." & mgetidfld & " As id values(@flddata,@Eflddata)"
+                        Else
+                            cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & fld & "=@flddata"
+                        End If
+
                     End If
 
                 End If
-                If Efld <> "" Then
-                    cmdsavenew.Parameters.AddWithValue("@Eflddata", Eflddata)
-                    If mitemp = 1 Then
-                        cmdsavenew.CommandText = "INSERT INTO " & ttab & "(" & fld & "," & Efld & ") OUTPUT INSERTED." & mgetidfld & " As id values(@flddata,@Eflddata)"
-                    Else
-                        cmdsavenew.CommandText = "Select " & mgetidfld & " As id from " & ttab & " where " & fld & "=@flddata"
-                    End If
+
+                If ttab = "stor" And mitemp = 1 Then
+                    Dim mtemp As String = "INSERT INTO stor (fstor,idbranch, idprogramitems,idstor) OUTPUT INSERTED." & mgetidfld & " As id  values(@flddata,@idbranch, @idprogramitems,(Select IIF(Not MAX(idstor) Is NULL,MAX(idstor)+1,1) FROM stor where idprogramitems=@idprogramitems And idbranch=@idbranch))"
+                    cmdsavenew.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                    cmdsavenew.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+                    cmdsavenew.CommandText = mtemp
+                End If
+                mgetidvalue = ""
+                Dim readerexec As SqlDataReader = cmdsavenew.ExecuteReader()
+                If readerexec.HasRows Then
+                    readerexec.Read()
+                    mgetidvalue = readerexec.Item("id")
 
                 End If
+                readerexec.Close()
 
-            End If
+                If mitemp = 1 And mgetidvalue = "" Then
+                    mitemp = 2
+                Else
+                    Exit Do
+                End If
 
-            If ttab = "stor" And mitemp = 1 Then
-                Dim mtemp As String = "INSERT INTO stor (fstor,idbranch, idprogramitems,idstor) OUTPUT INSERTED." & mgetidfld & " As id  values(@flddata,@idbranch, @idprogramitems,(Select IIF(Not MAX(idstor) Is NULL,MAX(idstor)+1,1) FROM stor where idprogramitems=@idprogramitems And idbranch=@idbranch))"
-                cmdsavenew.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
-                cmdsavenew.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
-                cmdsavenew.CommandText = mtemp
-            End If
-            mgetidvalue = ""
-            Dim readerexec As SqlDataReader = cmdsavenew.ExecuteReader()
-            If readerexec.HasRows Then
-                readerexec.Read()
-                mgetidvalue = readerexec.Item("id")
-
-            End If
-            readerexec.Close()
-
-            If mitemp = 1 And mgetidvalue = "" Then
-                mitemp = 2
-            Else
-                Exit Do
-            End If
-
-        Loop
+            Loop
         Catch ex As Exception
             MsgBox(ex.ToString)
             savrerr("savenew", ex.ToString)
@@ -153,33 +153,33 @@ Partial Public Class Form1
         seeklblid.Text = ""
         Dim sq1 As New SqlConnection(conectstr)
         Try
-        Dim xtra As String
-        If fldiddata <> "" And ttab <> "person" And ttab <> "stor" Then
-            xtra = " where " & fld & "=@flddata And " & fldid & "=@fldiddata "
-        Else
-            xtra = " where " & fld & "=@flddata "
-        End If
-        xtra &= xtracond
-        Dim dtseekrowdatasql As SqlCommand = New SqlCommand("Select * from " & ttab & xtra, sq1)
-        dtseekrowdatasql.Parameters.AddWithValue("@flddata", flddata)
-        If fldiddata <> "" And ttab <> "person" And ttab <> "stor" Then
-            dtseekrowdatasql.Parameters.AddWithValue("@fldiddata", fldiddata)
-        End If
+            Dim xtra As String
+            If fldiddata <> "" And ttab <> "person" And ttab <> "stor" Then
+                xtra = " where " & fld & "=@flddata And " & fldid & "=@fldiddata "
+            Else
+                xtra = " where " & fld & "=@flddata "
+            End If
+            xtra &= xtracond
+            Dim dtseekrowdatasql As SqlCommand = New SqlCommand("Select * from " & ttab & xtra, sq1)
+            dtseekrowdatasql.Parameters.AddWithValue("@flddata", flddata)
+            If fldiddata <> "" And ttab <> "person" And ttab <> "stor" Then
+                dtseekrowdatasql.Parameters.AddWithValue("@fldiddata", fldiddata)
+            End If
 
-        If sq1.State = ConnectionState.Open Then
-        Else
-            sq1.Open()
-        End If
+            If sq1.State = ConnectionState.Open Then
+            Else
+                sq1.Open()
+            End If
 
-        dtseekrowdatasql.CommandTimeout = 120
-        Dim readerseekrowdata As SqlDataReader = dtseekrowdatasql.ExecuteReader()
-        If readerseekrowdata.HasRows Then
-            readerseekrowdata.Read()
-            seeklblid.Text = readerseekrowdata(seekfldid).ToString
-        End If
-        readerseekrowdata.Close()
-        sq1.Close()
-        sq1.Dispose()
+            dtseekrowdatasql.CommandTimeout = 120
+            Dim readerseekrowdata As SqlDataReader = dtseekrowdatasql.ExecuteReader()
+            If readerseekrowdata.HasRows Then
+                readerseekrowdata.Read()
+                seeklblid.Text = readerseekrowdata(seekfldid).ToString
+            End If
+            readerseekrowdata.Close()
+            sq1.Close()
+            sq1.Dispose()
 
         Catch ex As Exception
             sq1.Close()
