@@ -1359,9 +1359,9 @@ Partial Public Class Form1
                 ' This query is run three times, once each for secmnu, sectab and secbit. Each
                 ' later run needs the previous reader on cnn2 to be closed first.
                 cmd2.CommandText = "select idprogramitems,iduser,idbranch from sec "
-                Dim readerfrom As SqlDataReader = cmd2.ExecuteReader
+                Dim readersec As SqlDataReader = cmd2.ExecuteReader
                 ' When sec has no rows, no parameters are added and no permissions are copied.
-                If readerfrom.HasRows Then
+                If readersec.HasRows Then
 
                     cmd3.Parameters.Add("@idprogramitems", SqlDbType.BigInt)
                     cmd3.Parameters.Add("@idbranch", SqlDbType.BigInt)
@@ -1386,7 +1386,7 @@ Partial Public Class Form1
                     cmd3.Parameters.Add("@mnulevel4", SqlDbType.Int)
                     cmd3.Parameters.Add("@idprogram", SqlDbType.BigInt)
 
-                    While readerfrom.Read
+                    While readersec.Read
                         ' The template query on the reference database is run again for every sec
                         ' row. Only one reader can be open on cnnfrom, so any reader still open
                         ' from the previous pass is closed first.
@@ -1400,9 +1400,9 @@ Partial Public Class Form1
                         reader = cmdfrom.ExecuteReader
                         If reader.HasRows Then
                             Do While reader.Read
-                                cmd3.Parameters("@idprogramitems").Value = readerfrom.Item("idprogramitems")
-                                cmd3.Parameters("@idbranch").Value = readerfrom.Item("idbranch")
-                                cmd3.Parameters("@iduser").Value = readerfrom.Item("iduser")
+                                cmd3.Parameters("@idprogramitems").Value = readersec.Item("idprogramitems")
+                                cmd3.Parameters("@idbranch").Value = readersec.Item("idbranch")
+                                cmd3.Parameters("@iduser").Value = readersec.Item("iduser")
                                 ' A NULL in the template row reaches the insert as a SQL NULL.
                                 cmd3.Parameters("@idlang").Value = reader.Item("idlang")
                                 cmd3.Parameters("@mnuname").Value = reader.Item("mnuname")
@@ -1443,11 +1443,11 @@ Partial Public Class Form1
                 cmd4.CommandText = strqry
                 ' cnn2 can hold only one open reader, so the sec reader from the secmnu pass must
                 ' be closed before cmd2 runs again.
-                readerfrom.Close()
+                readersec.Close()
 
 
-                readerfrom = cmd2.ExecuteReader
-                If readerfrom.HasRows Then
+                readersec = cmd2.ExecuteReader
+                If readersec.HasRows Then
 
                     cmd4.Parameters.Add("@idprogramitems", SqlDbType.BigInt)
                     cmd4.Parameters.Add("@idbranch", SqlDbType.BigInt)
@@ -1456,7 +1456,7 @@ Partial Public Class Form1
                     cmd4.Parameters.Add("@mnuname", SqlDbType.VarChar)
                     cmd4.Parameters.Add("@mnuvis", SqlDbType.Bit)
 
-                    While readerfrom.Read
+                    While readersec.Read
                         cmdfrom.CommandText = "select * from sectab where iduser=1"
                         If Not IsNothing(reader) Then
                             If Not reader.IsClosed Then
@@ -1467,9 +1467,9 @@ Partial Public Class Form1
                         reader = cmdfrom.ExecuteReader
                         If reader.HasRows Then
                             Do While reader.Read
-                                cmd4.Parameters("@idprogramitems").Value = readerfrom.Item("idprogramitems")
-                                cmd4.Parameters("@idbranch").Value = readerfrom.Item("idbranch")
-                                cmd4.Parameters("@iduser").Value = readerfrom.Item("iduser")
+                                cmd4.Parameters("@idprogramitems").Value = readersec.Item("idprogramitems")
+                                cmd4.Parameters("@idbranch").Value = readersec.Item("idbranch")
+                                cmd4.Parameters("@iduser").Value = readersec.Item("iduser")
                                 cmd4.Parameters("@idlang").Value = reader.Item("idlang")
                                 cmd4.Parameters("@mnuname").Value = reader.Item("mnuname")
                                 cmd4.Parameters("@mnuvis").Value = reader.Item("mnuvis")
@@ -1493,11 +1493,11 @@ Partial Public Class Form1
                 strqry = "INSERT INTO secbit (idprogramitems,idbranch,iduser,chkbit, chkname) select @idprogramitems,@idbranch,@iduser,@chkbit,@chkname  where CAST(@iduser AS VARCHAR(100))+@chkname  NOT IN (SELECT CAST(iduser AS VARCHAR(100))+chkname FROM secbit) "
 
                 cmd5.CommandText = strqry
-                readerfrom.Close()
+                readersec.Close()
 
 
-                readerfrom = cmd2.ExecuteReader
-                If readerfrom.HasRows Then
+                readersec = cmd2.ExecuteReader
+                If readersec.HasRows Then
 
                     cmd5.Parameters.Add("@idprogramitems", SqlDbType.BigInt)
                     cmd5.Parameters.Add("@idbranch", SqlDbType.BigInt)
@@ -1505,7 +1505,7 @@ Partial Public Class Form1
                     cmd5.Parameters.Add("@chkname", SqlDbType.VarChar)
                     cmd5.Parameters.Add("@chkbit", SqlDbType.Bit)
 
-                    While readerfrom.Read
+                    While readersec.Read
                         cmdfrom.CommandText = "select * from secbit where iduser=1"
                         If Not IsNothing(reader) Then
                             If Not reader.IsClosed Then
@@ -1516,9 +1516,9 @@ Partial Public Class Form1
                         reader = cmdfrom.ExecuteReader
                         If reader.HasRows Then
                             Do While reader.Read
-                                cmd5.Parameters("@idprogramitems").Value = readerfrom.Item("idprogramitems")
-                                cmd5.Parameters("@idbranch").Value = readerfrom.Item("idbranch")
-                                cmd5.Parameters("@iduser").Value = readerfrom.Item("iduser")
+                                cmd5.Parameters("@idprogramitems").Value = readersec.Item("idprogramitems")
+                                cmd5.Parameters("@idbranch").Value = readersec.Item("idbranch")
+                                cmd5.Parameters("@iduser").Value = readersec.Item("iduser")
                                 cmd5.Parameters("@chkname").Value = reader.Item("chkname")
                                 cmd5.Parameters("@chkbit").Value = reader.Item("chkbit")
 
@@ -1529,7 +1529,7 @@ Partial Public Class Form1
                 End If
                 reader.Close()
 
-                readerfrom.Close()
+                readersec.Close()
                 '***********************************************************
                 cnn4.Close()
                 cnn5.Close()
