@@ -275,21 +275,21 @@ Partial Public Class Form1
                 If cn.State <> ConnectionState.Open Then cn.Open()
 
                 cmd.CommandTimeout = 300
-                Dim Read As SqlClient.SqlDataReader = cmd.ExecuteReader()
-                If Read.HasRows Then
-                    While Read.Read
+                Dim readcombo As SqlClient.SqlDataReader = cmd.ExecuteReader()
+                If readcombo.HasRows Then
+                    While readcombo.Read
                         R = Dt.NewRow
-                        If mflds >= 1 Then R(0) = Read(0)
-                        If mflds >= 2 Then R(1) = Read(1)
-                        If mflds >= 3 Then R(2) = Read(2)
-                        If mflds >= 4 Then R(3) = Read(3)
-                        If mflds >= 5 Then R(4) = Read(4)
-                        If mflds >= 6 Then R(5) = Read(5)
-                        If mflds >= 7 Then R(6) = Read(6)
-                        If mflds >= 8 Then R(7) = Read(7)
-                        If mflds >= 9 Then R(8) = Read(8)
-                        If mflds >= 10 Then R(9) = Read(9)
-                        If mflds >= 11 Then R(10) = Read(10)
+                        If mflds >= 1 Then R(0) = readcombo(0)
+                        If mflds >= 2 Then R(1) = readcombo(1)
+                        If mflds >= 3 Then R(2) = readcombo(2)
+                        If mflds >= 4 Then R(3) = readcombo(3)
+                        If mflds >= 5 Then R(4) = readcombo(4)
+                        If mflds >= 6 Then R(5) = readcombo(5)
+                        If mflds >= 7 Then R(6) = readcombo(6)
+                        If mflds >= 8 Then R(7) = readcombo(7)
+                        If mflds >= 9 Then R(8) = readcombo(8)
+                        If mflds >= 10 Then R(9) = readcombo(9)
+                        If mflds >= 11 Then R(10) = readcombo(10)
 
                         Dt.Rows.Add(R)
 
@@ -304,7 +304,7 @@ Partial Public Class Form1
                         cb.SelectedIndex = 0
                     End If
                 End If
-                Read.Close()
+                readcombo.Close()
             End Using
         Catch er As Exception
             MsgBox(er.ToString)

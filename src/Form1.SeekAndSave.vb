@@ -151,7 +151,7 @@ Partial Public Class Form1
     End Sub
     Public Sub seekid(ByVal ttab As String, ByVal fld As String, ByVal flddata As String, ByVal fldid As String, ByVal fldiddata As String, ByVal seeklblid As Label, ByVal seekfldid As String, ByVal xtracond As String)
         seeklblid.Text = ""
-        Dim sq1 As New SqlConnection(conectstr)
+        Dim connseekid As New SqlConnection(conectstr)
         Try
             Dim xtra As String
             If fldiddata <> "" And ttab <> "person" And ttab <> "stor" Then
@@ -160,29 +160,29 @@ Partial Public Class Form1
                 xtra = " where " & fld & "=@flddata "
             End If
             xtra &= xtracond
-            Dim dtseekrowdatasql As SqlCommand = New SqlCommand("Select * from " & ttab & xtra, sq1)
-            dtseekrowdatasql.Parameters.AddWithValue("@flddata", flddata)
+            Dim cmdseekid As SqlCommand = New SqlCommand("Select * from " & ttab & xtra, connseekid)
+            cmdseekid.Parameters.AddWithValue("@flddata", flddata)
             If fldiddata <> "" And ttab <> "person" And ttab <> "stor" Then
-                dtseekrowdatasql.Parameters.AddWithValue("@fldiddata", fldiddata)
+                cmdseekid.Parameters.AddWithValue("@fldiddata", fldiddata)
             End If
 
-            If sq1.State = ConnectionState.Open Then
+            If connseekid.State = ConnectionState.Open Then
             Else
-                sq1.Open()
+                connseekid.Open()
             End If
 
-            dtseekrowdatasql.CommandTimeout = 120
-            Dim readerseekrowdata As SqlDataReader = dtseekrowdatasql.ExecuteReader()
+            cmdseekid.CommandTimeout = 120
+            Dim readerseekrowdata As SqlDataReader = cmdseekid.ExecuteReader()
             If readerseekrowdata.HasRows Then
                 readerseekrowdata.Read()
                 seeklblid.Text = readerseekrowdata(seekfldid).ToString
             End If
             readerseekrowdata.Close()
-            sq1.Close()
-            sq1.Dispose()
+            connseekid.Close()
+            connseekid.Dispose()
 
         Catch ex As Exception
-            sq1.Close()
+            connseekid.Close()
             MsgBox(ex.ToString)
             savrerr("myfunction", ex.ToString)
         End Try
