@@ -119,39 +119,39 @@ Partial Public Class Form1
                 oleDbAdapter.Fill(dataSet)
                 ' This second connection is outside the transaction. It serves only the item
                 ' lookups.
-                Using sqlconnectexit As New SqlClient.SqlConnection(conectstr)
-                    sqlconnectexit.Open()
-                    Dim SQLcmd2 As SqlCommand = sqlconnectexit.CreateCommand
-                    SQLcmd2.CommandTimeout = 300
+                Using connitems As New SqlClient.SqlConnection(conectstr)
+                    connitems.Open()
+                    Dim cmditems As SqlCommand = connitems.CreateCommand
+                    cmditems.CommandTimeout = 300
                     Dim mainms As String = "gard"
                     Dim maindbf As String = "invo_gard"
                     Dim idaccked As String = ""
                     Dim idno_s As String = ""
                     '------------------------------------------------------------------------------------------------
-                    Using SqlConnection2 As New SqlClient.SqlConnection(conectstr)
+                    Using connection As New SqlClient.SqlConnection(conectstr)
                         Dim command As SqlCommand
                         Dim transaction As SqlTransaction
-                        SqlConnection2.Open()
-                        command = SqlConnection2.CreateCommand()
+                        connection.Open()
+                        command = connection.CreateCommand()
                         command.CommandTimeout = 300
                         ' The entry, the invoice and all lines share this transaction, so the import
                         ' is stored completely or not at all.
-                        transaction = SqlConnection2.BeginTransaction("SampleTransaction")
-                        command.Connection = SqlConnection2
+                        transaction = connection.BeginTransaction("SampleTransaction")
+                        command.Connection = connection
                         command.Transaction = transaction
                         command.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
                         command.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
                         command.Parameters.AddWithValue("@iduser", Giduser)
                         command.Parameters.AddWithValue("@dateentry", Now)
                         Dim showRewind As Boolean = False
-                        Dim filename2 As String = ""
+                        Dim nomfile As String = ""
                         ' The name has the form day_month_year_hh:mm_AM/PM.txt. The colon is replaced
                         ' below because Windows file names cannot contain it. Two imports in the same
                         ' minute get the same name.
-                        filename2 = Now.Date.Day.ToString() & "_" & Month(Now) & "_" & Year(Now) & "_" & Now.ToString("hh:mm") & "_" & Now.ToString("tt") & ".txt"
-                        filename2 = filename2.Replace(":", "_")
-                        Dim sw9 As New StreamWriter(Gcurdir & "\" & filename2)
-                        sw9.WriteLine("kind" & Chr(9) & "name" & Chr(9) & "color" & Chr(9) & "size" & Chr(9) & "farz" & Chr(9) & "qu_s" & Chr(9) & "pr_s")
+                        nomfile = Now.Date.Day.ToString() & "_" & Month(Now) & "_" & Year(Now) & "_" & Now.ToString("hh:mm") & "_" & Now.ToString("tt") & ".txt"
+                        nomfile = nomfile.Replace(":", "_")
+                        Dim sw As New StreamWriter(Gcurdir & "\" & nomfile)
+                        sw.WriteLine("kind" & Chr(9) & "name" & Chr(9) & "color" & Chr(9) & "size" & Chr(9) & "farz" & Chr(9) & "qu_s" & Chr(9) & "pr_s")
                         Try
                             '-----------------------------------------------------------
                             Dim txt_day As String = ""
@@ -171,7 +171,7 @@ Partial Public Class Form1
                                 If rowcount = 1 Then
                                     If IsDBNull(row(enum_gard.da_s)) = False Then txtfdate = row(enum_gard.da_s).ToString
                                     If IsDate(txtfdate) = False Then
-                                        sw9.Close()
+                                        sw.Close()
                                         command.Transaction.Rollback()
                                         txtmsg.Text = "التاريخ غير صحيح da_s"
                                         idaccked = ""
@@ -210,14 +210,14 @@ Partial Public Class Form1
                                     ' when none exist. For example, a highest idaccked of 41 gives 42.
                                     ' OUTPUT returns the new number to the reader below.
                                     command.CommandText = "INSERT INTO accked (idbranch,idprogramitems,idaccked,facckedcode,fdate,faccked,facckedmanual,facckedshort,fld,autoked,iduser,dateentry) OUTPUT INSERTED.idaccked values (@idbranch,@idprogramitems,(SELECT IIF(NOT MAX(idaccked) IS NULL,MAX(idaccked)+1,1) FROM accked where idprogramitems=@idprogramitems AND idbranch=@idbranch),@facckedcode,@fdate,@faccked,@faccked,@facckedshort,@fld,@autoked,@iduser,@dateentry)"
-                                    Dim datareader As SqlClient.SqlDataReader = command.ExecuteReader
-                                    If datareader.HasRows Then
-                                        datareader.Read()
-                                        idaccked = datareader("idaccked")
-                                        datareader.Close()
+                                    Dim readerked As SqlClient.SqlDataReader = command.ExecuteReader
+                                    If readerked.HasRows Then
+                                        readerked.Read()
+                                        idaccked = readerked("idaccked")
+                                        readerked.Close()
                                     Else
-                                        sw9.Close()
-                                        datareader.Close()
+                                        sw.Close()
+                                        readerked.Close()
                                         command.Transaction.Rollback()
                                         txtmsg.Text = "لم يتم تسجيل قيد"
                                         idaccked = ""
@@ -235,15 +235,15 @@ Partial Public Class Form1
                                     ' with text before execution.
                                     mysql = mysql.Replace("@dbf", maindbf)
                                     command.CommandText = mysql
-                                    Dim datareader2 As SqlClient.SqlDataReader = command.ExecuteReader
-                                    If datareader2.HasRows Then
-                                        datareader2.Read()
-                                        idno_s = datareader2("idno_s")
+                                    Dim readerinvo As SqlClient.SqlDataReader = command.ExecuteReader
+                                    If readerinvo.HasRows Then
+                                        readerinvo.Read()
+                                        idno_s = readerinvo("idno_s")
                                         ' @idno_s is added only when a row comes back. The line INSERT
                                         ' depends on it.
                                         command.Parameters.AddWithValue("@idno_s", idno_s)
                                     End If
-                                    datareader2.Close()
+                                    readerinvo.Close()
                                     ' These parameters are created once, in the first-row block, and
                                     ' only their values change per row. Adding them again would
                                     ' duplicate the parameter names.
@@ -297,15 +297,15 @@ Partial Public Class Form1
                                 ' The unit text is compared with the unit names in funit to decide
                                 ' whether unit 2 or 3 was counted.
                                 If IsDBNull(row(enum_gard.unit)) = False Then txtunit = row(enum_gard.unit)
-                                SQLcmd2.Parameters.Clear()
-                                SQLcmd2.Parameters.AddWithValue("@fkind", txtkind)
-                                SQLcmd2.Parameters.AddWithValue("@fname", txtname)
-                                SQLcmd2.Parameters.AddWithValue("@fcolor", txtcolor)
-                                SQLcmd2.Parameters.AddWithValue("@fsize", txtsize)
-                                SQLcmd2.Parameters.AddWithValue("@ffarz", txtfarz)
+                                cmditems.Parameters.Clear()
+                                cmditems.Parameters.AddWithValue("@fkind", txtkind)
+                                cmditems.Parameters.AddWithValue("@fname", txtname)
+                                cmditems.Parameters.AddWithValue("@fcolor", txtcolor)
+                                cmditems.Parameters.AddWithValue("@fsize", txtsize)
+                                cmditems.Parameters.AddWithValue("@ffarz", txtfarz)
                                 ' The lookup returns one row per unit of the matching item. iddet
                                 ' comes from the last row read.
-                                SQLcmd2.CommandText = "Select funit,maindet.iddet,mainunits.idunit,mainunits.fbkg,mainunits.fpreminut,maindet.fexpdate,maindet.ftaxp,maindet.fcombin,maindet.fser
+                                cmditems.CommandText = "Select funit,maindet.iddet,mainunits.idunit,mainunits.fbkg,mainunits.fpreminut,maindet.fexpdate,maindet.ftaxp,maindet.fcombin,maindet.fser
         from main 
         left join kind On kind.idkind=main.idkind
         left join maincolor On maincolor.idname=main.idname
@@ -313,22 +313,22 @@ Partial Public Class Form1
         left join mainfarz On mainfarz.idsize=mainsize.idsize
         left join maindet On maindet.idfarz=mainfarz.idfarz
         left join mainunits on mainunits.iddet=maindet.iddet where idprogramitems=" & idprogramitemsseek.Text & " and fkind=@fkind and fname=@fname and fcolor=@fcolor and fsize=@fsize and ffarz=@ffarz"
-                                Dim datareader9 As SqlClient.SqlDataReader = SQLcmd2.ExecuteReader
-                                If datareader9.HasRows Then
+                                Dim readeritems As SqlClient.SqlDataReader = cmditems.ExecuteReader
+                                If readeritems.HasRows Then
                                     ' fbkgun2 and fbkgun3 take the fbkg of units 2 and 3 when they
                                     ' exist, otherwise 1. oldunit becomes 2 or 3 only when the sheet's
                                     ' unit text equals that unit's name, otherwise it stays 1. For
                                     ' example, a unit 3 named "carton" with fbkg 12 gives oldunit 3
                                     ' and fbkgun3 12.
-                                    While datareader9.Read
-                                        olddet = datareader9("iddet")
-                                        If datareader9("idunit") = 2 Then fbkgun2 = datareader9("fbkg")
-                                        If datareader9("idunit") = 2 And txtunit = datareader9("funit") Then oldunit = 2
-                                        If datareader9("idunit") = 3 Then fbkgun3 = datareader9("fbkg")
-                                        If datareader9("idunit") = 3 And txtunit = datareader9("funit") Then oldunit = 3
+                                    While readeritems.Read
+                                        olddet = readeritems("iddet")
+                                        If readeritems("idunit") = 2 Then fbkgun2 = readeritems("fbkg")
+                                        If readeritems("idunit") = 2 And txtunit = readeritems("funit") Then oldunit = 2
+                                        If readeritems("idunit") = 3 Then fbkgun3 = readeritems("fbkg")
+                                        If readeritems("idunit") = 3 And txtunit = readeritems("funit") Then oldunit = 3
                                     End While
                                 End If
-                                datareader9.Close()
+                                readeritems.Close()
                                 '---------------------------------------------------------------------------
                                 Dim txt_fquntity As String = ""
                                 Dim txt_fpr_s As String = ""
@@ -399,7 +399,7 @@ Partial Public Class Form1
                                         command.ExecuteNonQuery()
                                     Else
                                         showRewind = True
-                                        sw9.WriteLine(txtkind & Chr(9) & txtname & Chr(9) & txtcolor & Chr(9) & txtsize & Chr(9) & txtfarz & Chr(9) & txt_fquntity & Chr(9) & txt_fpr_s)
+                                        sw.WriteLine(txtkind & Chr(9) & txtname & Chr(9) & txtcolor & Chr(9) & txtsize & Chr(9) & txtfarz & Chr(9) & txt_fquntity & Chr(9) & txt_fpr_s)
                                     End If
                                 End If
                             Next
@@ -411,13 +411,13 @@ Partial Public Class Form1
                             ' Costs are not recalculated here, so the user is reminded to run the cost
                             ' price recalculation.
                             MsgBox("  يراعى تنفيذ اعادة حساب اسعار تكلفة الاصناف ")
-                            sw9.Close()
+                            sw.Close()
                             If showRewind = True Then
-                                MsgBox("ملف الاصناف التى لم تسجل ارصدتها لعدم وجود تعريف لها   " & filename2)
-                                txtmsg.Text = "افتح الملف " & filename2
+                                MsgBox("ملف الاصناف التى لم تسجل ارصدتها لعدم وجود تعريف لها   " & nomfile)
+                                txtmsg.Text = "افتح الملف " & nomfile
                             End If
                         Catch ex As Exception
-                            sw9.Close()
+                            sw.Close()
                             Try
                                 ' If the rollback itself throws, the retry below happens only on the
                                 ' first attempt and only when the original exception contains "Failure
