@@ -138,15 +138,15 @@ Partial Public Class Form1
 
                         sw.WriteLine("م" & vbTab & "الورقة" & vbTab & "رقم الورقة" & vbTab & "الفاتورة" & vbTab & "رقم الحساب" & vbTab & "اليومية" & vbTab & "القيمة" & vbTab & "المسدد" & vbTab & "الباقى" & vbTab & "تاريخ الاستحقاق" & vbTab & "الاسـم" & vbTab & "مسحوب على" & vbTab & "شرط الدفع" & vbTab & "تاريخ التحويل" & vbTab & "ملاحظات")
 
-                        Using firstconnection As New SqlConnection(conectstr)
-                            firstconnection.Open()
-                            Dim sqlCommand As SqlCommand = firstconnection.CreateCommand
+                        Using connbank As New SqlConnection(conectstr)
+                            connbank.Open()
+                            Dim cmdbank As SqlCommand = connbank.CreateCommand
 
-                            sqlCommand.CommandTimeout = 300
+                            cmdbank.CommandTimeout = 300
 
-                            sqlCommand.Parameters.AddWithValue("@iduser", Giduser)
+                            cmdbank.Parameters.AddWithValue("@iduser", Giduser)
 
-                            sqlCommand.Parameters.AddWithValue("@dateentry", Now)
+                            cmdbank.Parameters.AddWithValue("@dateentry", Now)
 
 
                             Dim fdebit As Double = 0
@@ -171,8 +171,8 @@ Partial Public Class Form1
 
                             Using connection As SqlConnection = New SqlConnection(conectstr)
                                 connection.Open()
-                                Dim sqlCommand1 As SqlCommand = connection.CreateCommand
-                                sqlCommand1.CommandTimeout = 300
+                                Dim command As SqlCommand = connection.CreateCommand
+                                command.CommandTimeout = 300
 
                                 Dim transaction As SqlTransaction
 
@@ -182,8 +182,8 @@ Partial Public Class Form1
                                 ' Must assign both transaction object and connection
                                 ' to Command object for a pending local transaction
                                 Try
-                                    sqlCommand1.Connection = connection
-                                    sqlCommand1.Transaction = transaction
+                                    command.Connection = connection
+                                    command.Transaction = transaction
 
 
                                     Dim sqlQuery As String = ""
@@ -258,10 +258,10 @@ Partial Public Class Form1
 
                                         If fperson <> "" And fdatedue <> "" And fdate <> "" And fdebit <> 0 Then
                                             If hprintfldscont = 1 Then
-                                                sqlCommand1.Parameters.AddWithValue("@iduser", Giduser)
-                                                sqlCommand1.Parameters.AddWithValue("@dateentry", Now)
-                                                sqlCommand1.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
-                                                sqlCommand1.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+                                                command.Parameters.AddWithValue("@iduser", Giduser)
+                                                command.Parameters.AddWithValue("@dateentry", Now)
+                                                command.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                                                command.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
 
 
                                                 If IsDate(fdate) = False Then
@@ -276,27 +276,27 @@ Partial Public Class Form1
                                                 End If
                                                 Dim gdatetest As DateTime = Convert.ToDateTime(fdate)
 
-                                                sqlCommand1.Parameters.AddWithValue("@fdate", gdatetest)
-                                                sqlCommand1.Parameters.AddWithValue("@facckedcode", "")
-                                                sqlCommand1.Parameters.AddWithValue("@faccked", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
-                                                sqlCommand1.Parameters.AddWithValue("@facckedshort", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
-                                                sqlCommand1.Parameters.AddWithValue("@fld", "dbcr")
-                                                sqlCommand1.Parameters.AddWithValue("@autoked", TriState.True)
-                                                sqlCommand1.CommandText = "INSERT INTO accked (idbranch,idprogramitems,idaccked,facckedcode,fdate,faccked,facckedmanual,facckedshort,fld,autoked,iduser,dateentry) OUTPUT INSERTED.idaccked values (@idbranch,@idprogramitems,(SELECT IIF(NOT MAX(idaccked) IS NULL,MAX(idaccked)+1,1) FROM accked where idprogramitems=@idprogramitems AND idbranch=@idbranch),@facckedcode,@fdate,@faccked,@faccked,@facckedshort,@fld,@autoked,@iduser,@dateentry)"
+                                                command.Parameters.AddWithValue("@fdate", gdatetest)
+                                                command.Parameters.AddWithValue("@facckedcode", "")
+                                                command.Parameters.AddWithValue("@faccked", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
+                                                command.Parameters.AddWithValue("@facckedshort", "قيد افتتاحى " & btnchek.Text & " " & IIf(optdbcr1.Checked = True, optdbcr1.Text, optdbcr2.Text))
+                                                command.Parameters.AddWithValue("@fld", "dbcr")
+                                                command.Parameters.AddWithValue("@autoked", TriState.True)
+                                                command.CommandText = "INSERT INTO accked (idbranch,idprogramitems,idaccked,facckedcode,fdate,faccked,facckedmanual,facckedshort,fld,autoked,iduser,dateentry) OUTPUT INSERTED.idaccked values (@idbranch,@idprogramitems,(SELECT IIF(NOT MAX(idaccked) IS NULL,MAX(idaccked)+1,1) FROM accked where idprogramitems=@idprogramitems AND idbranch=@idbranch),@facckedcode,@fdate,@faccked,@faccked,@facckedshort,@fld,@autoked,@iduser,@dateentry)"
 
-                                                Dim readerfast6 As SqlDataReader = sqlCommand1.ExecuteReader()
-
-
-                                                If readerfast6.HasRows = True Then
-                                                    readerfast6.Read()
-                                                    idaccked = (readerfast6("idaccked"))
-
-                                                    sqlCommand1.Parameters.AddWithValue("@idaccked", idaccked)
+                                                Dim readerked As SqlDataReader = command.ExecuteReader()
 
 
-                                                    readerfast6.Close()
+                                                If readerked.HasRows = True Then
+                                                    readerked.Read()
+                                                    idaccked = (readerked("idaccked"))
+
+                                                    command.Parameters.AddWithValue("@idaccked", idaccked)
+
+
+                                                    readerked.Close()
                                                 Else
-                                                    readerfast6.Close()
+                                                    readerked.Close()
 
                                                     transaction.Rollback()
                                                     txtmsg.Text = ("لم يتم تسجيل قيد")
@@ -304,29 +304,29 @@ Partial Public Class Form1
                                                     Exit Sub
                                                 End If
 
-                                                sqlCommand1.Parameters.Add("@idpersonaccount", SqlDbType.Int)
-                                                sqlCommand1.Parameters.Add("@idkindcb", SqlDbType.Int)
-                                                sqlCommand1.Parameters.Add("@idperson", SqlDbType.BigInt)
-                                                sqlCommand1.Parameters.Add("@iddraw", SqlDbType.BigInt)
+                                                command.Parameters.Add("@idpersonaccount", SqlDbType.Int)
+                                                command.Parameters.Add("@idkindcb", SqlDbType.Int)
+                                                command.Parameters.Add("@idperson", SqlDbType.BigInt)
+                                                command.Parameters.Add("@iddraw", SqlDbType.BigInt)
 
-                                                sqlCommand1.Parameters.Add("@famount", SqlDbType.Float)
+                                                command.Parameters.Add("@famount", SqlDbType.Float)
 
-                                                sqlCommand1.Parameters.Add("@fnote", SqlDbType.VarChar)
-                                                sqlCommand1.Parameters.Add("@fterm", SqlDbType.VarChar)
+                                                command.Parameters.Add("@fnote", SqlDbType.VarChar)
+                                                command.Parameters.Add("@fterm", SqlDbType.VarChar)
 
-                                                sqlCommand1.Parameters.Add("@fnocb", SqlDbType.VarChar)
+                                                command.Parameters.Add("@fnocb", SqlDbType.VarChar)
 
-                                                sqlCommand1.Parameters.Add("@fdatedue", SqlDbType.DateTime)
-                                                sqlCommand1.Parameters.AddWithValue("@idcurrancydue", idcurrancyseek.Text)
-                                                sqlCommand1.Parameters.AddWithValue("@fprcurrancydue", 1)
-                                                sqlCommand1.Parameters.Add("@idacckeddateinbank", SqlDbType.BigInt)
-                                                sqlCommand1.Parameters.Add("@idbank", SqlDbType.BigInt)
-                                                sqlCommand1.Parameters.Add("@fdateinbank", SqlDbType.DateTime)
+                                                command.Parameters.Add("@fdatedue", SqlDbType.DateTime)
+                                                command.Parameters.AddWithValue("@idcurrancydue", idcurrancyseek.Text)
+                                                command.Parameters.AddWithValue("@fprcurrancydue", 1)
+                                                command.Parameters.Add("@idacckeddateinbank", SqlDbType.BigInt)
+                                                command.Parameters.Add("@idbank", SqlDbType.BigInt)
+                                                command.Parameters.Add("@fdateinbank", SqlDbType.DateTime)
 
                                                 If optdbcr1.Checked = True Then
-                                                    sqlCommand1.Parameters.AddWithValue("@fdbcr", -1)
+                                                    command.Parameters.AddWithValue("@fdbcr", -1)
                                                 Else
-                                                    sqlCommand1.Parameters.AddWithValue("@fdbcr", 1)
+                                                    command.Parameters.AddWithValue("@fdbcr", 1)
                                                 End If
 
                                             End If 'End First
@@ -385,23 +385,23 @@ Partial Public Class Form1
                                                     sqlQuery = "INSERT INTO  bank (idbank,idbranch,idprogramitems,fvisa,fno_bank,fvisbank,fbank    ,fbransh,fackind  ,fphone1,fphone2,fphone3,fphone4,fmail,fnotebank,faddres,iduser,dateentry,fvis) OUTPUT INSERTED.idbank values((SELECT IIF(NOT MAX(idbank) IS NULL,MAX(idbank)+1,1) FROM bank where idprogramitems=@idprogramitems AND idbranch=@idbranch)
                                                                           ,@idbranch,@idprogramitems,0  ,@fno_bank ,0     ,@fno_bank,'القاهرة','جارى',''      ,''    ,''     ,''     ,''   ,''       ,''     ,@iduser,@dateentry,0) "
 
-                                                    If Not sqlCommand.Parameters.Contains("@idbranch") Then
-                                                        sqlCommand.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
-                                                        sqlCommand.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
-                                                        sqlCommand.Parameters.Add("@fno_bank", SqlDbType.VarChar)
+                                                    If Not cmdbank.Parameters.Contains("@idbranch") Then
+                                                        cmdbank.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
+                                                        cmdbank.Parameters.AddWithValue("@idprogramitems", idprogramitemsseek.Text)
+                                                        cmdbank.Parameters.Add("@fno_bank", SqlDbType.VarChar)
                                                     End If
-                                                    sqlCommand.Parameters("@fno_bank").Value = Trim(fno_bank)
+                                                    cmdbank.Parameters("@fno_bank").Value = Trim(fno_bank)
 
-                                                    sqlCommand.CommandText = sqlQuery
-                                                    Dim readerfast6 As SqlDataReader = sqlCommand.ExecuteReader()
+                                                    cmdbank.CommandText = sqlQuery
+                                                    Dim readerbank As SqlDataReader = cmdbank.ExecuteReader()
 
 
-                                                    If readerfast6.HasRows = True Then
-                                                        readerfast6.Read()
-                                                        fbank = readerfast6("idbank")
+                                                    If readerbank.HasRows = True Then
+                                                        readerbank.Read()
+                                                        fbank = readerbank("idbank")
 
                                                     End If
-                                                    readerfast6.Close()
+                                                    readerbank.Close()
                                                 End If
                                             End If
                                             sqlQuery = "INSERT INTO chek  (idno_cb,idcentercost,idbranch,idprogramitems,firstked,idaccked,idperson,idpersonaccount, iddraw,idpersonaccountdraw,fnocb, idkindcb, fdbcr,     famount,frat,famountrat, fdate,fdatedue, fterm,fnote,idcurrancydue,fprcurrancydue,iduser,dateentry,idacckeddateinbank,idbank,fdateinbank) OUTPUT INSERTED.idno_cb values ((SELECT IIF(NOT MAX(idno_cb) IS NULL,MAX(idno_cb)+1,1) FROM chek where idprogramitems=@idprogramitems AND idbranch=@idbranch)
@@ -413,7 +413,7 @@ Partial Public Class Form1
                                             End If
 
 
-                                            sqlCommand1.CommandText = sqlQuery
+                                            command.CommandText = sqlQuery
 
                                             If IsNumeric(idperson) = False Or fno_bank <> "" And fbank = "" Then
                                                 sw.WriteLine(vbTab & fkindcb & vbTab & fnocb & vbTab & idno_s & vbTab & fno_bank & vbTab & fdate & vbTab & famountdue & vbTab & famountsdad & vbTab & fdebit & vbTab & fdatedue & vbTab & fperson & vbTab & fdraw & vbTab & fterm & vbTab & fdateinbank & vbTab & fnote)
@@ -421,34 +421,34 @@ Partial Public Class Form1
                                             Else
 
                                                 If optdbcr1.Checked = True Then
-                                                    sqlCommand1.Parameters("@idpersonaccount").Value = 1
+                                                    command.Parameters("@idpersonaccount").Value = 1
                                                 Else
-                                                    sqlCommand1.Parameters("@idpersonaccount").Value = 5
+                                                    command.Parameters("@idpersonaccount").Value = 5
                                                 End If
 
-                                                sqlCommand1.Parameters("@idperson").Value = idperson
+                                                command.Parameters("@idperson").Value = idperson
 
 
-                                                sqlCommand1.Parameters("@iddraw").Value = drawby
+                                                command.Parameters("@iddraw").Value = drawby
 
-                                                sqlCommand1.Parameters("@famount").Value = fdebit
+                                                command.Parameters("@famount").Value = fdebit
 
-                                                sqlCommand1.Parameters("@fnote").Value = fnote
+                                                command.Parameters("@fnote").Value = fnote
 
-                                                sqlCommand1.Parameters("@fterm").Value = fterm
+                                                command.Parameters("@fterm").Value = fterm
 
-                                                sqlCommand1.Parameters("@fnocb").Value = fnocb
+                                                command.Parameters("@fnocb").Value = fnocb
 
 
-                                                sqlCommand1.Parameters("@fdatedue").Value = Convert.ToDateTime(fdatedue)
+                                                command.Parameters("@fdatedue").Value = Convert.ToDateTime(fdatedue)
                                                 If fbank <> "" And fdateinbank <> "" Then
-                                                    sqlCommand1.Parameters("@idacckeddateinbank").Value = idaccked
-                                                    sqlCommand1.Parameters("@idbank").Value = fbank
-                                                    sqlCommand1.Parameters("@fdateinbank").Value = Convert.ToDateTime(fdateinbank)
+                                                    command.Parameters("@idacckeddateinbank").Value = idaccked
+                                                    command.Parameters("@idbank").Value = fbank
+                                                    command.Parameters("@fdateinbank").Value = Convert.ToDateTime(fdateinbank)
                                                 Else
-                                                    sqlCommand1.Parameters("@idacckeddateinbank").Value = DBNull.Value
-                                                    sqlCommand1.Parameters("@idbank").Value = DBNull.Value
-                                                    sqlCommand1.Parameters("@fdateinbank").Value = DBNull.Value
+                                                    command.Parameters("@idacckeddateinbank").Value = DBNull.Value
+                                                    command.Parameters("@idbank").Value = DBNull.Value
+                                                    command.Parameters("@fdateinbank").Value = DBNull.Value
                                                 End If
                                                 Dim idkindcb As Integer
                                                 If fkindcb = "شيك" Then
@@ -456,9 +456,9 @@ Partial Public Class Form1
                                                 Else
                                                     idkindcb = 2
                                                 End If
-                                                sqlCommand1.Parameters("@idkindcb").Value = idkindcb
+                                                command.Parameters("@idkindcb").Value = idkindcb
 
-                                                sqlCommand1.ExecuteNonQuery()
+                                                command.ExecuteNonQuery()
                                             End If
 
 
