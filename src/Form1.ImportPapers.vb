@@ -187,7 +187,7 @@ Partial Public Class Form1
 
 
                                     Dim sqlQuery As String = ""
-                                    Dim hprintfldscont As Integer = 1
+                                    Dim loopstep As Integer = 1
 
                                     Dim idaccked As Long = 0
                                     For Each row As DataRow In ds.Tables(0).Rows
@@ -257,7 +257,7 @@ Partial Public Class Form1
 
 
                                         If fperson <> "" And fdatedue <> "" And fdate <> "" And fdebit <> 0 Then
-                                            If hprintfldscont = 1 Then
+                                            If loopstep = 1 Then
                                                 command.Parameters.AddWithValue("@iduser", Giduser)
                                                 command.Parameters.AddWithValue("@dateentry", Now)
                                                 command.Parameters.AddWithValue("@idbranch", idbranchseek.Text)
@@ -331,7 +331,7 @@ Partial Public Class Form1
 
                                             End If 'End First
 
-                                            hprintfldscont = 2
+                                            loopstep = 2
 
                                             If gidgroupperson <> "" Or gidkindperson <> "" Or Trim(fperson) <> "" Then
                                                 idperson = ""
