@@ -59,12 +59,4 @@ Partial Class Form1
     Friend WithEvents chkautoupdate As System.Windows.Forms.CheckBox
     Friend WithEvents btnment As System.Windows.Forms.Button
     Friend WithEvents chklangchang As System.Windows.Forms.CheckBox
-
-    Public Enum enum_dbcr As Integer
-        autono = 0
-        famount = 1
-        fperson = 2
-        fdate = 3
-        fnote = 4
-    End Enum
 End Class
