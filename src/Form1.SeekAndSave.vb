@@ -276,17 +276,17 @@ SET IDENTITY_INSERT dbo.maindet off
 
             cmdinsertintomain.ExecuteNonQuery()
 
-            Dim mtemp As String = ""
-            Dim midfrz2 As String = ""
-            Dim flcompcode As String = ""
-            Dim midcomp1 As String = ""
-            Getcodes("maindet", "idfarz", midfarz, False, mtemp, midfrz2, flcompcode, midcomp1)
-            If mtemp = "" Then
+            Dim middet As String = ""
+            Dim midunit As String = ""
+            Dim mcodetype As String = ""
+            Dim mcodeunit As String = ""
+            Getcodes("maindet", "idfarz", midfarz, False, middet, midunit, mcodetype, mcodeunit)
+            If middet = "" Then
                 Exit Sub
             End If
 
             Dim mchktrans As Boolean = False
-            Dim updatemaindetsql As String = "Update maindet SET idcompany1=@idcompany1,idcompany2=@idcompany2,idcompany3=@idcompany3,fmodel=@fmodel,fnumdim=@fnumdim,fnum=@fnum,fdep=@fdep,fwid=@fwid,fhig=@fhig,fdarb=@fdarb,fprnum=@fprnum,fratpr_r1=@fratpr_r1,fratpr_r2=@fratpr_r2,fratpr_r3=@fratpr_r3,fratpr_r4=@fratpr_r4,fratpr_r5=@fratpr_r5,frat_gomhor=@frat_gomhor,frat_mandob=@frat_mandob,fpr_byqu_s=@fpr_byqu_s,fservice=@fservice,fchkrased=@fchkrased,ftaxp=@ftaxp,fexpdate=@fexpdate,fpr_spolicy=@fpr_spolicy,fpr_rpolicy=@fpr_rpolicy,fcalcpr_rfromfirst=@fcalcpr_rfromfirst,fqu_tow=@fqu_tow,fser=@fser,fvis=@fvis,falarm_s=@falarm_s,ftxtalarm_s=@ftxtalarm_s,falarm_w=@falarm_w,ftxtalarm_w=@ftxtalarm_w,fpdis_w=@fpdis_w,fprcent_w=@fprcent_w,fefect_w=@fefect_w,fpdis_s1=@fpdis_s1,fpdis_s2=@fpdis_s2,fpdis_s3=@fpdis_s3,fpdis_s4=@fpdis_s4,fpdis_s5=@fpdis_s5,fprcent_s=@fprcent_s,fefect_s=@fefect_s,fpotherdis_w=@fpotherdis_w,fpotherdis_s=@fpotherdis_s,fnote=@fnote,fshowpr_sd_s=@fshowpr_sd_s, fshowpdis_s=@fshowpdis_s, fshowpotherdis_s=@fshowpotherdis_s, fshowpr_sd_w=@fshowpr_sd_w, fshowpdis_w=@fshowpdis_w, fshowpotherdis_w=@fshowpotherdis_w, fshowtaxp=@fshowtaxp,fbounsforqu_s=@fbounsforqu_s where iddet=" & mtemp
+            Dim updatemaindetsql As String = "Update maindet SET idcompany1=@idcompany1,idcompany2=@idcompany2,idcompany3=@idcompany3,fmodel=@fmodel,fnumdim=@fnumdim,fnum=@fnum,fdep=@fdep,fwid=@fwid,fhig=@fhig,fdarb=@fdarb,fprnum=@fprnum,fratpr_r1=@fratpr_r1,fratpr_r2=@fratpr_r2,fratpr_r3=@fratpr_r3,fratpr_r4=@fratpr_r4,fratpr_r5=@fratpr_r5,frat_gomhor=@frat_gomhor,frat_mandob=@frat_mandob,fpr_byqu_s=@fpr_byqu_s,fservice=@fservice,fchkrased=@fchkrased,ftaxp=@ftaxp,fexpdate=@fexpdate,fpr_spolicy=@fpr_spolicy,fpr_rpolicy=@fpr_rpolicy,fcalcpr_rfromfirst=@fcalcpr_rfromfirst,fqu_tow=@fqu_tow,fser=@fser,fvis=@fvis,falarm_s=@falarm_s,ftxtalarm_s=@ftxtalarm_s,falarm_w=@falarm_w,ftxtalarm_w=@ftxtalarm_w,fpdis_w=@fpdis_w,fprcent_w=@fprcent_w,fefect_w=@fefect_w,fpdis_s1=@fpdis_s1,fpdis_s2=@fpdis_s2,fpdis_s3=@fpdis_s3,fpdis_s4=@fpdis_s4,fpdis_s5=@fpdis_s5,fprcent_s=@fprcent_s,fefect_s=@fefect_s,fpotherdis_w=@fpotherdis_w,fpotherdis_s=@fpotherdis_s,fnote=@fnote,fshowpr_sd_s=@fshowpr_sd_s, fshowpdis_s=@fshowpdis_s, fshowpotherdis_s=@fshowpotherdis_s, fshowpr_sd_w=@fshowpr_sd_w, fshowpdis_w=@fshowpdis_w, fshowpotherdis_w=@fshowpotherdis_w, fshowtaxp=@fshowtaxp,fbounsforqu_s=@fbounsforqu_s where iddet=" & middet
 
 
             updatemaindet(updatemaindetsql, "", Gidpersonnew, Gidpersonnew2, Gidpersonnew3, "", "",
@@ -297,7 +297,7 @@ SET IDENTITY_INSERT dbo.maindet off
                    Galarm_w, "", Gpdis_w, "%", Gefect_w, Gpdis_s1, Gpdis_s2, Gpdis_s3, Gpdis_s4,
                          Gpdis_s5, "%", Gefect_s, Gpotherdis_w, Gpotherdis_s, Gfnote, Gshowpr_sd_s, Gshowpdis_s,
                          Gshowpotherdis_s, Gshowpr_sd_w, Gshowpdis_w, Gshowpotherdis_w, Gshowtaxp, False,
-                         idbranch, mtemp, idprogramitems)
+                         idbranch, middet, idprogramitems)
 
             If IsNothing(cmdinsertintomain2) Then
                 Conninsertintomain2 = New SqlConnection(conectstr)
@@ -352,7 +352,7 @@ SET IDENTITY_INSERT dbo.maindet off
 
             cmdinsertintomain2.CommandText = xxcommand
 
-            cmdinsertintomain2.Parameters("@iddet").Value = mtemp
+            cmdinsertintomain2.Parameters("@iddet").Value = middet
             cmdinsertintomain2.Parameters("@idprogramitems").Value = idprogramitems
             cmdinsertintomain2.Parameters("@idunit").Value = "1"
             cmdinsertintomain2.Parameters("@funit").Value = munit1
@@ -401,7 +401,7 @@ SET IDENTITY_INSERT dbo.maindet off
 
             cmdinsertintomain2.ExecuteNonQuery()
             If firetxtiddetchang = 1 Then
-                iddet = mtemp
+                iddet = middet
             End If
 
         Catch ex As Exception
