@@ -243,14 +243,14 @@ opensheet:
                                         "", "", "", "", "", "", "", "", "", "", 0,
                                         False, False, False, False, False, False, False, "", 0, 0,
                                         "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "",
-                                        False, CStr(False), "", "", False, "", False, "", "", "", "", Nothing,
-                                        CLng(idbranchseek.Text), CLng(idprogramitemsseek.Text), "", "", "", "")
+                                        False, False, "", "", False, "", False, "", "", "", "", Nothing,
+                                        idbranchseek.Text, idprogramitemsseek.Text, "", "", "", "")
                                 End If
                             End If
                             mcomdest = "INSERT INTO dbcr (idcentercost,idaccked,idpersonaccount,idperson,idbranch,idprogramitems,idcurrancydbcr,famount, fdbcr, fdate, fprcurrancydbcr, fnote,iduser,dateentry) values (@idcentercost,@idaccked,@idpersonaccount,@idperson,@idbranch,@idprogramitems,@idcurrancydbcr, @famount, @fdbcr, @fdate, @fprcurrancydbcr, @fnote,@iduser,@dateentry)"
                             command.CommandText = mcomdest
                             ' Debit lines post to account 1 and credit lines to account 5.
-                            If CType(fdbcr, Integer) = 1 Then
+                            If fdbcr = 1 Then
                                 command.Parameters("@idpersonaccount").Value = 1
                             Else
                                 command.Parameters("@idpersonaccount").Value = 5

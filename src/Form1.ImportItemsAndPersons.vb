@@ -92,7 +92,7 @@ Partial Public Class Form1
                             False, False, False, False, False, False, False, mcell(enum_person.fnote), Val(mcell(enum_person.fpr_rlist)), 0,
                             "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "",
                             False, "", "", "", False, "", False, "", "", "", "", Nothing,
-                            CLng(idbranchseek.Text), CLng(idprogramitemsseek.Text), mcell(enum_person.ftaxcard), mcell(enum_person.ftaxnofile), mcell(enum_person.finsuranceno), "")
+                            idbranchseek.Text, idprogramitemsseek.Text, mcell(enum_person.ftaxcard), mcell(enum_person.ftaxnofile), mcell(enum_person.finsuranceno), "")
                         If Not IsNumeric(Gidpersonnew) Then
                             MsgBox("لم يسجل " & mperson)
                         End If

@@ -1603,7 +1603,7 @@ Partial Public Class Form1
 
                 If IsNothing(mseekrowdata) = False Then
                     If IsDBNull(mseekrowdata(0)) = False And IsNothing(mseekrowdata(0)) = False Then
-                        qrurlchk = CBool(mseekrowdata(0))
+                        qrurlchk = mseekrowdata(0)
                     End If
                     ' Cleared after reading so that the next lookup does not see this row.
                     mseekrowdata = Nothing
