@@ -1,8 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.Drawing.Drawing2D
-Imports System.Text.RegularExpressions
-Imports System.Net.Mail
-Imports System.Drawing.Text
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

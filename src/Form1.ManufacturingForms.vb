@@ -1,13 +1,3 @@
-Imports System
-Imports System.Drawing.Printing
-Imports System.ComponentModel
-Imports System.Drawing
-Imports System.Security
-Imports System.Data.OleDb
-Imports System.IO.Path
-Imports System.Linq
-Imports System.Windows.Forms
-Imports System.Security.Cryptography
 Imports System.Data.SqlClient
 
 Partial Public Class Form1

@@ -1,12 +1,4 @@
-Imports System.Net.Mail
-Imports Microsoft.VisualBasic
-Imports Microsoft.VisualBasic.CallType
-Imports System.Drawing.Printing
-Imports System.Runtime.Serialization.Formatters.Binary
-Imports System.Net.Sockets
 Imports System.Data.SqlClient
-Imports System.Data.OleDb
-
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

@@ -1,11 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.Math
-Imports System.Net.Mail
-Imports System.IO
-Imports System.ComponentModel
-Imports System.Text.RegularExpressions
-Imports System.Security.Cryptography
-Imports Microsoft.CSharp
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class Form1
